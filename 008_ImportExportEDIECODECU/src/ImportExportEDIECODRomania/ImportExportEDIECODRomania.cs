@@ -1,0 +1,28 @@
+using System.Windows.Forms;
+using Common;
+using Database;
+using DeviceServer;
+using ImportExportEDIECODE;
+using Nomenclatures;
+using Setup;
+
+namespace ImportExportEDIECODRomania
+{
+    public class ImportExportEDIECODRomania : ImportExportEDIECODE.ImportExportEDIECODE
+    {
+        public const string SERVER_TYPE_NAME = "Import/Export EDI ECOD – Kaufland RO";
+
+        public ImportExportEDIECODRomania()
+        {
+            // This ID must stay distinct from the consumer-unit variant's 249, because the ID and
+            // display name are all that set this subclass apart.
+            base.ServerTypeID = 248;
+        }
+
+        public override string ToString()
+        {
+            return SERVER_TYPE_NAME;
+        }
+
+    }
+}

@@ -1,0 +1,33 @@
+using System.ComponentModel.DataAnnotations;
+using System.Runtime.Serialization;
+
+namespace LordeRio.Infrastructure.Models.JSON.Notices.SelectNotices
+{
+    /// <summary>
+    /// Notice query reply. Only resultCd "000" is success. Data stays null when the reply has no
+    /// "data" object, so test it before reading NoticeList.
+    /// </summary>
+    [DataContract]
+    public class NoticeResponse
+    {
+        /// <summary>결과코드</summary>
+        /// <remarks>000:정상, 001~999:Error</remarks>
+        [DataMember(Name = "resultCd")]
+        [StringLength(3)]
+        public string ResultCode { get; set; }
+
+        /// <summary>결과 메시지</summary>
+        [DataMember(Name = "resultMsg")]
+        public string ResultMessage { get; set; }
+
+        /// <summary>결과일시</summary>
+        /// <remarks>YYYYMMDDHHMMSS</remarks>
+        [DataMember(Name = "resultDt")]
+        [StringLength(14)]
+        public string ResultDate { get; set; }
+
+        /// <summary>응답 데이터</summary>
+        [DataMember(Name = "data")]
+        public NoticeResponseData Data { get; set; }
+    }
+}

@@ -1,0 +1,7 @@
+namespace WarehouseProCRPTConnector.Application.Models
+{
+    public class AttachToTapDTO
+    {
+        public bool result { get; set; }
+    }
+}
