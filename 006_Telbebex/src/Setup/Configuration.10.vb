@@ -40,12 +40,15 @@ Partial Public Class Configuration
     Public Enum TDiscountMethod As Byte
         Standart
         Alternative
+        Classic = Standart
+        PriceOutProportional = Alternative
     End Enum
 
     Public Enum TStandartPrint As Byte
         Always
         Confirmation
         Never
+        Pcl
     End Enum
 
     Public Enum TDocumentCopies As Byte
@@ -157,6 +160,9 @@ Partial Public Class Configuration
         FPManagerNew
         DeviceManager
         SmartPrinter
+        Smart = SmartPrinter
+        FiscalPrintingMachine = SmartPrinter
+        VirtualFiscalPrinter
     End Enum
 
     Public Enum TRestriction As Byte
@@ -170,12 +176,14 @@ Partial Public Class Configuration
     Public Enum TRevisionPaymentType As Byte
         ByInPrices
         ByOutPrices
+        PriceIn = ByInPrices
     End Enum
 
     Public Enum TTransferPrice As Byte
         PriceIn
         PriceOutSupplier
         PriceOutRecipient
+        priceOutExt = PriceOutRecipient
     End Enum
 
     Public Enum TWorkMethod As Integer
@@ -185,6 +193,11 @@ Partial Public Class Configuration
         LotsLIFO
         LotsChoise
         LotsFEFO
+        wmDBase = NoLotsAveragePrice
+        LotWork = NoLotsLastPrice
+        SerialNumberWork = LotsFIFO
+        BatchStockCards = LotsFIFO
+        ExcelrisColet = LotsChoise
     End Enum
 
 #End Region

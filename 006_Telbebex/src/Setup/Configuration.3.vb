@@ -563,7 +563,6 @@ Namespace Setup
 
 #Region "Security"
 
-        Private m_selectedUserID As Integer
 
         Public Property SelectedUserID As Integer
             Get
@@ -585,7 +584,6 @@ Namespace Setup
             End Set
         End Property
 
-        Private m_setupMode As Boolean
 
         Public Property SetupMode As Boolean
             Get
@@ -606,7 +604,6 @@ Namespace Setup
 
 #Region "NumericPrecision"
 
-        Private cfgItem As ConfigItems
 
 #If server = False Then
         Public ReadOnly Property DecimalPlacesQuantity As Integer

@@ -16,7 +16,7 @@ Imports Telbebex.Controls
 Imports Telbebex.DBModule.Classes
 Imports Telbebex.Dictionary
 
-Imports DeviceManager = Telbebex.CashRegisterModule.DeviceManager
+
 Imports MessageBox = Telbebex.CommonModule.Messager.MessageBox
 Imports SettingsCollection = Telbebex.CommonModule.ConfigurationModule.SettingsCollection
 
