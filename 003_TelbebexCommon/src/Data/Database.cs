@@ -72,7 +72,7 @@ namespace Telbebex.Data {
 
 		private static void SetServer(string server, Action<string, int> set) {
 			string host = string.IsNullOrEmpty(server) ? "localhost" : server;
-			int port = 0, colon = host.LastIndexOf(':');
+			int port = 0, colon = host.LastIndexOfAny(new[] { ':', ',' });
 			if (colon > 0 && int.TryParse(host.Substring(colon + 1), out port)) host = host.Substring(0, colon);
 			set(host, port);
 		}
