@@ -66,7 +66,7 @@ namespace MsSqlStandIn {
 			sql = RewriteIsNull(sql);
 			var top = Top.Match(sql);
 			if (top.Success)
-				sql = sql.Substring(0, top.Index) + "SELECT" + top.Groups[1].Value + sql.Substring(top.Index + top.Length).TrimEnd().TrimEnd(';') + " LIMIT " + top.Groups[2].Value;
+				sql = sql.Substring(0, top.Index) + "SELECT" + top.Groups[1].Value + " " + sql.Substring(top.Index + top.Length).TrimEnd().TrimEnd(';') + " LIMIT " + top.Groups[2].Value;
 			return sql;
 		}
 

@@ -53,7 +53,7 @@ Public Class ConfigurationTests
                 Assert.Equal(16.0, CDbl(db.ExecuteScalar("SELECT VATValue FROM vatgroups WHERE ID = ?", 1)))
                 Assert.Equal(6L, CLng(db.ExecuteScalar("SELECT COUNT(*) FROM vatgroups")))
                 Assert.Equal(1L, CLng(db.ExecuteScalar("SELECT COUNT(*) FROM users WHERE ID = ?", 1)))
-                Assert.Equal("Client Order", CStr(db.ExecuteScalar("SELECT EN FROM operationtype WHERE ID = ?", 19)))
+                Assert.Equal("Cash", CStr(db.ExecuteScalar("SELECT Name FROM paymenttypes WHERE PaymentMethod = ?", 0)))
             End Using
         Finally
             Using server As New Database(TestServer, "root", "telbebex", String.Empty, Database.DatabaseTypes.dbMySQL)
