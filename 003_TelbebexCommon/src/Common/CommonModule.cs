@@ -7,10 +7,6 @@ using System.Xml.Serialization;
 using Microsoft.VisualBasic.CompilerServices;
 
 namespace Telbebex.Common {
-	/// <summary>
-	/// The shared module of Warehouse Pro: the enums every part uses (one enum a thing, with every
-	/// spelling the parts write; spellings of one thing share one value) and small helpers.
-	/// </summary>
 	/// <summary>The languages of the settings dialog: the same numbers as TLanguage.</summary>
 	public enum GlobalLanguage {
 		Bulgarian = 0, English = 1, Russian = 2, German = 3, EnglishUS = 4, Turkish = 5, Albanian = 6, Serbian = 7,
@@ -18,6 +14,10 @@ namespace Telbebex.Common {
 		Finnish = 16, Arabic = 17, Turkmen = 18,
 	}
 
+	/// <summary>
+	/// The shared module of Warehouse Pro: the enums every part uses (one enum a thing, with every
+	/// spelling the parts write; spellings of one thing share one value) and small helpers.
+	/// </summary>
 	[StandardModule]
 	public static class CommonModule {
 		/// <summary>Database engine of the warehouse, and (from None on) the user's permission level.</summary>

@@ -16,34 +16,18 @@ namespace Telbebex.Controls {
 	}
 
 	public class MIButton : Button {
-		public MIButton() { }
-		public MIButton(IContainer container) { container?.Add(this); }
 		/// <summary>A button that opens a list under a combo box.</summary>
 		[DefaultValue(false)] public bool IsComboButton { get; set; }
 	}
 
 	public class MITouchButton : Button {
-		public MITouchButton() { }
-		public MITouchButton(IContainer container) { container?.Add(this); }
 		public StringTrimming Trimming { get; set; } = StringTrimming.None;
 	}
 
-	public class MIComboBox : ComboBox {
-		public MIComboBox() { }
-		public MIComboBox(IContainer container) { container?.Add(this); }
-	}
-	public class MIGroupBox : GroupBox {
-		public MIGroupBox() { }
-		public MIGroupBox(IContainer container) { container?.Add(this); }
-	}
-	public class MILabel : Label {
-		public MILabel() { }
-		public MILabel(IContainer container) { container?.Add(this); }
-	}
-	public class MIPanel : Panel {
-		public MIPanel() { }
-		public MIPanel(IContainer container) { container?.Add(this); }
-	}
+	public class MIComboBox : ComboBox { }
+	public class MIGroupBox : GroupBox { }
+	public class MILabel : Label { }
+	public class MIPanel : Panel { }
 
 	public class MITextBox : TextBox {
 		public MITextBox() { }

@@ -121,20 +121,18 @@ namespace Telbebex.Data {
 			return sql;
 		}
 
-		public DataSet ExecuteDataset(string sql, params object[] parameters) {
-			var result = new DataSet();
-			FillDataset(sql, result, new[] { "Table" }, parameters);
-			return result;
-		}
+		public DataSet ExecuteDataset(string sql, params object[] parameters) => ExecuteDataset(sql, "Table", parameters);
 
 		/// <summary>
 		/// The rows in a table of that name. A statement with '?' marks takes the text as its
 		/// parameter instead.
 		/// </summary>
-		public DataSet ExecuteDataset(string sql, string tableName) {
-			if (NameParameters(sql) != sql) return ExecuteDataset(sql, new object[] { tableName });
+		public DataSet ExecuteDataset(string sql, string tableName) =>
+			NameParameters(sql) != sql ? ExecuteDataset(sql, "Table", new object[] { tableName }) : ExecuteDataset(sql, tableName, new object[0]);
+
+		private DataSet ExecuteDataset(string sql, string tableName, object[] parameters) {
 			var result = new DataSet();
-			FillDataset(sql, result, new[] { tableName });
+			FillDataset(sql, result, new[] { tableName }, parameters);
 			return result;
 		}
 
