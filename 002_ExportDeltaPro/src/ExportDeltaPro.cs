@@ -915,13 +915,13 @@ namespace ExportDeltaPro
                     case StartTypes.ByTime:
                         // With a 1-second tick, exact second matching fires once. A tick delayed
                         // past that second misses the run.
-                        if (DateTime.Now.ToString("HH:mm:ss") == this.TimeToSendData.ToString("HH:mm:ss"))
+                        if (DateTime.Now.ToString("HH:mm:ss") == this.TimeToGetData.ToString("HH:mm:ss"))
                         {
                             ExportData();
                         }
                         break;
                     case StartTypes.ByDateTime:
-                        if (DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") == this.TimeToSendData.ToString("dd/MM/yyyy HH:mm:ss"))
+                        if (DateTime.Now.ToString("dd/MM/yyyy HH:mm:ss") == this.TimeToGetData.ToString("dd/MM/yyyy HH:mm:ss"))
                         {
                             ExportData();
                         }
@@ -2340,9 +2340,9 @@ namespace ExportDeltaPro
                 this.StringOption23 = payments;
             }
 
-            string unloadsalesfile = this.GlobalExchangeFolder + "\\" + this.StringOption21 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml";
-            string unloadpurchasesfile = this.GlobalExchangeFolder + "\\" + this.StringOption22 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml";
-            string unloadpaymentsfile = this.GlobalExchangeFolder + "\\" + this.StringOption23 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml";
+            string unloadsalesfile = System.IO.Path.Combine(this.GlobalExchangeFolder, this.StringOption21 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml");
+            string unloadpurchasesfile = System.IO.Path.Combine(this.GlobalExchangeFolder, this.StringOption22 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml");
+            string unloadpaymentsfile = System.IO.Path.Combine(this.GlobalExchangeFolder, this.StringOption23 + "_" + System.DateTime.Now.ToString("yyyyMMddHHmm") + ".xml");
 
             XmlTextWriter writersales = null;
             XmlTextWriter writerpurchase = null;

@@ -79,7 +79,7 @@ Public Class WarehouseProExportToMegaSoft
 
         AssemblyVersion = System.Reflection.Assembly.GetExecutingAssembly().GetName().ToString()
         ' No input file type applies; this server only writes CSV files.
-        FileTypes = New List(Of FileTypes) From {FileTypes.Undefined}
+        FileTypes = New List(Of FileTypes) From {TelbebexUtilityCenter.FileTypes.Undefined}
         Initialize()
     End Sub
 
@@ -178,17 +178,17 @@ Public Class WarehouseProExportToMegaSoft
                 Dim ds1 As New DataSet
                 Dim ds2 As New DataSet
                 Dim ds3 As New DataSet
-                ' File names combine the short date of the current culture with the site name. An
+                ' File names combine the date (dd.MM.yyyy) with the site name. An
                 ' empty site gives a name ending in "_.csv". A second run on the same day for the
                 ' same site overwrites the file, because the writers open with append False.
-                mFile = GlobalExchangeFolder.ToString() & "\ExportMSInvProd_" & Today.ToShortDateString & "_" &
-                        ServerObject & ".csv"
-                mFile1 = GlobalExchangeFolder.ToString() & "\ExportMSInvDost_" & Today.ToShortDateString & "_" &
-                         ServerObject & ".csv"
-                mFile3 = GlobalExchangeFolder.ToString() & "\ExportMSReceiptsSaleCash_" & Today.ToShortDateString & "_" &
-                         ServerObject & ".csv"
-                mFile4 = GlobalExchangeFolder.ToString() & "\ExportMSReceiptsSaleNoCash_" & Today.ToShortDateString & "_" &
-                         ServerObject & ".csv"
+                mFile = Path.Combine(GlobalExchangeFolder.ToString(), "ExportMSInvProd_" & Today.ToString("dd.MM.yyyy") & "_" &
+                        ServerObject & ".csv")
+                mFile1 = Path.Combine(GlobalExchangeFolder.ToString(), "ExportMSInvDost_" & Today.ToString("dd.MM.yyyy") & "_" &
+                         ServerObject & ".csv")
+                mFile3 = Path.Combine(GlobalExchangeFolder.ToString(), "ExportMSReceiptsSaleCash_" & Today.ToString("dd.MM.yyyy") & "_" &
+                         ServerObject & ".csv")
+                mFile4 = Path.Combine(GlobalExchangeFolder.ToString(), "ExportMSReceiptsSaleNoCash_" & Today.ToString("dd.MM.yyyy") & "_" &
+                         ServerObject & ".csv")
                 ' Amounts are rounded to 10 decimals unless BoolOption0 is set, which rounds them
                 ' to 2. For example, 12.3456 stays as is, or becomes 12.35.
                 evcode = 10
@@ -420,8 +420,8 @@ Public Class WarehouseProExportToMegaSoft
                         ' Opertype is dropped before writing so the file keeps the same 13-column
                         ' layout as the other exports.
                         ds.Tables(0).Columns.Remove("Opertype")
-                        mFile2 = GlobalExchangeFolder.ToString() & "\ExportMS_" & Today.ToShortDateString & "_" &
-                                 ServerObject & ".csv"
+                        mFile2 = Path.Combine(GlobalExchangeFolder.ToString(), "ExportMS_" & Today.ToString("dd.MM.yyyy") & "_" &
+                                 ServerObject & ".csv")
                         ' Written in code page 1251 with the same field rules as the four-file
                         ' export.
                         Dim sw As New StreamWriter(mFile2, False, Encoding.GetEncoding(1251))

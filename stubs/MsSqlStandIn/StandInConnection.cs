@@ -1,7 +1,8 @@
 // Stand-in for MS SQL Server, which can't be had here. It takes an SqlClient connection string,
 // connects to MariaDB in sql_mode MSSQL (so [brackets] work) and rewrites only what MariaDB
-// lacks: TOP n, two-argument ISNULL, LEN, GETDATE(), IDENTITY(1,1) and the collation of
-// CREATE DATABASE. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
+// lacks or reads differently: TOP n, two-argument ISNULL, LEN, GETDATE(), IDENTITY(1,1), the
+// collation of CREATE DATABASE, CAST/CONVERT to text and '+' between strings (TSqlRewriter).
+// Backslashes in strings are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
 // "MsSqlStandIn.StandInConnection, MsSqlStandIn".
 using System;
 using System.Data;
@@ -39,7 +40,7 @@ namespace MsSqlStandIn {
 
 		public override void Open() {
 			inner.Open();
-			using (var mode = new MySqlCommand("SET sql_mode = 'MSSQL'", inner)) mode.ExecuteNonQuery();
+			using (var mode = new MySqlCommand("SET sql_mode = 'MSSQL,NO_BACKSLASH_ESCAPES'", inner)) mode.ExecuteNonQuery();
 		}
 
 		protected override DbTransaction BeginDbTransaction(IsolationLevel isolationLevel) => inner.BeginTransaction(isolationLevel);
@@ -50,7 +51,6 @@ namespace MsSqlStandIn {
 			base.Dispose(disposing);
 		}
 
-		private static readonly Regex Top = new Regex(@"\bSELECT(\s+DISTINCT)?\s+TOP\s*\(?\s*(\d+)\s*\)?", RegexOptions.IgnoreCase);
 		private static readonly Regex Len = new Regex(@"\bLEN\s*\(", RegexOptions.IgnoreCase);
 		private static readonly Regex GetDate = new Regex(@"\bGETDATE\s*\(\s*\)", RegexOptions.IgnoreCase);
 		private static readonly Regex Identity = new Regex(@"\bIDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", RegexOptions.IgnoreCase);
@@ -64,10 +64,7 @@ namespace MsSqlStandIn {
 			sql = GetDate.Replace(sql, "NOW()");
 			sql = Len.Replace(sql, "CHAR_LENGTH(");
 			sql = RewriteIsNull(sql);
-			var top = Top.Match(sql);
-			if (top.Success)
-				sql = sql.Substring(0, top.Index) + "SELECT" + top.Groups[1].Value + " " + sql.Substring(top.Index + top.Length).TrimEnd().TrimEnd(';') + " LIMIT " + top.Groups[2].Value;
-			return sql;
+			return TSqlRewriter.Rewrite(sql);
 		}
 
 		/// <summary>ISNULL(a, b) with two arguments becomes IFNULL(a, b); MariaDB's ISNULL takes one.</summary>

@@ -92,6 +92,12 @@ namespace Telbebex.Common {
 			Cash = 34, otReturn = 34,
 		}
 
+		/// <summary>A partner of the warehouse; the Display fields are the names printed on documents (the "2" columns).</summary>
+		public class TPartner {
+			public int ID;
+			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", TaxNo = "", Bulstat = "";
+		}
+
 		public enum TOperStatus { osSaved = 1, osGroupPart = 2, osDeleted = -1 }
 		public enum TDocumentType { dtStandart = 0, dtOSS = 1 }
 		public enum TGroupPayment { None = 0, ByDocument = 1, ByPartner = 2 }

@@ -1,0 +1,266 @@
+using System;
+using System.Collections.Generic;
+using System.Data;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Threading;
+using System.Windows.Forms;
+using System.Xml.Linq;
+using Telbebex.Common;
+using Telbebex.Data;
+using Telbebex.Nomenclatures;
+using Telbebex.Setup;
+
+namespace TelbebexUtilityCenter
+{
+    /// <summary>
+    /// What the program shares with its servers: the warehouse, the settings file, translations
+    /// and the lists that the settings grid offers for the OptionList settings.
+    /// </summary>
+    public static class GlobalData
+    {
+        public static WarehousePro WHPro { get; set; }
+
+        /// <summary>The program's settings file: one section per server and the program's properties.</summary>
+        public static UtilityCenterConfig Config { get; set; } = new UtilityCenterConfig(Path.Combine(CommonModule.GetApplicationDataPath(), "UtilityCenter.config"));
+
+        public static UtilityCenterConfig SectionManager { get { return Config; } }
+
+        /// <summary>Each server's captions, by its type name.</summary>
+        public static TranslationTable GlobalTranslateManager { get; } = new TranslationTable();
+
+        /// <summary>The program's own captions.</summary>
+        public static Translation TranslateManager { get; } = new Translation
+        {
+            en = { { "InfoExchangeRules", "Exchange rules" }, { "General", "General" } },
+            bg = { { "InfoExchangeRules", "Правила за обмен" }, { "General", "Общи" } },
+            ru = { { "InfoExchangeRules", "Правила обмена" }, { "General", "Общие" } },
+        };
+
+        // The choices that the grid offers for OptionList, OptionList1 … OptionList5 of the server
+        // that filled them last (its Initialize).
+        public static ListView ListViewOption { get; set; }
+        public static ListView ListViewOption1 { get; set; }
+        public static ListView ListViewOption2 { get; set; }
+        public static ListView ListViewOption3 { get; set; }
+        public static ListView ListViewOption4 { get; set; }
+        public static ListView ListViewOption5 { get; set; }
+
+        /// <summary>Payment types as a server last read them.</summary>
+        public static DataTable dtPTypes { get; set; }
+
+        /// <summary>Opens the warehouse that the settings name, again when reload is set.</summary>
+        public static void WHProInit(bool reload)
+        {
+            if (WHPro == null || reload)
+                WHPro = new WarehousePro();
+        }
+
+        public static DataSet ExecuteDataset(string sql)
+        {
+            return WHPro.dbApp.ExecuteDataset(sql, new object[0]);
+        }
+
+        public static DataSet ExecuteDataset(string sql, object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteDataset(sql, parameters);
+        }
+
+        public static string GetApplicationProperty(string name, string defaultValue)
+        {
+            return Config.GetProperty(name) ?? defaultValue;
+        }
+
+        public static void UpdateProperty(string name, object value)
+        {
+            Config.SetProperty(name, Convert.ToString(value, CultureInfo.InvariantCulture));
+            Config.Save();
+        }
+    }
+
+    /// <summary>
+    /// The warehouse: Warehouse Pro's settings (App.config in the application data folder) and the
+    /// database they name.
+    /// </summary>
+    public class WarehousePro
+    {
+        public Configuration config;
+        public Database dbApp;
+        public Partners partners;
+
+        public WarehousePro()
+        {
+            config = new Configuration();
+            Database.DatabaseTypes type;
+            switch (config.DatabaseType)
+            {
+                case CommonModule.TDBAccessType.Access: type = Database.DatabaseTypes.ACCESS; break;
+                case CommonModule.TDBAccessType.MySQL: type = Database.DatabaseTypes.MYSQL; break;
+                default: type = Database.DatabaseTypes.MSSQL; break;
+            }
+            string name = type == Database.DatabaseTypes.ACCESS ? config.DatabasePath : config.DatabaseName;
+            dbApp = new Database(config.ServerName, config.UserName, config.UserPassword, name, type);
+            partners = new Partners(dbApp);
+        }
+
+        /// <summary>Opens the database; Success when it answers.</summary>
+        public WhProInitResult Init()
+        {
+            try
+            {
+                dbApp.ExecuteScalar("SELECT COUNT(*) FROM users", new object[0]);
+                return WhProInitResult.Success;
+            }
+            catch (Exception ex)
+            {
+                Managers.Logger.RegisterMessage(this, ex);
+                return WhProInitResult.DatabaseError;
+            }
+        }
+
+        /// <summary>Loads the nomenclatures; false when one can't be read.</summary>
+        public bool LoadNomenclatures(bool reload)
+        {
+            try
+            {
+                partners.Load(reload);
+                return true;
+            }
+            catch (Exception ex)
+            {
+                Managers.Logger.RegisterMessage(this, ex);
+                return false;
+            }
+        }
+
+        public override string ToString()
+        {
+            return "Warehouse Pro";
+        }
+    }
+
+    /// <summary>
+    /// Captions by language (two-letter ISO names). Localize gives the caption of the thread's UI
+    /// language, else the English one, else the key itself.
+    /// </summary>
+    public class Translation
+    {
+        public Dictionary<string, string> bg = new Dictionary<string, string>();
+        public Dictionary<string, string> ru = new Dictionary<string, string>();
+        public Dictionary<string, string> en = new Dictionary<string, string>();
+        public Dictionary<string, string> ro = new Dictionary<string, string>();
+        public Dictionary<string, string> de = new Dictionary<string, string>();
+
+        public bool TryLocalize(string key, out string text)
+        {
+            Dictionary<string, string> language;
+            switch (Thread.CurrentThread.CurrentUICulture.TwoLetterISOLanguageName)
+            {
+                case "bg": language = bg; break;
+                case "ru": language = ru; break;
+                case "ro": language = ro; break;
+                case "de": language = de; break;
+                default: language = en; break;
+            }
+            return language.TryGetValue(key, out text) || en.TryGetValue(key, out text);
+        }
+
+        public string Localize(string key)
+        {
+            string text;
+            return TryLocalize(key, out text) ? text : key;
+        }
+    }
+
+    /// <summary>Translations by server type name, made on first use.</summary>
+    public class TranslationTable
+    {
+        private readonly Dictionary<string, Translation> tables = new Dictionary<string, Translation>();
+
+        public Translation this[string serverType]
+        {
+            get
+            {
+                lock (tables)
+                {
+                    Translation table;
+                    if (!tables.TryGetValue(serverType, out table))
+                        tables.Add(serverType, table = new Translation());
+                    return table;
+                }
+            }
+        }
+    }
+
+    /// <summary>
+    /// The program's settings file: a Server element per configured server (its type and
+    /// settings) and a Property element per program property.
+    /// </summary>
+    public class UtilityCenterConfig
+    {
+        private readonly Dictionary<string, string> properties = new Dictionary<string, string>();
+
+        public string FileName { get; }
+        public List<ServerSectionConfig> Sections { get; } = new List<ServerSectionConfig>();
+
+        public UtilityCenterConfig(string fileName)
+        {
+            FileName = fileName;
+            if (!File.Exists(fileName))
+                return;
+            XElement root = XDocument.Load(fileName).Root;
+            foreach (XElement p in root.Elements("Property"))
+                properties[(string)p.Attribute("Name")] = (string)p.Attribute("Value");
+            foreach (XElement s in root.Elements("Server"))
+            {
+                var section = new ServerSectionConfig((string)s.Attribute("Id"), (string)s.Attribute("Type"));
+                foreach (XElement v in s.Elements("Setting"))
+                    section.Values[(string)v.Attribute("Name")] = (string)v.Attribute("Value");
+                Sections.Add(section);
+            }
+        }
+
+        public ServerSectionConfig GetSection(string serverId)
+        {
+            return Sections.FirstOrDefault(s => s.ServerId == serverId);
+        }
+
+        public string GetProperty(string name)
+        {
+            string value;
+            return properties.TryGetValue(name, out value) ? value : null;
+        }
+
+        public void SetProperty(string name, string value)
+        {
+            properties[name] = value;
+        }
+
+        public void Save()
+        {
+            lock (this)
+            {
+                new XDocument(new XElement("UtilityCenter",
+                    properties.Select(p => new XElement("Property", new XAttribute("Name", p.Key), new XAttribute("Value", p.Value ?? ""))),
+                    Sections.Select(s => new XElement("Server", new XAttribute("Id", s.ServerId), new XAttribute("Type", s.TypeName),
+                        s.Values.Select(v => new XElement("Setting", new XAttribute("Name", v.Key), new XAttribute("Value", v.Value ?? "")))))))
+                    .Save(FileName);
+            }
+        }
+    }
+
+    /// <summary>One server's saved settings, by setting name.</summary>
+    public class ServerSectionConfig
+    {
+        public string ServerId { get; }
+        public string TypeName { get; }
+        public Dictionary<string, string> Values { get; } = new Dictionary<string, string>();
+
+        public ServerSectionConfig(string serverId, string typeName)
+        {
+            ServerId = serverId;
+            TypeName = typeName;
+        }
+    }
+}
