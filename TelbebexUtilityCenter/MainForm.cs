@@ -12,8 +12,8 @@ namespace TelbebexUtilityCenter
     /// </summary>
     public class MainForm : Form
     {
-        private readonly ListBox servers = new ListBox { Dock = DockStyle.Fill, IntegralHeight = false };
-        private readonly ComboBox types = new ComboBox { Dock = DockStyle.Fill, DropDownStyle = ComboBoxStyle.DropDownList };
+        private readonly ListBox servers = new ListBox { Dock = DockStyle.Fill, IntegralHeight = false, FormattingEnabled = true };
+        private readonly ComboBox types = new ComboBox { Dock = DockStyle.Fill, DropDownStyle = ComboBoxStyle.DropDownList, FormattingEnabled = true };
         private readonly PropertyGrid settings = new PropertyGrid { Dock = DockStyle.Fill, PropertySort = PropertySort.Categorized };
         private readonly TextBox log = new TextBox { Dock = DockStyle.Fill, Multiline = true, ReadOnly = true, ScrollBars = ScrollBars.Both, WordWrap = false };
         private readonly Label status = new Label { Dock = DockStyle.Bottom, Height = 40 };
