@@ -253,6 +253,26 @@ namespace TelbebexUtilityCenter
     /// <summary>One server's saved settings, by setting name.</summary>
     public class ServerSectionConfig
     {
+        public string Interface { get { return this["Interface"]; } set { this["Interface"] = value; } }
+        public string IPAddress { get { return this["IPAddress"]; } set { this["IPAddress"] = value; } }
+        public string IPPort { get { return this["IPPort"]; } set { this["IPPort"] = value; } }
+        public string OptionList1 { get { return this["OptionList1"]; } set { this["OptionList1"] = value; } }
+        public string Password0 { get { return this["Password0"]; } set { this["Password0"] = value; } }
+        public string Password1 { get { return this["Password1"]; } set { this["Password1"] = value; } }
+        public string Password2 { get { return this["Password2"]; } set { this["Password2"] = value; } }
+        public string StringOption1 { get { return this["StringOption1"]; } set { this["StringOption1"] = value; } }
+        public string StringOption2 { get { return this["StringOption2"]; } set { this["StringOption2"] = value; } }
+        public string StringOption3 { get { return this["StringOption3"]; } set { this["StringOption3"] = value; } }
+        public string StringOption4 { get { return this["StringOption4"]; } set { this["StringOption4"] = value; } }
+        public string UserLogin { get { return this["UserLogin"]; } set { this["UserLogin"] = value; } }
+        public string UserPassword { get { return this["UserPassword"]; } set { this["UserPassword"] = value; } }
+
+        private string this[string name]
+        {
+            get { string value; return Values.TryGetValue(name, out value) ? value : ""; }
+            set { Values[name] = value; }
+        }
+
         public string ServerId { get; }
         public string TypeName { get; }
         public Dictionary<string, string> Values { get; } = new Dictionary<string, string>();
