@@ -92,15 +92,7 @@ namespace TelbebexUtilityCenter
         public WarehousePro()
         {
             config = new Configuration();
-            Database.DatabaseTypes type;
-            switch (config.DatabaseType)
-            {
-                case CommonModule.TDBAccessType.Access: type = Database.DatabaseTypes.ACCESS; break;
-                case CommonModule.TDBAccessType.MySQL: type = Database.DatabaseTypes.MYSQL; break;
-                default: type = Database.DatabaseTypes.MSSQL; break;
-            }
-            string name = type == Database.DatabaseTypes.ACCESS ? config.DatabasePath : config.DatabaseName;
-            dbApp = new Database(config.ServerName, config.UserName, config.UserPassword, name, type);
+            dbApp = DatabaseFactory.OpenDatabase(config);
             partners = new Partners(dbApp);
         }
 

@@ -4,7 +4,8 @@ Imports Telbebex.Data
 
 Namespace Setup
 ''' <summary>
-''' Creates a new, empty warehouse database as DatabaseInfo describes it and opens it.
+''' Creates a new, empty warehouse database as DatabaseInfo describes it, and opens the one that
+''' the settings name.
 ''' </summary>
 Public Module DatabaseFactory
 
@@ -18,7 +19,7 @@ Public Module DatabaseFactory
         Select Case details.DatabaseType
             Case TDBAccessType.Access
                 File.Copy(config.GetTemplateDatabaseName(), details.DatabaseName, overwrite)
-                Dim db As New Database(String.Empty, details.UserName, details.UserPassword, details.DatabaseName, Database.DatabaseTypes.ACCESS)
+                Dim db As Database = OpenDatabase(details)
                 config.SetVATGroupsByCountry_MSAccess(db)
                 Return db
             Case Else
@@ -26,7 +27,28 @@ Public Module DatabaseFactory
                 Using server As New Database(details.ServerName, details.UserName, details.UserPassword, String.Empty, engine)
                     config.CreateServerDatabase(server, details.DatabaseType, details.DatabaseName, details.UserPassword)
                 End Using
-                Return New Database(details.ServerName, details.UserName, details.UserPassword, details.DatabaseName, engine)
+                Return OpenDatabase(details)
+        End Select
+    End Function
+
+    ''' <summary>
+    ''' The warehouse database that the settings name: the Access file of DatabasePath, or the
+    ''' database DatabaseName on the server ServerName.
+    ''' </summary>
+    Public Function OpenDatabase(ByVal config As Configuration) As Database
+        Return OpenDatabase(New DatabaseInfo With {.DatabaseType = config.DatabaseType, .ServerName = config.ServerName, .UserName = config.UserName,
+                                                   .UserPassword = config.UserPassword, .DatabaseName = If(config.DatabaseType = TDBAccessType.Access, config.DatabasePath, config.DatabaseName)})
+    End Function
+
+    ''' <summary>The database that DatabaseInfo names (for Access, DatabaseName is the file).</summary>
+    Public Function OpenDatabase(ByVal details As DatabaseInfo) As Database
+        Select Case details.DatabaseType
+            Case TDBAccessType.Access
+                Return New Database(String.Empty, details.UserName, details.UserPassword, details.DatabaseName, Database.DatabaseTypes.ACCESS)
+            Case TDBAccessType.MySQL
+                Return New Database(details.ServerName, details.UserName, details.UserPassword, details.DatabaseName, Database.DatabaseTypes.MYSQL)
+            Case Else
+                Return New Database(details.ServerName, details.UserName, details.UserPassword, details.DatabaseName, Database.DatabaseTypes.MSSQL)
         End Select
     End Function
 

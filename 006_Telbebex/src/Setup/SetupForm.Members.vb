@@ -4,6 +4,7 @@ Imports Telbebex.Common
 Imports Telbebex.Common.CommonModule
 Imports Telbebex.Controls
 Imports Telbebex.Data
+Imports Telbebex.Resources
 
 Namespace Setup
 Partial Public Class SetupForm
@@ -58,11 +59,14 @@ Partial Public Class SetupForm
     End Sub
 
     ''' <summary>
-    ''' Lists the users from dsUsers, each item tagged with the user's ID.
+    ''' Lists the program and database levels (IDs -2 and -1) and the users from dsUsers, each item
+    ''' tagged with its ID.
     ''' </summary>
     Private Sub FillUserItems()
         FillingUsers = True
         lvUsersAndGroups.Items.Clear()
+        lvUsersAndGroups.Items.Add(New ListViewItem(Dictionary.GetResource("strProgramLevel")) With {.Tag = -2})
+        lvUsersAndGroups.Items.Add(New ListViewItem(Dictionary.GetResource("strDatabaseLevel")) With {.Tag = -1})
         If dsUsers.Tables.Count > 0 Then
             For Each row As DataRow In dsUsers.Tables(0).Rows
                 lvUsersAndGroups.Items.Add(New ListViewItem(CStr(row("Name"))) With {.Tag = CInt(row("ID"))})
@@ -172,6 +176,7 @@ Partial Public Class SetupForm
     ''' Access needs a file; the servers need a server, a login and a database name.
     ''' </summary>
     Private Sub ChangeDatabaseType()
+        currentGlobalSettings.DatabaseType = CType(cbDBType.SelectedIndex, TDBAccessType)
         Dim isAccess As Boolean = currentGlobalSettings.DatabaseType = TDBAccessType.Access
         tbDBPath.Enabled = isAccess
         tbServerName.Enabled = Not isAccess
