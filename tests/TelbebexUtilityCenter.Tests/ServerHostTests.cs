@@ -61,6 +61,7 @@ namespace TelbebexUtilityCenter.Tests {
 
 		[Fact]
 		public void TheGridShowsTheFlaggedSettingsWithTheServersCaptions() {
+			Warehouse.NewSettingsFile();
 			var server = new ExportDeltaPro.ExportDeltaPro();
 			CultureInfo culture = Thread.CurrentThread.CurrentUICulture;
 			try {
