@@ -1,10 +1,16 @@
 // Stand-in for the DeviceManager COM library (fiscal printers, customer displays, scales).
 // There is no COM here: this managed class takes the ProgId "DeviceManager.FPMain" and keeps
 // everything it is sent in memory (Sent), so that callers and tests can see what a device got.
+// A device is set up as a section of the Device Test Tool's settings file (SaveSettings, read back
+// by LoadSettings); a device opened so also writes what it is sent to "<section>.txt" in
+// ParentAppPath.
 using System;
 using System.Collections.Generic;
 using System.Globalization;
+using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
+using System.Xml.Linq;
 
 namespace DeviceManager {
 	public enum eDeviceTypes { FiscalPrinter = 0, Display = 1, Scale = 2 }
@@ -29,6 +35,11 @@ namespace DeviceManager {
 		public string UniqueSaleNumber { get; set; } = "";
 	}
 
+	/// <summary>The library's texts, read from its dictionary file.</summary>
+	public class FPResManager {
+		public string DictionaryFile { get; set; } = "";
+	}
+
 	[ProgId("DeviceManager.FPMain")]
 	public class FPMainClass {
 		/// <summary>Every call the device got, as "Command|arg|arg…".</summary>
@@ -49,10 +60,37 @@ namespace DeviceManager {
 		public DateTime ReceiptDate { get; private set; }
 		public string ECRID { get; set; } = "";
 
+		public string ParentAppPath { get; set; } = "";
+		public int country { get; set; }
+		public FPResManager ResourceManager { get; } = new FPResManager();
+		private string recordFile;
+
 		private void Record(string command, params object[] args) {
 			var parts = new List<string> { command };
 			foreach (var a in args) parts.Add(Convert.ToString(a, CultureInfo.InvariantCulture));
 			Sent.Add(string.Join("|", parts));
+			if (recordFile != null) File.AppendAllText(recordFile, Sent[Sent.Count - 1] + Environment.NewLine);
+		}
+
+		/// <summary>Opens the device set up under section in the settings file; false when there is none.</summary>
+		public bool LoadSettings(string file, string section) {
+			XElement device = File.Exists(file) ? XDocument.Load(file).Root.Elements("Device").FirstOrDefault(d => (string)d.Attribute("Section") == section) : null;
+			if (device == null) return false;
+			Device = new FPDeviceItem { ID = (int)device.Attribute("ID"), Driver = (string)device.Attribute("Driver") };
+			IP = (string)device.Attribute("IP") ?? "";
+			Serial = (string)device.Attribute("Serial") ?? "";
+			recordFile = Path.Combine(ParentAppPath, section + ".txt");
+			return true;
+		}
+
+		/// <summary>Stores the current device under section in the settings file.</summary>
+		public void SaveSettings(string file, string section) {
+			XDocument settings = File.Exists(file) ? XDocument.Load(file) : new XDocument(new XElement("DeviceTestTool"));
+			settings.Root.Elements("Device").Where(d => (string)d.Attribute("Section") == section).Remove();
+			var item = (_FPDeviceItem)Device;
+			settings.Root.Add(new XElement("Device", new XAttribute("Section", section), new XAttribute("ID", item.ID),
+				new XAttribute("Driver", item.Driver), new XAttribute("IP", IP ?? ""), new XAttribute("Serial", Serial ?? "")));
+			settings.Save(file);
 		}
 
 		public void ReceiptNew() => Record("ReceiptNew");

@@ -57,6 +57,7 @@ Partial Public Class HardwareWrapper
         m_CountryDM = CShort(GetDeviceManagerCountryID(cfg.Country))
         m_ConfigFileDM = Path.Combine(GetDeviceTestToolPath(), DeviceManagerConfig)
         m_Config = cfg
+        OpenDevices()
     End Sub
 
 #End Region
@@ -657,7 +658,7 @@ Partial Public Class HardwareWrapper
         ' The folder is created on first use and cached. The constructor calls this before
         ' m_Config is set.
         If String.IsNullOrEmpty(m_AppDataPath) Then
-            m_AppDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Telbebex\Device Test Tool")
+            m_AppDataPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Telbebex", "Device Test Tool")
 
             If Not Directory.Exists(m_AppDataPath) Then
                 Directory.CreateDirectory(m_AppDataPath)
