@@ -4,6 +4,7 @@ using System.Globalization;
 using System.Threading;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.PropertyGridExt;
+using static Telbebex.Common.CommonModule;
 
 namespace TelbebexUtilityCenter
 {
@@ -64,6 +65,12 @@ namespace TelbebexUtilityCenter
         NoValue, ID, GoodID = ID, HandID, Code, BarCode1, Barcode1 = BarCode1, BarCode2, Barcode2 = BarCode2, Barcode3,
         StringID, StringHandID, StringCode, AlternativeCode, StringBarCode1, StringBarCode2, StringAlternativeCode,
         Catalog1, Catalog2, Catalog3, Description,
+    }
+
+    /// <summary>The countries whose national bank rates a server reads, as the warehouse numbers them (TCountry).</summary>
+    public enum CountryTypes
+    {
+        Bulgaria = TCountry.Bulgaria, Russian = TCountry.Russia, Romania = TCountry.Romania, Moldova = TCountry.Moldova, Belarus = TCountry.Belarus,
     }
 
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
@@ -131,6 +138,7 @@ namespace TelbebexUtilityCenter
         public string ServerPartner { get; set; } = "";
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
+        public string HTTPAddress { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }

@@ -114,7 +114,7 @@ Public Class WarehouseProGetCurrencyRates
         SetCulture()
         GlobalData.WHProInit(True)
         AssemblyVersion = Reflection.Assembly.GetExecutingAssembly().GetName().ToString
-        FileTypes = New List(Of FileTypes) From {FileTypes.None}
+        FileTypes = New List(Of FileTypes) From {TelbebexUtilityCenter.FileTypes.None}
         ' The translation tables are keyed by ToString(), which returns SERVER_TYPE_NAME, so
         ' renaming that constant changes the key. BoolOption0 is relabelled as the 1/x (inverse
         ' rate) switch. Each entry is removed first so the Add that follows finds no existing key.
@@ -140,14 +140,14 @@ Public Class WarehouseProGetCurrencyRates
                     GetCurrencies()
                 Case StartTypes.EveryDay
                     ' In this mode the timer ticks once a second. The run fires when the time of
-                    ' day equals the time in TimeToSendData to the second.
-                    If (Date.Now.ToString("HH:mm:ss") = Me.TimeToSendData.ToString("HH:mm:ss")) Then
+                    ' day equals the time in TimeToGetData to the second.
+                    If (Date.Now.ToString("HH:mm:ss") = Me.TimeToGetData.ToString("HH:mm:ss")) Then
                         GetCurrencies()
                     End If
                 Case StartTypes.OnChange
                     ' The full date and time are matched here, so this fires at a single moment,
                     ' not every day.
-                    If (Date.Now.ToString("dd/MM/yyyy HH:mm:ss") = TimeToSendData.ToString("dd/MM/yyyy HH:mm:ss")) Then
+                    If (Date.Now.ToString("dd/MM/yyyy HH:mm:ss") = TimeToGetData.ToString("dd/MM/yyyy HH:mm:ss")) Then
                         GetCurrencies()
                     End If
             End Select
@@ -170,7 +170,7 @@ Public Class WarehouseProGetCurrencyRates
         ' stops the server. A download failure below only sets the message and returns.
         ds1 = GlobalData.WHPro.dbApp.ExecuteDataset("select * from currencies")
         Try
-            ds2.ReadXml("https://www.cbr.ru/scripts/XML_daily.asp")
+            ds2.ReadXml(FeedAddress("https://www.cbr.ru/scripts/XML_daily.asp"))
         Catch ex As Exception
             ServerMessage = ErrorReadingFromCentralBank
             Exit Sub
@@ -190,15 +190,16 @@ Public Class WarehouseProGetCurrencyRates
                     ' is scanned for each currency, and matching is by code alone.
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            ' A history row is written only when the stored rate differs from
-                            ' column 4 divided by column 2 of the feed row. The UPDATE below runs
-                            ' for every matched currency either way, so an unchanged rate is
-                            ' rewritten without a new history entry.
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
+                            ' A history row is written only when the stored rate differs from the
+                            ' rate about to be stored. The UPDATE below runs for every matched
+                            ' currency either way, so an unchanged rate is rewritten without a new
+                            ' history entry.
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
                                 ' With 1/x on, the reciprocal is stored. For example, 45.20 over a
                                 ' divisor of 100 gives 0.452, stored as about 2.2124. History rows
-                                ' carry today's date as dd.MM.yyyy text and user ID 1.
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                                ' carry today's date as yyyyMMdd text, which every server reads as a
+                                ' date, and user ID 1.
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             ' This is the same reciprocal as the history row above, so history and
@@ -218,8 +219,8 @@ Public Class WarehouseProGetCurrencyRates
                 For k As Integer = 1 To ds1.Tables(0).Rows.Count - 1
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             ' Without 1/x, column 4 over column 2 is stored as it is. For example,
@@ -247,7 +248,7 @@ Public Class WarehouseProGetCurrencyRates
             ' Moldova is asked for today's rates as dd.MM.yyyy. Belarus takes MM/dd/yyyy, and the
             ' Russian, Romanian and Bulgarian feeds take no date.
             Dim MoldovaUrl As String = "https://www.bnm.md/en/official_exchange_rates?get_xml=1&date=" & Now.ToString("dd.MM.yyyy")
-            ds2.ReadXml(MoldovaUrl)
+            ds2.ReadXml(FeedAddress(MoldovaUrl))
         Catch ex As Exception
             ServerMessage = ErrorReadingFromCentralBank
             Exit Sub
@@ -259,8 +260,8 @@ Public Class WarehouseProGetCurrencyRates
                     ' This follows the same Tables(1) layout and matching as the Russian feed.
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & ((1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)))) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -278,8 +279,8 @@ Public Class WarehouseProGetCurrencyRates
                 For k As Integer = 1 To ds1.Tables(0).Rows.Count - 1
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -303,7 +304,7 @@ Public Class WarehouseProGetCurrencyRates
         Dim ds1 As New DataSet
         ds1 = GlobalData.WHPro.dbApp.ExecuteDataset("select * from currencies")
         Try
-            ds2.ReadXml("https://www.bnb.bg/Statistics/StExternalSector/StExchangeRates/StERForeignCurrencies/index.htm?download=xml&search=&lang=BG")
+            ds2.ReadXml(FeedAddress("https://www.bnb.bg/Statistics/StExternalSector/StExchangeRates/StERForeignCurrencies/index.htm?download=xml&search=&lang=BG"))
         Catch ex As Exception
             ServerMessage = ErrorReadingFromCentralBank
             Exit Sub
@@ -317,8 +318,8 @@ Public Class WarehouseProGetCurrencyRates
                     ' 1/1.95583 ≈ 0.51129 with 1/x on. The feed loop below still runs for EUR, so
                     ' a feed row with that code would overwrite the fixed value.
                     If ds1.Tables(0).Rows(k).Item(1) = "EUR" Then
-                        If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1.95583 Then
-                            Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / 1.95583) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                        If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / 1.95583 Then
+                            Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / 1.95583) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                             GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                         End If
 
@@ -329,8 +330,8 @@ Public Class WarehouseProGetCurrencyRates
                     ' in column 5 and the divisor in column 3.
                     For t As Integer = 0 To ds2.Tables(0).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(0).Rows(t).Item(2) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / (ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             tmp = "UPDATE currencies SET ExchangeRate = " & (1 / CDbl(ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3))) & "  WHERE ID = " & ds1.Tables(0).Rows(k).Item(0).ToString() & ""
@@ -349,7 +350,7 @@ Public Class WarehouseProGetCurrencyRates
                     ' reciprocal.
                     If ds1.Tables(0).Rows(k).Item(1) = "EUR" Then
                         If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1.95583 Then
-                            Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1.95583) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1.95583) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                             GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                         End If
                         Dim tmp As String = "UPDATE currencies SET ExchangeRate = " & (1.95583) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -358,7 +359,7 @@ Public Class WarehouseProGetCurrencyRates
                     For t As Integer = 0 To ds2.Tables(0).Rows.Count - 1
                         If ds1.Tables(0).Rows(k)(1) = ds2.Tables(0).Rows(t)(2) Then
                             If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp As String = "UPDATE currencies SET ExchangeRate = " & CDbl(ds2.Tables(0).Rows(t)(5) / ds2.Tables(0).Rows(t)(3)) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -382,7 +383,7 @@ Public Class WarehouseProGetCurrencyRates
         Dim multiplier As Short = 1
         ds1 = GlobalData.WHPro.dbApp.ExecuteDataset("select * from currencies")
         Try
-            ds2.ReadXml("https://www.bnr.ro/nbrfxrates.xml")
+            ds2.ReadXml(FeedAddress("https://www.bnr.ro/nbrfxrates.xml"))
         Catch ex As Exception
             ServerMessage = ErrorReadingFromCentralBank
             Exit Sub
@@ -406,8 +407,8 @@ Public Class WarehouseProGetCurrencyRates
                             ' The rate is column 2 over the multiplier. For example, 4.90 with a
                             ' multiplier of 100 gives 0.049, and with 1/x on about 20.408 is
                             ' stored.
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> (ds2.Tables(3).Rows(t)(2) / multiplier) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (ds2.Tables(3).Rows(t)(2) / multiplier)) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / (ds2.Tables(3).Rows(t)(2) / multiplier) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (ds2.Tables(3).Rows(t)(2) / multiplier)) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & (1 / CDbl(ds2.Tables(3).Rows(t)(2) / multiplier)) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -431,7 +432,7 @@ Public Class WarehouseProGetCurrencyRates
                                 multiplier = CShort(ds2.Tables(3).Rows(t).Item(1))
                             End If
                             If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> (ds2.Tables(3).Rows(t)(2) / multiplier) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (ds2.Tables(3).Rows(t)(2) / multiplier) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (ds2.Tables(3).Rows(t)(2) / multiplier) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & CDbl(ds2.Tables(3).Rows(t)(2) / multiplier) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -455,7 +456,7 @@ Public Class WarehouseProGetCurrencyRates
         Dim ds1 As New DataSet
         ds1 = GlobalData.WHPro.dbApp.ExecuteDataset("select * from currencies")
         Try
-            ds2.ReadXml("https://www.nbrb.by/Services/XmlExRates.aspx?ondate=" & Today.ToString("MM/dd/yyyy"))
+            ds2.ReadXml(FeedAddress("https://www.nbrb.by/Services/XmlExRates.aspx?ondate=" & Today.ToString("MM/dd/yyyy")))
         Catch ex As Exception
             ServerMessage = ErrorReadingFromCentralBank
             Exit Sub
@@ -467,8 +468,8 @@ Public Class WarehouseProGetCurrencyRates
                     ' This follows the same Tables(1) layout and matching as the Russian feed.
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> 1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & (1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & ((1 / (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)))) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -486,8 +487,8 @@ Public Class WarehouseProGetCurrencyRates
                 For k As Integer = 1 To ds1.Tables(0).Rows.Count - 1
                     For t As Integer = 0 To ds2.Tables(1).Rows.Count - 1
                         If ds1.Tables(0).Rows(k).Item(1) = ds2.Tables(1).Rows(t).Item(1) Then
-                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> ds2.Tables(1).Rows(t)(4) / ds2.Tables(1).Rows(t)(2) Then
-                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "dd.MM.yyyy") & "',1)"
+                            If CDbl(GlobalData.WHPro.dbApp.ExecuteScalar("SELECT ExchangeRate FROM currencies WHERE ID=" & ds1.Tables(0).Rows(k)(0))) <> (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) Then
+                                Dim tmp3 As String = "INSERT INTO currencieshistory (CurrencyID,ExchangeRate,[Date],UserID) VALUES (" & (ds1.Tables(0).Rows(k)(0)) & "," & ((CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2))) & ",'" & Format(Now, "yyyyMMdd") & "',1)"
                                 GlobalData.WHPro.dbApp.ExecuteNonQuery(tmp3)
                             End If
                             Dim tmp2 As String = "UPDATE currencies SET ExchangeRate = " & (CDbl(Replace(ds2.Tables(1).Rows(t)(4).ToString, ",", ".")) / ds2.Tables(1).Rows(t)(2)) & "  WHERE ID = " & ds1.Tables(0).Rows(k)(0).ToString() & ""
@@ -510,7 +511,10 @@ Public Class WarehouseProGetCurrencyRates
     ''' afterwards.
     ''' </summary>
     Private Sub GetCurrencies()
-
+        ' The feeds and the SQL below write numbers with a decimal point whatever the machine's
+        ' culture.
+        Dim culture As Globalization.CultureInfo = Thread.CurrentThread.CurrentCulture
+        Thread.CurrentThread.CurrentCulture = Globalization.CultureInfo.InvariantCulture
         Try
             ' The timer is stopped for the whole run so an Elapsed tick cannot start a second
             ' download while this one waits on the network. The Load methods catch their own
@@ -544,9 +548,20 @@ Public Class WarehouseProGetCurrencyRates
             StopWorking()
             myTimer.Stop()
             GC.Collect()
-
+        Finally
+            Thread.CurrentThread.CurrentCulture = culture
         End Try
     End Sub
+
+    ''' <summary>
+    ''' A feed's address: the bank's own, or the same path on the feed server that the HTTPAddress
+    ''' setting names.
+    ''' </summary>
+    Private Function FeedAddress(url As String) As String
+        If String.IsNullOrEmpty(HTTPAddress) Then Return url
+        Dim feed As New Uri(url)
+        Return HTTPAddress.TrimEnd("/"c) & "/" & feed.Host & feed.PathAndQuery
+    End Function
 
     Public Overrides Sub StartWorking()
         Try
