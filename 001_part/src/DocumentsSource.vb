@@ -51,8 +51,9 @@ Public Class DocumentsSource
         sqlCmd = "SELECT Note2 FROM Partners WHERE ID = ?"
         serverPartnerID = dbConnection.ExecuteScalar(sqlCmd, New Object() {partnerID})
         ' The document type is OSS when the partner's Note2 starts with "OSS=". This choice
-        ' selects both the documents query and the operations query below.
-        docType = IIf(Regex.Match(IIf(serverPartnerID Is Nothing, String.Empty, serverPartnerID), "^OSS\=(.*)").Success, TDocumentType.dtOSS, TDocumentType.dtStandart)
+        ' selects both the documents query and the operations query below. Only sales are OSS
+        ' documents; a missing partner or a NULL Note2 reads as empty text.
+        docType = IIf(operType = TOperType.otSale AndAlso Regex.Match(Convert.ToString(serverPartnerID), "^OSS\=(.*)").Success, TDocumentType.dtOSS, TDocumentType.dtStandart)
 
         ' The value order must match the placeholders: two operation types, the invoice number,
         ' then three status values compared against DocumentType.
@@ -562,7 +563,7 @@ Public Class DocumentsSource
         If documentData.Tables("Partner").Rows.Count > 0 Then
             ' hasDiscount is true when the partner's Note2 starts with "OSS=". From here on, it
             ' switches VAT grouping and the detail query to rates derived from the line prices.
-            hasDiscount = Regex.Match(IIf(documentData.Tables("Partner")(0)("Note2") Is Nothing, String.Empty, documentData.Tables("Partner")(0)("Note2")), "^OSS\=(.*)").Success
+            hasDiscount = Regex.Match(documentData.Tables("Partner").Rows(0)("Note2").ToString(), "^OSS\=(.*)").Success
         End If
 
         Dim docDate_s As New StringBuilder

@@ -98,8 +98,22 @@ namespace Telbebex.Common {
 			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", TaxNo = "", Bulstat = "";
 		}
 
-		public enum TOperStatus { osSaved = 1, osGroupPart = 2, osDeleted = -1 }
-		public enum TDocumentType { dtStandart = 0, dtOSS = 1 }
+		/// <summary>How a price revaluation changes the target price (by an amount, a factor or a percent).</summary>
+		public enum TRevaluation { SubtractAtFixedAmount = 0, AddAtFixedAmount = 1, MulInReverse = 2, Mul = 3, IncIn = 4, DecIn = 5, MulPerc = 6 }
+
+		/// <summary>A goods group chosen in the groups tree: its ID (negative for a deleted group) and its tree code.</summary>
+		public class TGroupResult {
+			public int ID;
+			public string Code = "";
+		}
+
+		/// <summary>
+		/// documents.DocumentType of a document: a plain saved one is 0 (what the imports write),
+		/// a part of a group invoice, an annulled one, or an OSS sale (EU One-Stop-Shop VAT,
+		/// for partners whose Note2 starts with "OSS=").
+		/// </summary>
+		public enum TOperStatus { osSaved = 0, osGroupPart = 1, osDeleted = -1 }
+		public enum TDocumentType { dtStandart = 0, dtOSS = 2 }
 		public enum TGroupPayment { None = 0, ByDocument = 1, ByPartner = 2 }
 		public enum TDocStyles { Standard = 0, Extended = 1 }
 		public enum PrintAction { DontAnything = 0, DontPrint = 1, Print = 2, PrintPreview = 3 }
@@ -122,6 +136,18 @@ namespace Telbebex.Common {
 				applicationDataPath = path;
 			}
 			return applicationDataPath;
+		}
+
+		/// <summary>The operation type's name in the user's language (texts strOperType&lt;number&gt;).</summary>
+		public static string GetOperationName(TOperType operType) => Resources.Dictionary.GetResource("strOperType" + (int)operType);
+
+		/// <summary>
+		/// The step between two IDs the database gives one after another: MySQL's
+		/// auto_increment_increment, 1 for MS SQL Server's IDENTITY(1,1) and Access.
+		/// </summary>
+		public static int GetAutoIncrementOffset(Data.Database database) {
+			if (database.DatabaseType != Data.Database.DatabaseTypes.MYSQL) return 1;
+			return System.Convert.ToInt32(database.ExecuteScalar("SELECT @@auto_increment_increment"));
 		}
 
 		/// <summary>Rounds half away from zero, as amounts on documents are rounded.</summary>
