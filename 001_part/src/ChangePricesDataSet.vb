@@ -39,6 +39,12 @@ Public Class ChangePricesDataSet
             Columns.Add("UserName", GetType(String))
         End Sub
 
+        Default Public ReadOnly Property Item(index As Integer) As MyCompanyRow
+            Get
+                Return CType(Rows(index), MyCompanyRow)
+            End Get
+        End Property
+
         Public Function NewMyCompanyRow() As MyCompanyRow
             Return CType(NewRow(), MyCompanyRow)
         End Function
@@ -214,6 +220,12 @@ Public Class ChangePricesDataSet
             Columns.Add("OldSelectedPrice", GetType(Double))
             Columns.Add("Qtty", GetType(Decimal))
         End Sub
+
+        Default Public ReadOnly Property Item(index As Integer) As ItemPricesRow
+            Get
+                Return CType(Rows(index), ItemPricesRow)
+            End Get
+        End Property
 
         Public Function NewItemPricesRow() As ItemPricesRow
             Return CType(NewRow(), ItemPricesRow)

@@ -335,7 +335,7 @@ Public Class DocumentsSource
 
         Dim result As DataSet
         Try
-            sql = String.Format("SELECT Company, MOL, Bulstat, City, Address, Phone, Fax, Email," & _
+            sql = String.Format("SELECT Company AS CompanyName, MOL, Bulstat, City, Address, Phone, Fax, Email," & _
                 " TaxNo AS VatID, BankCode, BankName, BankAcct AS BankAccount, Note1, Note2," & _
                 " (SELECT Name FROM users WHERE ID={0}) AS UserName FROM registration WHERE {1}", _
                 config.ActiveUserID, regIdParam)
@@ -1795,11 +1795,12 @@ Public Class DocumentsSource
             ' currency ending for a count noun chosen by the number's ending.
             parameter = NumberToText.Convert(totalCount, TLanguage.laBelorussian, TCountry.ctBelarus)
 
-            ' digit is 1 only for totals 10 to 19, which take one form. Otherwise the last digit
-            ' decides. Example: 23 ends in 3 and takes the 2-to-4 form.
-            Dim digit As Integer = totalCount \ 10
+            ' digit is 1 only for totals ending in 10 to 19 (also 110 to 119), which take one form.
+            ' Otherwise the last digit decides. Example: 23 ends in 3 and takes the 2-to-4 form.
+            ' NumberToText writes whole amounts as "... рублей 00 копеек".
+            Dim digit As Integer = (totalCount Mod 100) \ 10
             If digit = 1 Then
-                parameter = parameter.Replace("рублей ровно", "мест")
+                parameter = parameter.Replace("рублей 00 копеек", "мест")
             Else
                 Select Case totalCount - (totalCount \ 10) * 10
                     Case 1
@@ -1838,17 +1839,17 @@ Public Class DocumentsSource
 
             parameter = NumberToText.Convert(totalCount, TLanguage.laBelorussian, TCountry.ctBelarus)
 
-            Dim digit As Integer = totalCount \ 10
+            Dim digit As Integer = (totalCount Mod 100) \ 10
             If digit = 1 Then
-                parameter = parameter.Replace("рублей ровно", "позиций")
+                parameter = parameter.Replace("рублей 00 копеек", "позиций")
             Else
                 Select Case totalCount - (totalCount \ 10) * 10
                     Case 1
-                        parameter = parameter.Replace("дин рубль ровно", "дна позиция")
+                        parameter = parameter.Replace("дин рубль 00 копеек", "дна позиция")
                     Case 2, 3, 4
-                        parameter = parameter.Replace("рубля ровно", "позиции")
+                        parameter = parameter.Replace("рубля 00 копеек", "позиции")
                     Case Else
-                        parameter = parameter.Replace("рублей ровно", "позиций")
+                        parameter = parameter.Replace("рублей 00 копеек", "позиций")
                 End Select
             End If
 

@@ -24,6 +24,12 @@ Public Class USADocumentsDataSet
             Columns.Add("CurrencySymbol", GetType(String))
         End Sub
 
+        Default Public ReadOnly Property Item(index As Integer) As TaxRow
+            Get
+                Return CType(Rows(index), TaxRow)
+            End Get
+        End Property
+
         Public Function NewTaxRow() As TaxRow
             Return CType(NewRow(), TaxRow)
         End Function
