@@ -51,8 +51,9 @@ Public Class DocumentsSource
         sqlCmd = "SELECT Note2 FROM Partners WHERE ID = ?"
         serverPartnerID = dbConnection.ExecuteScalar(sqlCmd, New Object() {partnerID})
         ' The document type is OSS when the partner's Note2 starts with "OSS=". This choice
-        ' selects both the documents query and the operations query below.
-        docType = IIf(Regex.Match(IIf(serverPartnerID Is Nothing, String.Empty, serverPartnerID), "^OSS\=(.*)").Success, TDocumentType.dtOSS, TDocumentType.dtStandart)
+        ' selects both the documents query and the operations query below. Only sales are OSS
+        ' documents; a missing partner or a NULL Note2 reads as empty text.
+        docType = IIf(operType = TOperType.otSale AndAlso Regex.Match(Convert.ToString(serverPartnerID), "^OSS\=(.*)").Success, TDocumentType.dtOSS, TDocumentType.dtStandart)
 
         ' The value order must match the placeholders: two operation types, the invoice number,
         ' then three status values compared against DocumentType.
@@ -334,7 +335,7 @@ Public Class DocumentsSource
 
         Dim result As DataSet
         Try
-            sql = String.Format("SELECT Company, MOL, Bulstat, City, Address, Phone, Fax, Email," & _
+            sql = String.Format("SELECT Company AS CompanyName, MOL, Bulstat, City, Address, Phone, Fax, Email," & _
                 " TaxNo AS VatID, BankCode, BankName, BankAcct AS BankAccount, Note1, Note2," & _
                 " (SELECT Name FROM users WHERE ID={0}) AS UserName FROM registration WHERE {1}", _
                 config.ActiveUserID, regIdParam)
@@ -562,7 +563,7 @@ Public Class DocumentsSource
         If documentData.Tables("Partner").Rows.Count > 0 Then
             ' hasDiscount is true when the partner's Note2 starts with "OSS=". From here on, it
             ' switches VAT grouping and the detail query to rates derived from the line prices.
-            hasDiscount = Regex.Match(IIf(documentData.Tables("Partner")(0)("Note2") Is Nothing, String.Empty, documentData.Tables("Partner")(0)("Note2")), "^OSS\=(.*)").Success
+            hasDiscount = Regex.Match(documentData.Tables("Partner").Rows(0)("Note2").ToString(), "^OSS\=(.*)").Success
         End If
 
         Dim docDate_s As New StringBuilder
@@ -1794,19 +1795,19 @@ Public Class DocumentsSource
             ' currency ending for a count noun chosen by the number's ending.
             parameter = NumberToText.Convert(totalCount, TLanguage.laBelorussian, TCountry.ctBelarus)
 
-            ' digit is 1 only for totals 10 to 19, which take one form. Otherwise the last digit
-            ' decides. Example: 23 ends in 3 and takes the 2-to-4 form.
-            Dim digit As Integer = totalCount \ 10
+            ' digit is 1 only for totals ending in 10 to 19 (also 110 to 119), which take one form.
+            ' Otherwise the last digit decides. Example: 23 ends in 3 and takes the 2-to-4 form.
+            Dim digit As Integer = (totalCount Mod 100) \ 10
             If digit = 1 Then
                 parameter = parameter.Replace("рублей ровно", "мест")
             Else
                 Select Case totalCount - (totalCount \ 10) * 10
                     Case 1
-                        parameter = parameter.Replace("дин рубль 00 копеек", "дно место")
+                        parameter = parameter.Replace("дин рубль ровно", "дно место")
                     Case 2, 3, 4
-                        parameter = parameter.Replace("рубля 00 копеек", "места")
+                        parameter = parameter.Replace("рубля ровно", "места")
                     Case Else
-                        parameter = parameter.Replace("рублей 00 копеек", "мест")
+                        parameter = parameter.Replace("рублей ровно", "мест")
                 End Select
             End If
         Catch ex As Exception
@@ -1837,7 +1838,7 @@ Public Class DocumentsSource
 
             parameter = NumberToText.Convert(totalCount, TLanguage.laBelorussian, TCountry.ctBelarus)
 
-            Dim digit As Integer = totalCount \ 10
+            Dim digit As Integer = (totalCount Mod 100) \ 10
             If digit = 1 Then
                 parameter = parameter.Replace("рублей ровно", "позиций")
             Else
