@@ -156,7 +156,7 @@ Public Class RTDServer
                         Try
                             ' Without sign-on the user ID is the text "0". The inner catch
                             ' reports a config failure instead of the generic error.
-                            If myParser.Config.SignOn Then
+                            If myParser.Config.SignOnOff = "ON" Then
                                 res = myParser.Config.ActiveUserID
                             Else
                                 res = "0"
