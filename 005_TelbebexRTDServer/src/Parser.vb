@@ -1,4 +1,5 @@
 Imports System.Text.RegularExpressions
+Imports Telbebex.Controls
 Imports Telbebex.Data
 Imports Telbebex.Setup
 
@@ -18,11 +19,20 @@ Public Class Parser
 #End Region
 
     ''' <summary>
-    ''' Reads Warehouse Pro's settings (App.config in the application data folder).
+    ''' Reads Warehouse Pro's settings: App.config in the application data folder, then the database
+    ''' and user settings (VAT in prices, lots, discounts) from the warehouse database it names.
     ''' </summary>
     Public Sub New()
         MyBase.New()
         Me.m_config = New Configuration
+        Try
+            Me.m_db = DatabaseFactory.OpenDatabase(m_config)
+            Me.m_config.Load(m_db)
+        Catch ex As Exception
+            ' Without the database the commands answer from App.config alone and the topics
+            ' answer with the error.
+            ErrorReport.ShowError(ex, "Parser", "")
+        End Try
     End Sub
 
     ''' <summary>
@@ -44,16 +54,6 @@ Public Class Parser
     End Property
 
     ''' <summary>
-    ''' The warehouse database, opened at the first question.
-    ''' </summary>
-    Private ReadOnly Property DB() As Database
-        Get
-            If m_db Is Nothing Then m_db = DatabaseFactory.OpenDatabase(m_config)
-            Return m_db
-        End Get
-    End Property
-
-    ''' <summary>
     ''' The column of the first row whose key columns hold the given values; an empty string when
     ''' there is no such row or the value is NULL.
     ''' </summary>
@@ -65,7 +65,7 @@ Public Class Parser
                 sql &= If(i = 2, " WHERE ", " AND ") & GetName(Strings, i) & " = ?"
                 values.Add(Strings.GetValue(i + 1).ToString.Trim)
             Next
-            Dim res As Object = DB.ExecuteScalar(sql, values.ToArray)
+            Dim res As Object = m_db.ExecuteScalar(sql, values.ToArray)
             If res Is Nothing OrElse IsDBNull(res) Then Return String.Empty
             Return res
         Catch ex As Exception
@@ -78,7 +78,7 @@ Public Class Parser
     ''' The VAT percent of the default VAT group, the one the new database leaves at ID 1.
     ''' </summary>
     Public Function GetDefaultVATPercent() As Double
-        Return CDbl(DB.ExecuteScalar("SELECT VATValue FROM vatgroups WHERE ID = ?", 1))
+        Return CDbl(m_db.ExecuteScalar("SELECT VATValue FROM vatgroups WHERE ID = ?", 1))
     End Function
 
     ''' <summary>
