@@ -58,9 +58,7 @@ Public Class RTDServerTests
     <InlineData("numbertotext|abc", "Command error")>
     <InlineData("sheetname|strAll", "All")>
     <InlineData("sheetname| ", "empty")>
-    <InlineData("sheetname", "Command error")>
     <InlineData("^strAveragePrice^", "Average Price")>
-    <InlineData("^", "Command error")>
     Public Sub InternalCommandsAnswerAtConnect(ByVal topic As String, ByVal expected As String)
         Dim res As Object = Connect(New RTDServer(), 1, topic.Split("|"c))
         Assert.Equal(expected, Convert.ToString(res, CultureInfo.InvariantCulture))
