@@ -139,6 +139,8 @@ namespace TelbebexUtilityCenter
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
         public string HTTPAddress { get; set; } = "";
+        public string UserLogin { get; set; } = "";
+        public string UserPassword { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }
@@ -147,6 +149,10 @@ namespace TelbebexUtilityCenter
         public int SendDataInterval { get; set; } = 60;
         public DateTime TimeToGetData { get; set; } = System.DateTime.Today;
         public DateTime TimeToSendData { get; set; } = System.DateTime.Today;
+        public DateTime OnlyTimeToGetData { get; set; } = System.DateTime.Today;
+        public DateTime OnlyTimeToSendData { get; set; } = System.DateTime.Today;
+        public string GoodsGroup { get; set; } = "";
+        public string GoodsGroupsIDList { get; set; } = "";
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";

@@ -87,13 +87,21 @@ namespace TelbebexUtilityCenter
     {
         public Configuration config;
         public Database dbApp;
+        public Goods goods;
         public Partners partners;
+        public Objects objects;
+        public Users users;
+        public VATGroups vatgroups;
 
         public WarehousePro()
         {
             config = new Configuration();
             dbApp = DatabaseFactory.OpenDatabase(config);
+            goods = new Goods(dbApp);
             partners = new Partners(dbApp);
+            objects = new Objects(dbApp);
+            users = new Users(dbApp);
+            vatgroups = new VATGroups(dbApp);
         }
 
         /// <summary>Opens the database; Success when it answers.</summary>
@@ -116,7 +124,11 @@ namespace TelbebexUtilityCenter
         {
             try
             {
+                goods.Load(reload);
                 partners.Load(reload);
+                objects.Load(reload);
+                users.Load(reload);
+                vatgroups.Load(reload);
                 return true;
             }
             catch (Exception ex)

@@ -3,7 +3,7 @@ using System.Windows.Forms;
 
 namespace TelbebexUtilityCenter
 {
-    public static class Program
+    internal static class Program
     {
         /// <summary>
         /// Loads the configured servers from the plug-ins beside the program, opens the main window

@@ -27,6 +27,11 @@ namespace TelbebexUtilityCenter.Managers
             MessageRegistered?.Invoke(line);
         }
 
+        public static void RegisterMessage(object sender, MessageType type, string message)
+        {
+            RegisterMessage(sender, type + ": " + message);
+        }
+
         public static void RegisterMessage(object sender, Exception exception)
         {
             RegisterMessage(sender, exception.ToString());

@@ -92,11 +92,43 @@ namespace Telbebex.Common {
 			Cash = 34, otReturn = 34,
 		}
 
+		/// <summary>A good of the warehouse (a row of goods); DisplayName is the name printed on documents (Name2).</summary>
+		public struct TGood {
+			public int ID, GroupID, VATGroupID, Type;
+			public string Code, Name, DisplayName, Measure1, Measure2, BarCode1, BarCode2, BarCode3, Catalog1, Catalog2, Catalog3, Description;
+			public double Ratio, PriceIn, PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10;
+			public double MinQtty, NominalQtty, VATValue, Qtty;
+			public bool IsRecipe, IsVeryUsed, Discontinued;
+		}
+
 		/// <summary>A partner of the warehouse; the Display fields are the names printed on documents (the "2" columns).</summary>
 		public class TPartner {
-			public int ID;
-			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", TaxNo = "", Bulstat = "";
+			public int ID, GroupID, PriceGroup;
+			public PartnerType Type;
+			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", City = "", DisplayCity = "",
+				Address = "", DisplayAddress = "", Phone = "", DisplayPhone = "", Fax = "", email = "", TaxNo = "", Bulstat = "",
+				BankName = "", BankCode = "", BankAcct = "", BankVATAcct = "", CardNumber = "", Note1 = "", Note2 = "";
+			public double Discount;
+			public bool IsVeryUsed, Disabled;
 		}
+
+		/// <summary>A location (store, shop) of the warehouse.</summary>
+		public class TObject {
+			public int ID, GroupID;
+			public string Code = "", Name = "";
+		}
+
+		/// <summary>A user of the warehouse.</summary>
+		public class TUser {
+			public int ID, GroupID, UserLevel;
+			public string Code = "", Name = "";
+		}
+
+		/// <summary>The kind of a partner (partners.Type).</summary>
+		public enum PartnerType { Client = 0 }
+
+		/// <summary>The payment types as paymenttypes numbers them.</summary>
+		public enum TPaymentType { Cash = 1 }
 
 		/// <summary>How a price revaluation changes the target price (by an amount, a factor or a percent).</summary>
 		public enum TRevaluation { SubtractAtFixedAmount = 0, AddAtFixedAmount = 1, MulInReverse = 2, Mul = 3, IncIn = 4, DecIn = 5, MulPerc = 6 }

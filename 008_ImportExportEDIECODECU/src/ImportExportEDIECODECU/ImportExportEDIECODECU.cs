@@ -1,10 +1,10 @@
 using System.Windows.Forms;
-using Common;
-using Database;
-using DeviceServer;
+using Telbebex.Common;
+using Telbebex.Data;
+using TelbebexUtilityCenter;
 using ImportExportEDIECODE;
-using Nomenclatures;
-using Setup;
+using Telbebex.Nomenclatures;
+using Telbebex.Setup;
 
 namespace ImportExportEDIECODECU
 {

@@ -1,5 +1,5 @@
 using EldaZo.Application.Managers;
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 using System;
 
 namespace EldaZo.Application

@@ -2,7 +2,6 @@ using EldaZo.Application;
 using Microsoft.Extensions.DependencyInjection;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers.Wrappers;
-using TelbebexUtilityCenter.Properties;
 using System;
 using System.Collections.Generic;
 using System.Data;

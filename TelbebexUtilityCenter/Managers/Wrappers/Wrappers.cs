@@ -8,7 +8,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
     {
         /// <summary>When set, the detailed (HTML area and advanced) lines are written too.</summary>
         bool AdvancedMode { get; set; }
-        void WriteMessageWithColor(MessageType type, string text);
+        void WriteMessageWithColor(MessageType type, string text, bool advancedOnly = false);
         void WindowsNotificationWithColorLog(MessageType type, string text, bool advancedOnly = false);
         void WindowsNotificationWithAdvancedLog(string text);
         void WriteHtmlArea(MessageType type, string text, bool advancedOnly = true);
@@ -18,7 +18,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
     /// <summary>A server's captions in English, Bulgarian, Russian, Romanian and German.</summary>
     public interface ITranslateManager
     {
-        void AddTranslate(string key, string en, string bg, string ru, string ro, string de);
+        void AddTranslate(string key, string en, string bg, string ru, string ro = null, string de = null);
         void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru, string ro, string de);
         string GetTranslate(string key);
     }
@@ -41,9 +41,9 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
 
         public bool AdvancedMode { get; set; }
 
-        public void WriteMessageWithColor(MessageType type, string text)
+        public void WriteMessageWithColor(MessageType type, string text, bool advancedOnly = false)
         {
-            Logger.RegisterMessage(server, type + ": " + text);
+            if (!advancedOnly || AdvancedMode) Logger.RegisterMessage(server, type, text);
         }
 
         public void WindowsNotificationWithColorLog(MessageType type, string text, bool advancedOnly = false)
@@ -59,7 +59,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
 
         public void WriteHtmlArea(MessageType type, string text, bool advancedOnly = true)
         {
-            if (!advancedOnly || AdvancedMode) WriteMessageWithColor(type, text);
+            WriteMessageWithColor(type, text, advancedOnly);
         }
 
         public void WriteException(Exception exception, bool notify = false)
@@ -68,14 +68,15 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
             Logger.RegisterMessage(server, exception);
         }
 
-        public void AddTranslate(string key, string en, string bg, string ru, string ro, string de)
+        /// <summary>Registers a caption; a language without a text of its own falls back to English.</summary>
+        public void AddTranslate(string key, string en, string bg, string ru, string ro = null, string de = null)
         {
             Translation table = GlobalData.GlobalTranslateManager[server.ToString()];
             table.en[key] = en;
             table.bg[key] = bg;
             table.ru[key] = ru;
-            table.ro[key] = ro;
-            table.de[key] = de;
+            if (ro != null) table.ro[key] = ro;
+            if (de != null) table.de[key] = de;
         }
 
         public void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru, string ro, string de)

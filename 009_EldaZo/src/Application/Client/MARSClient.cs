@@ -1,5 +1,4 @@
 using EldaZo.Application.Helpers;
-using TelbebexUtilityCenter.Model;
 using System;
 using System.Collections.Generic;
 using System.IO;
@@ -36,7 +35,7 @@ namespace EldaZo.Application.Client
         #endregion
 
         #region Constructor
-        public MARSClient(string clientId, string apiKey, string country, bool includeDownloaded = false)
+        public MARSClient(string clientId, string apiKey, string country, bool includeDownloaded = false, string serverAddress = "", string token = "")
         {
             // Client ids starting with "test" in any letter case use the sandbox server and token.
             // The "test" marker is removed from the id further down.
@@ -50,6 +49,10 @@ namespace EldaZo.Application.Client
                 m_TelbebexToken = TELBEBEX_BASE64_TOKEN_PRODUCTION;
                 m_BaseAddress = new Uri($"{SERVER_ADDRESS_PRODUCTION.TrimEnd('/')}/");
             }
+            // The server's HTTPAddress and UserPassword settings, when given, name another
+            // service and its token.
+            if (!string.IsNullOrEmpty(serverAddress)) m_BaseAddress = new Uri($"{serverAddress.TrimEnd('/')}/");
+            if (!string.IsNullOrEmpty(token)) m_TelbebexToken = token;
 
             // Only lowercase "test" is removed, and anywhere in the id, while the server check
             // above ignores case. An id such as "TEST123" therefore reaches the sandbox with its

@@ -1,4 +1,4 @@
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using System;
 using System.Collections.Generic;
 
@@ -82,7 +82,7 @@ namespace EldaZo.Application.Helpers
                 //For array 
                 try
                 {
-                    TelbebexUtilityCenter.Json.Linq.JToken.Parse(strInput);
+                    Newtonsoft.Json.Linq.JToken.Parse(strInput);
                     return true;
                 }
                 catch (JsonReaderException jex)

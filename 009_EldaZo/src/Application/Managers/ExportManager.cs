@@ -1,7 +1,7 @@
 using EldaZo.Application.Client;
 using EldaZo.Application.Models;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.Managers.Wrappers;
 using System;
@@ -43,14 +43,14 @@ namespace EldaZo.Application.Managers
             _serverLogManager = serverLogManager;
             _translateManager = translateManager;
             _country = country;
-            _client = new MARSClient(_deviceServer.StringOption1, _deviceServer.StringOption2, _country);
+            _client = new MARSClient(_deviceServer.StringOption1, _deviceServer.StringOption2, _country, false, _deviceServer.HTTPAddress, _deviceServer.UserPassword);
         }
 
         private Client.Response m_ClientResponse = new Client.Response();
         private JsonSerializerSettings JSONSettings { get; set; } = new JsonSerializerSettings()
         {
-            NullValueHandling = TelbebexUtilityCenter.Json.NullValueHandling.Ignore,
-            MissingMemberHandling = TelbebexUtilityCenter.Json.MissingMemberHandling.Ignore
+            NullValueHandling = Newtonsoft.Json.NullValueHandling.Ignore,
+            MissingMemberHandling = Newtonsoft.Json.MissingMemberHandling.Ignore
         };
         internal void ProcessExport()
         {

@@ -5,7 +5,7 @@ using Telbebex.Common;
 using static Telbebex.Common.CommonModule;
 using Telbebex.Operations;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.Managers.Wrappers;
 using TelbebexUtilityCenter.Operations;
@@ -61,7 +61,9 @@ namespace EldaZo.Application.Managers
                 _deviceServer.StringOption1,
                 _deviceServer.StringOption2,
                 country,
-                _deviceServer.BoolOption0);
+                _deviceServer.BoolOption0,
+                _deviceServer.HTTPAddress,
+                _deviceServer.UserPassword);
             _replaceExistingItemName = _deviceServer.BoolOption1;
             m_LastCatalogLoaded = false;
 
@@ -285,7 +287,7 @@ namespace EldaZo.Application.Managers
                 GlobalData.WHPro.partners.Find((int)partnerData[0]["ID"]);
             }
 
-            var warehouseProOperation = new Delivery(GlobalData.WHPro.dbApp, GlobalData.WHPro.dbApp, GlobalData.WHPro.config);
+            var warehouseProOperation = new Telbebex.Operations.Delivery(GlobalData.WHPro.dbApp, GlobalData.WHPro.dbApp, GlobalData.WHPro.config);
             warehouseProOperation.ClearOperation();
             warehouseProOperation.PartnerID = GlobalData.WHPro.partners.Partner.ID;
             warehouseProOperation.ObjectID = GlobalData.WHPro.objects.Object.ID;

@@ -1,6 +1,6 @@
 namespace EldaZo.Application.Models
 {
-    using TelbebexUtilityCenter.Json;
+    using Newtonsoft.Json;
     using System.Collections.Generic;
 
     #region "Nomenclatures"
