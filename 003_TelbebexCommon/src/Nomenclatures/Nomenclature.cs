@@ -15,7 +15,15 @@ namespace Telbebex.Nomenclatures {
 	/// </summary>
 	public abstract class Nomenclature : INomenclature {
 		protected readonly Database db;
-		public DataSet NomenclatureDataSet { get; private set; }
+		private DataSet data;
+
+		/// <summary>The table's records, read on first use.</summary>
+		public DataSet NomenclatureDataSet {
+			get {
+				if (data == null) Load(false);
+				return data;
+			}
+		}
 
 		protected Nomenclature(Database db) {
 			this.db = db;
@@ -25,8 +33,8 @@ namespace Telbebex.Nomenclatures {
 
 		/// <summary>Reads the table, again when reload is set; deleted records only when includeDeleted.</summary>
 		public void Load(bool reload, bool includeDeleted = false) {
-			if (NomenclatureDataSet == null || reload)
-				NomenclatureDataSet = db.ExecuteDataset(SelectSql + (includeDeleted || !HasDeleted ? "" : " WHERE Deleted = 0"), TableName);
+			if (data == null || reload)
+				data = db.ExecuteDataset(SelectSql + (includeDeleted || !HasDeleted ? "" : " WHERE Deleted = 0"), TableName);
 		}
 
 		protected virtual string SelectSql => "SELECT * FROM " + TableName;
