@@ -73,6 +73,12 @@ namespace TelbebexUtilityCenter
         Bulgaria = TCountry.Bulgaria, Russian = TCountry.Russia, Romania = TCountry.Romania, Moldova = TCountry.Moldova, Belarus = TCountry.Belarus,
     }
 
+    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (False), -1 (Editable) or both (True).</summary>
+    public enum Usability : byte { False, Editable, True }
+
+    /// <summary>The goods' selling price columns.</summary>
+    public enum MIPrices { PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10 }
+
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
     public enum WhProInitResult { Success, ConfigurationError, DatabaseError }
 
@@ -95,6 +101,11 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
+        public bool _HTTPAddress, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _UserLogin, _UserPassword, _Usability;
+
+        /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
+        public bool IsSUPTOModeEnabled;
+        public string SUPTOPrinterModule = "";
 
         private string serverMessage = "";
         private string serverName;
@@ -118,6 +129,9 @@ namespace TelbebexUtilityCenter
 
         // State.
         public bool Started { get; set; }
+
+        /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
+        public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;
         public ServerActiveState ServerActiveState { get; set; }
 
         /// <summary>The server's last message; each one goes to the log.</summary>
@@ -162,6 +176,21 @@ namespace TelbebexUtilityCenter
         public string OptionList3 { get; set; } = "";
         public string OptionList4 { get; set; } = "";
         public string OptionList5 { get; set; } = "";
+        public string Option1 { get; set; } = "";
+        public string Option2 { get; set; } = "";
+        public string Option3 { get; set; } = "";
+        public string ObjectsGroupsList { get; set; } = "";
+        public string ObjectsGroupsIDList { get; set; } = "";
+        public string DocumentTypesList { get; set; } = "";
+        public MIOperation DocumentType { get; set; }
+        public Usability Usability { get; set; }
+        public MIPrices MIPrice { get; set; }
+        public MIPrices MIPrice1 { get; set; }
+        public string Company { get; set; } = "";
+        public bool UsePrefixes { get; set; }
+        public string Prefix { get; set; } = "";
+        public bool UseSuffixes { get; set; }
+        public string Suffix { get; set; } = "";
         public GoodIDFields GoodsIDField { get; set; }
         public GoodIDFields GoodsIDField1 { get; set; }
         public GoodIDFields GoodsIDField2 { get; set; }

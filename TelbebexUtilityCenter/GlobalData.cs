@@ -11,6 +11,7 @@ using Telbebex.Common;
 using Telbebex.Data;
 using Telbebex.Nomenclatures;
 using Telbebex.Setup;
+using Telbebex.WarehousePro;
 
 namespace TelbebexUtilityCenter
 {
@@ -47,6 +48,12 @@ namespace TelbebexUtilityCenter
         public static ListView ListViewOption4 { get; set; }
         public static ListView ListViewOption5 { get; set; }
 
+        /// <summary>The application data folder, ending with a separator so that a name can follow it.</summary>
+        public static string AppWorkingFolder => CommonModule.GetApplicationDataPath() + Path.DirectorySeparatorChar;
+
+        /// <summary>The receipts that servers have queued for the fiscal printer (SUPTO mode).</summary>
+        public static List<Receipt> Receipts { get; } = new List<Receipt>();
+
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
 
@@ -55,6 +62,47 @@ namespace TelbebexUtilityCenter
         {
             if (WHPro == null || reload)
                 WHPro = new WarehousePro();
+        }
+
+        public static void AddReceipt(Receipt receipt)
+        {
+            lock (Receipts) Receipts.Add(receipt);
+        }
+
+        /// <summary>Drops the receipts that a server queued before.</summary>
+        public static void MarkForDelete(string creatorID)
+        {
+            lock (Receipts) Receipts.RemoveAll(r => r.CreatorID == creatorID);
+        }
+
+        /// <summary>Whether the warehouse's fiscal printer (the Device Test Tool's) answers.</summary>
+        public static bool CheckPrinterDeviceIsConnected(string creatorID)
+        {
+            return new HardwareWrapper(WHPro.config).IsConnectedFP();
+        }
+
+        /// <summary>
+        /// Prints a receipt on the warehouse's fiscal printer: the given one when it has lines, else
+        /// the last one its server (CreatorID) queued, which receipt then is. A Reversal refunds
+        /// the lines. True when the printer printed it; its USN then holds the unique sale number.
+        /// </summary>
+        public static bool ReceiptIsPrinted(ref Receipt receipt)
+        {
+            string creator = receipt.CreatorID;
+            Receipt queued;
+            lock (Receipts) queued = receipt.ReceiptItems.Count > 0 ? receipt : Receipts.LastOrDefault(r => r.CreatorID == creator);
+            if (queued == null) return false;
+            receipt = queued;
+            var cash = new CashReceipt();
+            foreach (ReceiptItem item in queued.ReceiptItems)
+                cash.ReceiptLines.Add(new ReceiptLine { Name = item.Name, Price = (double)item.Price, Quantity = (double)item.Quantity, VATCode = item.TaxNumber.ToString(), VATValue = (double)item.TaxValue / 100 });
+            cash.Total = cash.PaidCash = CommonModule.MIRound(cash.ReceiptLines.Sum(l => l.Price * l.Quantity), 2);
+            var data = new ECRReceipt();
+            data.SourceDocs.Add(new ReceiptSource { OperType = queued.ReceiptType == MIReceiptType.Reversal ? CommonModule.TOperType.otReturn : CommonModule.TOperType.Sale });
+            if (new HardwareWrapper(WHPro.dbApp, WHPro.config).PrintReceipt(cash, data, false) != CommonModule.PrintResult.OK) return false;
+            queued.USN = new UniqueSaleNumber(data);
+            queued.Status = ReceiptStatus.Printed;
+            return true;
         }
 
         public static DataSet ExecuteDataset(string sql)
@@ -117,6 +165,11 @@ namespace TelbebexUtilityCenter
                 Managers.Logger.RegisterMessage(this, ex);
                 return WhProInitResult.DatabaseError;
             }
+        }
+
+        public void LoadGoods(bool reload)
+        {
+            goods.Load(reload);
         }
 
         /// <summary>Loads the nomenclatures; false when one can't be read.</summary>

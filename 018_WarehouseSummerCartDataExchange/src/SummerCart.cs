@@ -5,15 +5,16 @@ using System.Reflection;
 using System.IO;
 using System.Xml;
 using System.Data;
+using System.Globalization;
 using System.Text;
 using System.Text.RegularExpressions;
 using System.Threading;
 using Telbebex.Data;
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 using Telbebex.Common;
 using Telbebex.Nomenclatures;
 using Telbebex.Setup;
-using Telbebex.Setup.Configuration;
+using static Telbebex.Setup.Configuration;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.Operations;
@@ -21,6 +22,7 @@ using System.Windows.Forms;
 using System.Net;
 using System.Collections.Specialized;
 using TelbebexUtilityCenter.PropertyGridExt;
+using PropertyAttributes = TelbebexUtilityCenter.PropertyGridExt.PropertyAttributes;
 
 namespace Warehouse.SummerCartDataExchange {
 
@@ -207,6 +209,7 @@ namespace Warehouse.SummerCartDataExchange {
                 // characters makes Substring throw and stops the start.
                 GroupFilter = "(" + GoodsGroupsIDList.Substring(1, GoodsGroupsIDList.Length - 2) + ")";
 
+                GlobalData.WHProInit(false);
                 db = GlobalData.WHPro.dbApp;
 
                 // The language key is the first two letters of the culture, upper-cased. For
@@ -573,7 +576,7 @@ namespace Warehouse.SummerCartDataExchange {
             string xml = catalog.ToString();
             // Every send overwrites the same file under the common application data folder with
             // the last feed sent.
-            System.IO.File.WriteAllText(System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData) + @"\SummerCartXML.xml", xml);
+            System.IO.File.WriteAllText(Path.Combine(System.Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "SummerCartXML.xml"), xml);
 
             using (WebClient wc = new WebClient()) {
                 NameValueCollection post_data = new NameValueCollection();
@@ -692,7 +695,7 @@ namespace Warehouse.SummerCartDataExchange {
                             break;
                         case "String":
                             // Every string read from the database passes through Escape.
-                            GetType().GetField(field.Name).SetValue(this, Escape(Convert.ToString(row[field.Name])));
+                            GetType().GetField(field.Name).SetValue(this, Escape(Convert.ToString(row[field.Name], CultureInfo.InvariantCulture)));
                             break;
                         case "DateTime":
                             GetType().GetField(field.Name).SetValue(this, Convert.ToDateTime(row[field.Name]));
@@ -1906,7 +1909,7 @@ namespace Warehouse.SummerCartDataExchange {
                 ((SaleOperation)operation).Init(WHPro.partners.Partner, WHPro.objects.Object);
                 operation.baseOperation.DocDate = DateTime.Now;
                 operation.baseOperation.DocNote = "Document" + order.OrderID + ";";
-                double orderTotal = Convert.ToDouble(order.OrderTotalPayAmount);
+                double orderTotal = Convert.ToDouble(order.OrderTotalPayAmount, CultureInfo.InvariantCulture);
 
                 foreach (_Order._OrderItem item in order.OrderItems) {
                     // Variant codes are sent as "GoodsCode-VariantID" (see _ProductVariants.Fill),
@@ -1915,8 +1918,8 @@ namespace Warehouse.SummerCartDataExchange {
                     int goodID = GetGoodID(item.OrderItemProductCode.Split('-')[0]);
                     WHPro.goods.Find(goodID);
 
-                    double itemPrice = Convert.ToDouble(item.OrderItemPrice);
-                    double itemQty = Convert.ToDouble(item.OrderItemQty);
+                    double itemPrice = Convert.ToDouble(item.OrderItemPrice, CultureInfo.InvariantCulture);
+                    double itemQty = Convert.ToDouble(item.OrderItemQty, CultureInfo.InvariantCulture);
 
                     string itemOption1 = "";
                     string itemOption2 = "";
@@ -1956,7 +1959,7 @@ namespace Warehouse.SummerCartDataExchange {
                         int goodId = GetGoodID(line.OrderTotalLineType);
                         if (WHPro.goods.Find(goodId) != INomenclature.SearchResultsType.Success)
                             WHPro.goods.Find(1);
-                        double lineAmount = Convert.ToDouble(line.OrderTotalLineAmount);
+                        double lineAmount = Convert.ToDouble(line.OrderTotalLineAmount, CultureInfo.InvariantCulture);
                         double qty = 1;
                         string option1 = "";
                         string option2 = "";
@@ -1980,14 +1983,14 @@ namespace Warehouse.SummerCartDataExchange {
                 operation = new OrderOperation(WHPro);
                 ((OrderOperation)operation).Init(WHPro.partners.Partner, WHPro.objects.Object);
                 operation.baseOperation.DocNote = "Document" + order.OrderID + ";";
-                double orderTotal = Convert.ToDouble(order.OrderTotalPayAmount);
+                double orderTotal = Convert.ToDouble(order.OrderTotalPayAmount, CultureInfo.InvariantCulture);
 
                 foreach (_Order._OrderItem item in order.OrderItems) {
                     int goodID = GetGoodID(item.OrderItemProductCode.Split('-')[0]);
                     WHPro.goods.Find(goodID);
 
-                    double itemPrice = Convert.ToDouble(item.OrderItemPrice);
-                    double itemQty = Convert.ToDouble(item.OrderItemQty);
+                    double itemPrice = Convert.ToDouble(item.OrderItemPrice, CultureInfo.InvariantCulture);
+                    double itemQty = Convert.ToDouble(item.OrderItemQty, CultureInfo.InvariantCulture);
 
                     string itemOption1 = "";
                     string itemOption2 = "";
@@ -2023,7 +2026,7 @@ namespace Warehouse.SummerCartDataExchange {
                         int goodId = GetGoodID(line.OrderTotalLineType);
                         if (WHPro.goods.Find(goodId) != INomenclature.SearchResultsType.Success)
                             WHPro.goods.Find(1);
-                        double lineAmount = Convert.ToDouble(line.OrderTotalLineAmount);
+                        double lineAmount = Convert.ToDouble(line.OrderTotalLineAmount, CultureInfo.InvariantCulture);
                         double qty = 1;
                         operation.AddByID(goodId, qty, lineAmount);
                     }
@@ -2139,7 +2142,7 @@ namespace Warehouse.SummerCartDataExchange {
             string groupCodeValue = "";
             try {
                 object result = WHPro.dbApp.ExecuteScalar("SELECT MIN(ID) FROM PartnersGroups WHERE Name = 'SummerCart'");
-                if (result == null) {
+                if (result == null || result is DBNull) {
                     groupCodeValue = WHPro.dbApp.ExecuteScalar("SELECT MAX(Code) FROM PartnersGroups").ToString();
                     // A maximum code of "-1" is treated as the case with no usable code, and the
                     // new group gets "AAA".

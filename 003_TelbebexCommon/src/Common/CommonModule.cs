@@ -94,8 +94,11 @@ namespace Telbebex.Common {
 
 		/// <summary>A good of the warehouse (a row of goods); DisplayName is the name printed on documents (Name2).</summary>
 		public struct TGood {
-			public int ID, GroupID, VATGroupID, Type;
+			public int ID, GroupID, VATGroupID;
+			public GoodType Type;
 			public string Code, Name, DisplayName, Measure1, Measure2, BarCode1, BarCode2, BarCode3, Catalog1, Catalog2, Catalog3, Description;
+			/// <summary>The good's selling price: its price of the first price group (PriceOut1).</summary>
+			public double PriceOut;
 			public double Ratio, PriceIn, PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10;
 			public double MinQtty, NominalQtty, VATValue, Qtty;
 			public bool IsRecipe, IsVeryUsed, Discontinued;
@@ -103,8 +106,11 @@ namespace Telbebex.Common {
 
 		/// <summary>A partner of the warehouse; the Display fields are the names printed on documents (the "2" columns).</summary>
 		public class TPartner {
-			public int ID, GroupID, PriceGroup;
+			public int ID, GroupID;
+			public GoodPriceGroup PriceGroup;
 			public PartnerType Type;
+			/// <summary>The text the partner is searched by (not saved).</summary>
+			public string Search = "";
 			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", City = "", DisplayCity = "",
 				Address = "", DisplayAddress = "", Phone = "", DisplayPhone = "", Fax = "", email = "", TaxNo = "", Bulstat = "",
 				BankName = "", BankCode = "", BankAcct = "", BankVATAcct = "", CardNumber = "", Note1 = "", Note2 = "";
@@ -124,8 +130,20 @@ namespace Telbebex.Common {
 			public string Code = "", Name = "";
 		}
 
+		/// <summary>A VAT group of the warehouse (a row of vatgroups).</summary>
+		public class TVATGroup {
+			public int ID;
+			public string Code = "";
+		}
+
 		/// <summary>The kind of a partner (partners.Type).</summary>
-		public enum PartnerType { Client = 0 }
+		public enum PartnerType { Client = 0, Customer = 0 }
+
+		/// <summary>The kind of a good (goods.Type).</summary>
+		public enum GoodType { Normal = 0, Product = 0 }
+
+		/// <summary>A partner's price group (partners.PriceGroup): group n sells at PriceOut(n + 1).</summary>
+		public enum GoodPriceGroup { PriceOut1 = 0 }
 
 		/// <summary>The payment types as paymenttypes numbers them.</summary>
 		public enum TPaymentType { Cash = 1 }

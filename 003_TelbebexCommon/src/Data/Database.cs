@@ -159,6 +159,9 @@ namespace Telbebex.Data {
 				return command.ExecuteNonQuery();
 		}
 
+		/// <summary>The ID of the row last inserted into a table (its highest ID).</summary>
+		public int Identity(string table) => Convert.ToInt32(ExecuteScalar("SELECT MAX(ID) FROM " + table));
+
 		/// <summary>Runs one statement of a script; a statement with nothing but blanks is skipped.</summary>
 		public int ExecuteNonQuerySpecial(string sql, params object[] parameters) {
 			if (string.IsNullOrWhiteSpace(sql)) return 0;

@@ -6,7 +6,7 @@ using static Telbebex.Common.CommonModule;
 namespace Telbebex.Nomenclatures {
 	public interface INomenclature {
 		/// <summary>Whether a search found its record.</summary>
-		public enum SearchResultsType { srtNone = 0, rtFind = 1 }
+		public enum SearchResultsType { srtNone = 0, rtFind = 1, Success = 1, Found = 1 }
 	}
 
 	/// <summary>
@@ -35,6 +35,17 @@ namespace Telbebex.Nomenclatures {
 		public void Load(bool reload, bool includeDeleted = false) {
 			if (data == null || reload)
 				data = db.ExecuteDataset(SelectSql + (includeDeleted || !HasDeleted ? "" : " WHERE Deleted = 0"), TableName);
+		}
+
+		/// <summary>Reads the table again.</summary>
+		public void Load() {
+			Load(true);
+		}
+
+		/// <summary>Reads the records that a query with '?' parameters selects.</summary>
+		protected void Load(string sql, params object[] parameters) {
+			data = db.ExecuteDataset(sql, parameters);
+			data.Tables[0].TableName = TableName;
 		}
 
 		protected virtual string SelectSql => "SELECT * FROM " + TableName;
@@ -110,7 +121,7 @@ namespace Telbebex.Nomenclatures {
 				PriceOut4 = Number(row, "PriceOut4"), PriceOut5 = Number(row, "PriceOut5"), PriceOut6 = Number(row, "PriceOut6"), PriceOut7 = Number(row, "PriceOut7"),
 				PriceOut8 = Number(row, "PriceOut8"), PriceOut9 = Number(row, "PriceOut9"), PriceOut10 = Number(row, "PriceOut10"),
 				MinQtty = Number(row, "MinQtty"), NominalQtty = Number(row, "NormalQtty"), VATGroupID = Whole(row, "TaxGroup"), VATValue = Number(row, "VATValue") / 100,
-				GroupID = Whole(row, "GroupID"), Type = Whole(row, "Type"), IsRecipe = Whole(row, "IsRecipe") != 0, IsVeryUsed = Whole(row, "IsVeryUsed") != 0,
+				GroupID = Whole(row, "GroupID"), Type = (GoodType)Whole(row, "Type"), PriceOut = Number(row, "PriceOut1"), IsRecipe = Whole(row, "IsRecipe") != 0, IsVeryUsed = Whole(row, "IsVeryUsed") != 0,
 				Discontinued = Whole(row, "Deleted") != 0, Qtty = Number(row, "Qtty"),
 			};
 		}
@@ -118,13 +129,19 @@ namespace Telbebex.Nomenclatures {
 		private object[] Values(TGood g) => new object[] { g.Code ?? "", g.Name ?? "", g.DisplayName ?? "", g.Measure1 ?? "", g.Measure2 ?? "", g.Ratio,
 			g.BarCode1 ?? "", g.BarCode2 ?? "", g.BarCode3 ?? "", g.Catalog1 ?? "", g.Catalog2 ?? "", g.Catalog3 ?? "", g.Description ?? "", g.PriceIn,
 			g.PriceOut1, g.PriceOut2, g.PriceOut3, g.PriceOut4, g.PriceOut5, g.PriceOut6, g.PriceOut7, g.PriceOut8, g.PriceOut9, g.PriceOut10,
-			g.MinQtty, g.NominalQtty, g.VATGroupID, g.GroupID, g.Type, g.IsRecipe ? 1 : 0, g.IsVeryUsed ? 1 : 0, g.Discontinued ? 1 : 0 };
+			g.MinQtty, g.NominalQtty, g.VATGroupID, g.GroupID, (int)g.Type, g.IsRecipe ? 1 : 0, g.IsVeryUsed ? 1 : 0, g.Discontinued ? 1 : 0 };
 
 		/// <summary>Adds Good as a new good; it stays the current one unless clear is set.</summary>
 		public bool Add(bool clear) {
 			int id = Insert(string.Join(", ", Columns), Values(Good));
 			if (clear) Good = default(TGood); else Find(id);
 			return id > 0;
+		}
+
+		/// <summary>Reads the goods of a group (0: all) with their stock in one location.</summary>
+		public void Load(long objectID, long groupID) {
+			Load("SELECT * FROM (SELECT g.*, v.VATValue, (SELECT SUM(s.Qtty) FROM store s WHERE s.GoodID = g.ID AND s.ObjectID = ?) AS Qtty " +
+				"FROM goods g LEFT JOIN vatgroups v ON v.ID = g.TaxGroup) goods WHERE Deleted = 0 AND (? = 0 OR GroupID = ?)", objectID, groupID, groupID);
 		}
 
 		/// <summary>Writes Good over the good with its ID.</summary>
@@ -159,7 +176,7 @@ namespace Telbebex.Nomenclatures {
 				Address = Text(row, "Address"), DisplayAddress = Text(row, "Address2"), Phone = Text(row, "Phone"), DisplayPhone = Text(row, "Phone2"),
 				Fax = Text(row, "Fax"), email = Text(row, "eMail"), TaxNo = Text(row, "TaxNo"), Bulstat = Text(row, "Bulstat"),
 				BankName = Text(row, "BankName"), BankCode = Text(row, "BankCode"), BankAcct = Text(row, "BankAcct"), BankVATAcct = Text(row, "BankVATAcct"),
-				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = Whole(row, "PriceGroup"),
+				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = (GoodPriceGroup)Whole(row, "PriceGroup"),
 				Discount = Number(row, "Discount"), Type = (PartnerType)Whole(row, "Type"), GroupID = Whole(row, "GroupID"),
 				IsVeryUsed = Whole(row, "IsVeryUsed") != 0, Disabled = Whole(row, "Deleted") != 0,
 			};
@@ -168,7 +185,7 @@ namespace Telbebex.Nomenclatures {
 		private object[] Values(TPartner p) => new object[] { p.Code ?? "", p.Company ?? "", p.DisplayCompany ?? "", p.MOL ?? "", p.DisplayMOL ?? "",
 			p.City ?? "", p.DisplayCity ?? "", p.Address ?? "", p.DisplayAddress ?? "", p.Phone ?? "", p.DisplayPhone ?? "", p.Fax ?? "", p.email ?? "",
 			p.TaxNo ?? "", p.Bulstat ?? "", p.BankName ?? "", p.BankCode ?? "", p.BankAcct ?? "", p.BankVATAcct ?? "", p.CardNumber ?? "", p.Note1 ?? "",
-			p.Note2 ?? "", p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
+			p.Note2 ?? "", (int)p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
 
 		/// <summary>Adds Partner as a new partner; it stays the current one unless clear is set.</summary>
 		public bool Add(bool clear) {
@@ -176,6 +193,9 @@ namespace Telbebex.Nomenclatures {
 			if (clear) Partner = new TPartner(); else Find(id);
 			return id > 0;
 		}
+
+		/// <summary>Whether Partner can be saved: it has a name.</summary>
+		public bool Validate() => !string.IsNullOrWhiteSpace(Partner.Company);
 
 		/// <summary>Writes Partner over the partner with its ID.</summary>
 		public bool Edit() => Update(Partner.ID, Columns, Values(Partner));
@@ -192,6 +212,12 @@ namespace Telbebex.Nomenclatures {
 		protected override void SetCurrent(DataRow row) {
 			Object = new TObject { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID") };
 		}
+
+		/// <summary>Makes the location with this name the current one; deleted ones only when includeDeleted.</summary>
+		public INomenclature.SearchResultsType Find(string name, bool includeDeleted) {
+			Load(false, includeDeleted);
+			return QuickFind(name);
+		}
 	}
 
 	/// <summary>The users (table users); User is the current one.</summary>
@@ -205,14 +231,23 @@ namespace Telbebex.Nomenclatures {
 		protected override void SetCurrent(DataRow row) {
 			User = new TUser { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID"), UserLevel = Whole(row, "UserLevel") };
 		}
+
+		/// <summary>Reads the user with this ID alone.</summary>
+		public void Load(long userID) {
+			Load(SelectSql + " WHERE ID = ?", userID);
+		}
 	}
 
-	/// <summary>The VAT groups (table vatgroups).</summary>
+	/// <summary>The VAT groups (table vatgroups); VATGroup is the current one.</summary>
 	public class VATGroups : Nomenclature {
+		public TVATGroup VATGroup { get; private set; } = new TVATGroup();
+
 		public VATGroups(Database db) : base(db) { }
 
 		protected override string TableName => "vatgroups";
 
-		protected override void SetCurrent(DataRow row) { }
+		protected override void SetCurrent(DataRow row) {
+			VATGroup = new TVATGroup { ID = Whole(row, "ID"), Code = Text(row, "Code") };
+		}
 	}
 }
