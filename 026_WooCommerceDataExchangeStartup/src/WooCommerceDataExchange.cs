@@ -1,6 +1,7 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Globalization;
 using System.Linq;
 using System.Net;
 using System.Reflection;
@@ -9,10 +10,10 @@ using System.Text.RegularExpressions;
 using System.Threading;
 using System.Windows.Forms;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers.Wrappers;
-using Telbebex.Common.CommonModule;
-using Telbebex.Data.Database;
+using static Telbebex.Common.CommonModule;
+using static Telbebex.Data.Database;
 using Telbebex.Nomenclatures;
 using Telbebex.Operations;
 using Telbebex.Setup;
@@ -260,6 +261,7 @@ namespace WooCommerceDataExchange.Startup
                                     GetTimer.Enabled = true;
                                     GetTimer.Start();
                                     break;
+                                case TelbebexUtilityCenter.StartTypes.Date:
                                 case TelbebexUtilityCenter.StartTypes.DateAndTime:
                                     GetTimer.Interval = 1000;
                                     GetTimer.Enabled = true;
@@ -294,6 +296,7 @@ namespace WooCommerceDataExchange.Startup
                                     SendTimer.Enabled = true;
                                     SendTimer.Start();
                                     break;
+                                case TelbebexUtilityCenter.StartTypes.Date:
                                 case TelbebexUtilityCenter.StartTypes.DateAndTime:
                                     SendTimer.Interval = 1000;
                                     SendTimer.Enabled = true;
@@ -695,7 +698,7 @@ namespace WooCommerceDataExchange.Startup
                         continue;
                     }
 
-                    if (GetGoodID(p.ID.ToString(), p.sku, p.Name, double.Parse(p.price == string.Empty ? "0" : p.price), this.ChooseCategory(p.categories)) == -1)
+                    if (GetGoodID(p.ID.ToString(), p.sku, p.Name, double.Parse(p.price == string.Empty ? "0" : p.price, CultureInfo.InvariantCulture), this.ChooseCategory(p.categories)) == -1)
                     {
                         return false;
                     }
@@ -750,7 +753,7 @@ namespace WooCommerceDataExchange.Startup
                         continue;
                     if (p.stock_quantity == null || p.stock_quantity == 0)
                         continue;
-                    var goodId = this.GetGoodID(p.ID.ToString(), p.sku, p.Name, double.Parse(p.price == string.Empty ? "0" : p.price), p.categories.Count > 0 ? p.categories[0].ID.ToString() : DEFAULTGROUP);
+                    var goodId = this.GetGoodID(p.ID.ToString(), p.sku, p.Name, double.Parse(p.price == string.Empty ? "0" : p.price, CultureInfo.InvariantCulture), p.categories.Count > 0 ? p.categories[0].ID.ToString() : DEFAULTGROUP);
                     if (goodId == -1)
                     {
                         continue;
@@ -761,7 +764,7 @@ namespace WooCommerceDataExchange.Startup
                     OperationData data = new OperationData();
                     double priceIn = GlobalData.WHPro.goods.Good.PriceIn;
                     double priceOut = GlobalData.WHPro.goods.Good.PriceOut;
-                    double.TryParse(p.price, out priceOut);
+                    double.TryParse(p.price, NumberStyles.Float, CultureInfo.InvariantCulture, out priceOut);
                     decimal qty = p.stock_quantity == null || p.stock_quantity == 0 ? 1 : (decimal)p.stock_quantity;
                     if (qty <= 0)
                         continue;
@@ -1404,7 +1407,7 @@ namespace WooCommerceDataExchange.Startup
                                 @virtual = false,
                                 description = good["Description"].ToString(),
                                 short_description = good["Description"].ToString(),
-                                weight = good["Ratio"].ToString(),
+                                weight = Convert.ToString(good["Ratio"], CultureInfo.InvariantCulture),
                                 tax_status = "taxable",
                                 catalog_visibility = "visible",
                                 reviews_allowed = true
@@ -1442,11 +1445,11 @@ namespace WooCommerceDataExchange.Startup
                                     p.sku = good["Code"].ToString();
                                     break;
                             }
-                            p.regular_price = good[MIPrice1.ToString()].ToString();
+                            p.regular_price = Convert.ToString(good[MIPrice1.ToString()], CultureInfo.InvariantCulture);
                             p.sale_price = p.regular_price;
                             if (MIPrice != MIPrice1 && (double)good[MIPrice.ToString()] != 0)
                             {
-                                p.sale_price = good[MIPrice.ToString()].ToString();
+                                p.sale_price = Convert.ToString(good[MIPrice.ToString()], CultureInfo.InvariantCulture);
                             }
                             p.manage_stock = true;
                             double qty = 0d;
@@ -1519,11 +1522,11 @@ namespace WooCommerceDataExchange.Startup
                         }
                         if (DocumentTypesList.Contains(GlobalData.GlobalTranslateManager[ToString()].Localize("ProductPrice")))
                         {
-                            p.regular_price = good[MIPrice1.ToString()].ToString();
+                            p.regular_price = Convert.ToString(good[MIPrice1.ToString()], CultureInfo.InvariantCulture);
 
                             if (MIPrice != MIPrice1 && (double)good[MIPrice.ToString()] != 0)
                             {
-                                p.sale_price = good[MIPrice.ToString()].ToString();
+                                p.sale_price = Convert.ToString(good[MIPrice.ToString()], CultureInfo.InvariantCulture);
                             }
                         }
                         if (DocumentTypesList.Contains(GlobalData.GlobalTranslateManager[ToString()].Localize("ProductQuantity")))
@@ -2145,7 +2148,7 @@ namespace WooCommerceDataExchange.Startup
                 {
                     sku = item.sku,
                     name = item.name,
-                    price = double.Parse(item.price),
+                    price = double.Parse(item.price, CultureInfo.InvariantCulture),
                     quantity = (double)item.quantity,
                     PercentDiscount = 0
                 };
@@ -2158,7 +2161,7 @@ namespace WooCommerceDataExchange.Startup
                         ID = string.Empty + item.variation_id;
                     }
                 }
-                operationItem.GoodID = this.GetGoodID(ID, item.sku, item.name, double.Parse(item.price));
+                operationItem.GoodID = this.GetGoodID(ID, item.sku, item.name, double.Parse(item.price, CultureInfo.InvariantCulture));
                 if (operationItem.GoodID == -1)
                 {
                     return new Dictionary<EImportResult, string> { { EImportResult.ItemNotFound, $"Zero sku: {item.product_id}, Item name: {item.name}" } };
@@ -2174,7 +2177,7 @@ namespace WooCommerceDataExchange.Startup
                             {
                                 if (d.DiscountType == "percent")
                                 {
-                                    operationItem.PercentDiscount = double.Parse(d.DiscountValue);
+                                    operationItem.PercentDiscount = double.Parse(d.DiscountValue, CultureInfo.InvariantCulture);
                                     operationItem.price = mValue.OriginalPrice;
                                 }
                             }
@@ -2187,12 +2190,12 @@ namespace WooCommerceDataExchange.Startup
                 }
                 if (operationItem.price == 0 && item.quantity != 0)
                 {
-                    operationItem.price = (double.Parse(item.subtotal) / item.quantity);
+                    operationItem.price = (double.Parse(item.subtotal, CultureInfo.InvariantCulture) / item.quantity);
                     operationItem.PercentDiscount = 100;
                 }
                 operationItems.Add(operationItem);
             }
-            if (BoolOption4 && double.Parse(o.shipping_total) > 0)
+            if (BoolOption4 && double.Parse(o.shipping_total, CultureInfo.InvariantCulture) > 0)
             {
                 MiOperationItemModel envelope = new MiOperationItemModel();
                 if (GlobalData.WHPro.goods.Find((long)this.GetGoodID(DEFAULTGROUP, DEFAULTGROUP, "shipping")) != INomenclature.SearchResultsType.Found)
@@ -2213,7 +2216,7 @@ namespace WooCommerceDataExchange.Startup
 
                 envelope.sku = GlobalData.WHPro.goods.Good.Code;
                 envelope.name = GlobalData.WHPro.goods.Good.Name;
-                envelope.price = double.Parse(o.shipping_total) > 0 ? double.Parse(o.shipping_total) : 0;
+                envelope.price = double.Parse(o.shipping_total, CultureInfo.InvariantCulture) > 0 ? double.Parse(o.shipping_total, CultureInfo.InvariantCulture) : 0;
                 envelope.quantity = 1;
                 envelope.PercentDiscount = 0;
                 operationItems.Add(envelope);

@@ -1,7 +1,9 @@
 // Stand-in for MS SQL Server, which can't be had here. It takes an SqlClient connection string,
 // connects to MariaDB in sql_mode MSSQL (so [brackets] work) and rewrites only what MariaDB
 // lacks or reads differently: TOP n, two-argument ISNULL, LEN, GETDATE(), IDENTITY(1,1), the
-// collation of CREATE DATABASE, CAST/CONVERT to text and '+' between strings (TSqlRewriter).
+// collation of CREATE DATABASE, CREATE TABLE as SQL Server scripts it ([int] types, CLUSTERED keys
+// and their WITH/ON [PRIMARY] options), the tables of sys.objects, CAST/CONVERT to text and '+'
+// between strings (TSqlRewriter).
 // Backslashes in strings are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
 // "MsSqlStandIn.StandInConnection, MsSqlStandIn".
 using System;
@@ -56,6 +58,11 @@ namespace MsSqlStandIn {
 		private static readonly Regex Identity = new Regex(@"\bIDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", RegexOptions.IgnoreCase);
 		private static readonly Regex CreateDatabase = new Regex(@"^(\s*CREATE\s+DATABASE\s+\S+)\s+COLLATE\s+\w+", RegexOptions.IgnoreCase);
 		private static readonly Regex IsNull = new Regex(@"\bISNULL\s*\(", RegexOptions.IgnoreCase);
+		private static readonly Regex CreateTable = new Regex(@"^\s*CREATE\s+TABLE\b", RegexOptions.IgnoreCase);
+		private static readonly Regex BracketedType = new Regex(@"(\]\s*)\[(int|bigint|smallint|tinyint|bit|float|real|decimal|numeric|money|datetime|date|nvarchar|varchar|nchar|char|ntext|text)\]", RegexOptions.IgnoreCase);
+		private static readonly Regex KeyOptions = new Regex(@"\s+(NON)?CLUSTERED\b|\s+WITH\s*\([^()]*\)|\s+ON\s+\[PRIMARY\]", RegexOptions.IgnoreCase);
+		private static readonly Regex UnseparatedConstraint = new Regex(@"(?<![,\s])\s+(CONSTRAINT\s)", RegexOptions.IgnoreCase);
+		private static readonly Regex SysObjects = new Regex(@"\bsys\.objects\b", RegexOptions.IgnoreCase);
 
 		/// <summary>T-SQL as MariaDB in MSSQL mode takes it.</summary>
 		public static string Rewrite(string sql) {
@@ -64,6 +71,9 @@ namespace MsSqlStandIn {
 			sql = GetDate.Replace(sql, "NOW()");
 			sql = Len.Replace(sql, "CHAR_LENGTH(");
 			sql = RewriteIsNull(sql);
+			if (CreateTable.IsMatch(sql))
+				sql = UnseparatedConstraint.Replace(KeyOptions.Replace(BracketedType.Replace(sql, "$1$2"), ""), ", $1");
+			sql = SysObjects.Replace(sql, "(SELECT 1 AS Object_ID, 'U' AS Type, TABLE_NAME AS Name FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE()) sys_objects");
 			return TSqlRewriter.Rewrite(sql);
 		}
 

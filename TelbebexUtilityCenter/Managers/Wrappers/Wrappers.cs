@@ -19,7 +19,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
     public interface ITranslateManager
     {
         void AddTranslate(string key, string en, string bg, string ru, string ro = null, string de = null);
-        void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru, string ro, string de);
+        void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru = null, string ro = null, string de = null);
         string GetTranslate(string key);
     }
 
@@ -74,12 +74,12 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
             Translation table = GlobalData.GlobalTranslateManager[server.ToString()];
             table.en[key] = en;
             table.bg[key] = bg;
-            table.ru[key] = ru;
+            if (ru != null) table.ru[key] = ru;
             if (ro != null) table.ro[key] = ro;
             if (de != null) table.de[key] = de;
         }
 
-        public void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru, string ro, string de)
+        public void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru = null, string ro = null, string de = null)
         {
             AddTranslate(key, en, bg, ru, ro, de);
         }
