@@ -57,11 +57,16 @@ namespace TelbebexUtilityCenter
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
 
-        /// <summary>Opens the warehouse that the settings name, again when reload is set.</summary>
+        /// <summary>
+        /// Opens the warehouse that the settings name; with reload, the open one reads its settings
+        /// again and reopens its database (servers that keep WHPro keep the same warehouse).
+        /// </summary>
         public static void WHProInit(bool reload)
         {
-            if (WHPro == null || reload)
+            if (WHPro == null)
                 WHPro = new WarehousePro();
+            else if (reload)
+                WHPro.Open();
         }
 
         public static void AddReceipt(Receipt receipt)
@@ -142,6 +147,12 @@ namespace TelbebexUtilityCenter
         public VATGroups vatgroups;
 
         public WarehousePro()
+        {
+            Open();
+        }
+
+        /// <summary>Reads Warehouse Pro's settings and opens the database they name, with its nomenclatures.</summary>
+        public void Open()
         {
             config = new Configuration();
             dbApp = DatabaseFactory.OpenDatabase(config);
