@@ -179,8 +179,11 @@ namespace TelbebexUtilityCenter
         public string Option1 { get; set; } = "";
         public string Option2 { get; set; } = "";
         public string Option3 { get; set; } = "";
-        public string ObjectsGroupsList { get; set; } = "";
         public string ObjectsGroupsIDList { get; set; } = "";
+
+        /// <summary>The goods and location groups a server takes, as the grid shows them: their ID lists (",1,2,").</summary>
+        public string GoodsGroupList { get { return GoodsGroupsIDList; } set { GoodsGroupsIDList = value; } }
+        public string ObjectsGroupsList { get { return ObjectsGroupsIDList; } set { ObjectsGroupsIDList = value; } }
         public string DocumentTypesList { get; set; } = "";
         public MIOperation DocumentType { get; set; }
         public Usability Usability { get; set; }

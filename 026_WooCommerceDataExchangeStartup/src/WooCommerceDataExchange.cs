@@ -89,11 +89,11 @@ namespace WooCommerceDataExchange.Startup
             SetPropertyAttribute("StartTypeSendData", nextPosition++, true, false);
             SetPropertyAttribute("SendDataInterval", nextPosition++, (StartTypeSendData == TelbebexUtilityCenter.StartTypes.Interval), false);
             SetPropertyAttribute("OnlyTimeToSendData", nextPosition++, (StartTypeSendData == TelbebexUtilityCenter.StartTypes.Time), false);
-            SetPropertyAttribute("TimeToSendData", nextPosition++, (StartTypeSendData == TelbebexUtilityCenter.StartTypes.DateAndTime), false);
+            SetPropertyAttribute("TimeToSendData", nextPosition++, (StartTypeSendData == TelbebexUtilityCenter.StartTypes.DateAndTime || StartTypeSendData == TelbebexUtilityCenter.StartTypes.Date), false);
             SetPropertyAttribute("StartTypeGetData", nextPosition++, true, false);
             SetPropertyAttribute("GetDataInterval", nextPosition++, (StartTypeGetData == TelbebexUtilityCenter.StartTypes.Interval), false);
             SetPropertyAttribute("OnlyTimeToGetData", nextPosition++, (StartTypeGetData == TelbebexUtilityCenter.StartTypes.Time), false);
-            SetPropertyAttribute("TimeToGetData", nextPosition++, (StartTypeGetData == TelbebexUtilityCenter.StartTypes.DateAndTime), false);
+            SetPropertyAttribute("TimeToGetData", nextPosition++, (StartTypeGetData == TelbebexUtilityCenter.StartTypes.DateAndTime || StartTypeGetData == TelbebexUtilityCenter.StartTypes.Date), false);
 
             SetPropertyAttribute("OptionList2", nextPosition++, exchangeIsEnabled, false);
             _translateManager.AddDataToGlobalTranslateManager("OptionList2","Exchange priority","Посока на обмена","Направление обмена", "Exchange priority", "Exchange priority");
@@ -372,7 +372,7 @@ namespace WooCommerceDataExchange.Startup
         {
             switch (StartTypeGetData)
             {
-                case TelbebexUtilityCenter.StartTypes.Time when DateTime.Now.ToString("HH:mm:ss") == TimeToGetData.ToString("HH:mm:ss"):
+                case TelbebexUtilityCenter.StartTypes.Time when DateTime.Now.ToString("HH:mm:ss") == OnlyTimeToGetData.ToString("HH:mm:ss"):
                     ProcessImport();
                     break;
                 case TelbebexUtilityCenter.StartTypes.Interval:
@@ -395,7 +395,7 @@ namespace WooCommerceDataExchange.Startup
         {
             switch (StartTypeSendData)
             {
-                case TelbebexUtilityCenter.StartTypes.Time when DateTime.Now.ToString("HH:mm:ss") == TimeToSendData.ToString("HH:mm:ss"):
+                case TelbebexUtilityCenter.StartTypes.Time when DateTime.Now.ToString("HH:mm:ss") == OnlyTimeToSendData.ToString("HH:mm:ss"):
                     ProcessExport();
                     break;
                 case TelbebexUtilityCenter.StartTypes.Interval:
