@@ -95,6 +95,7 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
+        public bool _HTTPAddress, _ImageFolder, _MIPrice, _PartnersGroupsList, _Prefix, _UsePricesWithVAT, _UserLogin, _UserPassword;
 
         private string serverMessage = "";
         private string serverName;
@@ -139,6 +140,8 @@ namespace TelbebexUtilityCenter
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
         public string HTTPAddress { get; set; } = "";
+        /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
+        public string PartnersGroupsIDList { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }

@@ -190,7 +190,7 @@ Partial Public Class MainForm
         Me.chbExportToXML.TabIndex = 8
         Me.chbExportToXML.Text = "Экспорт XML"
         Me.chbExportToXML.UseVisualStyleBackColor = True
-        Me.chbExportToXML.Visible = False
+        Me.chbExportToXML.Visible = True
         '
         'lblYear
         '

@@ -33,7 +33,7 @@ Partial Public Class MainForm
         cmbDeclarationType.Items.Add(New ComboItem() With {.Text = "№ 7. Объем розничной продажи алкогольной и спиртосодержащей продукции", .Value = DeclarationTypes.Declaration37})
         cmbDeclarationType.Items.Add(New ComboItem() With {.Text = "№ 8. Объем розничной продажи пива и пивных напитков, сидра, пуаре и медовухи", .Value = DeclarationTypes.Declaration38})
         cmbDeclarationType.Items.Add(New ComboItem() With {.Text = "Журнал учета объема розничной продажи алкогольной продукции", .Value = DeclarationTypes.Journal})
-        cmbDeclarationType.Items.Add(New ComboItem() With {.Text = "Проверка акцизов для сайта ФСРАР", .Value = DeclarationTypes.Journal})
+        cmbDeclarationType.Items.Add(New ComboItem() With {.Text = "Проверка акцизов для сайта ФСРАР", .Value = DeclarationTypes.FsrarCheck})
         cmbDeclarationType.ValueMember = "Value"
         cmbDeclarationType.DisplayMember = "Text"
 

@@ -366,7 +366,7 @@ Partial Public Class MainForm
 
     End Sub
 #Region "Кнопки"
-    Private Sub ButtOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtOK_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnOK.Click
         Application.DoEvents()
 
         PrepareDates()
@@ -447,11 +447,11 @@ Partial Public Class MainForm
 
         End Select
     End Sub
-    Private Sub ButtAddLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtAddLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddLicense.Click
 
         dgvCompanyLicenses.Enabled = True
         dgvCompanyLicenses.Rows.Add()
-        dgvCompanyLicenses.Rows(0).Cells(4).Value = "06"
+        dgvCompanyLicenses.Rows(dgvCompanyLicenses.Rows.Count - 1).Cells(4).Value = "06"
 
         'Устанавливаем доступность кнопок
         Me.btnAddLicense.Enabled = False
@@ -464,7 +464,7 @@ Partial Public Class MainForm
         dgvCompanyLicenses.ReadOnly = False
 
     End Sub
-    Private Sub ButtEditLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtEditLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditLicense.Click
 
         dgvCompanyLicenses.Enabled = True
         'Устанавливаем доступность кнопок
@@ -477,7 +477,7 @@ Partial Public Class MainForm
         dgvCompanyLicenses.ReadOnly = False
 
     End Sub
-    Private Sub ButtCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtCancel_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnCancelLicense.Click
         'устанавливаем доступность кнопок
         If dgvCompanyLicenses.Rows.Count < 2 Then
             Me.btnAddLicense.Enabled = True 'закрыть кнопку при кол-ве строк =2
@@ -500,7 +500,7 @@ Partial Public Class MainForm
         ' saved.
         ReadMyLicense()
     End Sub
-    Private Sub ButtSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtSave_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnSaveLicense.Click
         SaveLicences()
     End Sub
     Private Sub SaveLicences()
@@ -589,7 +589,7 @@ Partial Public Class MainForm
             MsgBox("Заполните все данные в полях по лицензиям организации.", vbInformation, "Aлкогольная декларация")
         End Try
     End Sub
-    Private Sub ButtDelLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtDelLicense_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelLicense.Click
 
         Try
 
@@ -607,7 +607,7 @@ Partial Public Class MainForm
         End Try
     End Sub
 
-    Private Sub ButtAddLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtAddLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnAddLicenseSupplier.Click
         ' A starts at "1", so the NOT IN list is never empty. Each partner already in the grid
         ' is appended, so IDs 5 and 8 give "1, 5, 8".
         Dim A As String = 1
@@ -638,7 +638,7 @@ Partial Public Class MainForm
         Me.btnAddLicenseSupplier.Visible = True
 
     End Sub
-    Private Sub ButtEditLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtEditLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnEditLicenseSupplier.Click
         WorkWithPartner = "edit"
         Me.btnSaveSupplier.Visible = True
         Me.btnCancelSupplier.Visible = True
@@ -646,7 +646,7 @@ Partial Public Class MainForm
         dgvSuppliersLicenses.ReadOnly = False
 
     End Sub
-    Private Sub ButtDelLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ButtDelLicenseSupplier_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnDelLicenseSupplier.Click
         Try
             Dim result As DialogResult = MessageBox.Show("​Желаете удалить следующую лицензию: серия:" & Me.dgvSuppliersLicenses.SelectedRows(0).Cells(0).Value.ToString & " номер:" & Me.dgvSuppliersLicenses.SelectedRows(0).Cells(1).Value.ToString & " ?", "Внимание!", MessageBoxButtons.YesNo)
             If result = DialogResult.Yes Then

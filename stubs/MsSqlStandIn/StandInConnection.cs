@@ -1,7 +1,9 @@
 // Stand-in for MS SQL Server, which can't be had here. It takes an SqlClient connection string,
 // connects to MariaDB in sql_mode MSSQL (so [brackets] work) and rewrites only what MariaDB
-// lacks or reads differently: TOP n, two-argument ISNULL, LEN, GETDATE(), IDENTITY(1,1), the
-// collation of CREATE DATABASE, CAST/CONVERT to text and '+' between strings (TSqlRewriter).
+// lacks or reads differently: TOP n, two-argument ISNULL, LEN, CHARINDEX, ISNUMERIC, GETDATE(),
+// IDENTITY(1,1), the collation of CREATE DATABASE, the [dbo] schema, ON [PRIMARY], bracketed column
+// types, IF OBJECT_ID(…) IS NULL CREATE TABLE, CAST/CONVERT to text and '+' between strings
+// (TSqlRewriter).
 // Backslashes in strings are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
 // "MsSqlStandIn.StandInConnection, MsSqlStandIn".
 using System;
@@ -56,11 +58,21 @@ namespace MsSqlStandIn {
 		private static readonly Regex Identity = new Regex(@"\bIDENTITY\s*\(\s*\d+\s*,\s*\d+\s*\)", RegexOptions.IgnoreCase);
 		private static readonly Regex CreateDatabase = new Regex(@"^(\s*CREATE\s+DATABASE\s+\S+)\s+COLLATE\s+\w+", RegexOptions.IgnoreCase);
 		private static readonly Regex IsNull = new Regex(@"\bISNULL\s*\(", RegexOptions.IgnoreCase);
+		private static readonly Regex CharIndex = new Regex(@"\bCHARINDEX\s*\(", RegexOptions.IgnoreCase);
+		private static readonly Regex CreateIfMissing = new Regex(@"^\s*IF\s+OBJECT_ID\s*\(\s*N?'\w+'\s*,\s*'U'\s*\)\s+IS\s+NULL\s+CREATE\s+TABLE\b", RegexOptions.IgnoreCase);
+		private static readonly Regex Schema = new Regex(@"\[dbo\]\.|\s+ON\s+\[PRIMARY\]", RegexOptions.IgnoreCase);
+		private static readonly Regex BracketedType = new Regex(@"(?<=\]\s*)\[(int|nvarchar|float|datetime|smalldatetime)\]", RegexOptions.IgnoreCase);
+		private static readonly Regex PrimaryKey = new Regex(@"^[^,]*PRIMARY\s+KEY", RegexOptions.IgnoreCase);
 
 		/// <summary>T-SQL as MariaDB in MSSQL mode takes it.</summary>
 		public static string Rewrite(string sql) {
 			sql = CreateDatabase.Replace(sql, "$1");
-			sql = Identity.Replace(sql, "AUTO_INCREMENT");
+			sql = CreateIfMissing.Replace(sql, "CREATE TABLE IF NOT EXISTS");
+			sql = Schema.Replace(sql, "");
+			sql = BracketedType.Replace(sql, m => { string type = m.Groups[1].Value.ToLowerInvariant(); return type == "smalldatetime" ? "DATETIME" : type == "float" ? "DOUBLE" : type; });
+			// MariaDB's counter column must be a key: one that is not the primary key is made it.
+			sql = Identity.Replace(sql, m => PrimaryKey.IsMatch(sql.Substring(m.Index + m.Length)) ? "AUTO_INCREMENT" : "AUTO_INCREMENT KEY");
+			sql = CharIndex.Replace(sql, "LOCATE(");
 			sql = GetDate.Replace(sql, "NOW()");
 			sql = Len.Replace(sql, "CHAR_LENGTH(");
 			sql = RewriteIsNull(sql);

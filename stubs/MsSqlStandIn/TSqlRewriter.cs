@@ -1,7 +1,8 @@
 // Part of the MS SQL Server stand-in: the T-SQL expressions that MariaDB writes differently, read
 // token by token so that they are found inside subqueries and function arguments too. TOP n
 // becomes LIMIT n, CAST(x AS nvarchar) CAST(x AS CHAR), CONVERT(type, x[, style]) a CAST or a
-// DATE_FORMAT, and '+' between strings CONCAT.
+// DATE_FORMAT, ISNUMERIC(x) a REGEXP test (digits with a sign, points and commas), and '+'
+// between strings CONCAT.
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
@@ -63,6 +64,9 @@ namespace MsSqlStandIn {
 					items[i].Stringy = items[i].Children.Any(c => c.Text == "CHAR");
 				} else if (function == "CONVERT") {
 					items[i - 1] = Convert(items[i - 1].Lead, items[i].Children);
+					items.RemoveAt(i--);
+				} else if (function == "ISNUMERIC") {
+					items[i - 1] = new Node { Lead = items[i - 1].Lead, Text = "(" + string.Concat(items[i].Children).Trim() + " REGEXP '^[-+]?[0-9.,]*[0-9][0-9.,]*$')" };
 					items.RemoveAt(i--);
 				} else if (StringFunctions.Contains(function)) items[i].Stringy = true;
 				else if (i == 0 || Boundaries.Contains(function) || !Regex.IsMatch(function, @"^\w"))

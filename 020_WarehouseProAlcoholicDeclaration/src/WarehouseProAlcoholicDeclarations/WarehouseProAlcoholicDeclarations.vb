@@ -69,7 +69,7 @@ Namespace WarehouseProAlcoholicDeclarations
             GlobalData.WHProInit(True)
             AssemblyVersion = Assembly.GetExecutingAssembly.GetName.ToString 'Registrate Version 
 
-            FileTypes = New List(Of FileTypes) From {FileTypes.xls} 'Types of files for export data
+            FileTypes = New List(Of FileTypes) From {TelbebexUtilityCenter.FileTypes.xls} 'Types of files for export data
 
             ' Each language entry is removed and then added again with the same Russian caption,
             ' so every language shows this text for the option.
