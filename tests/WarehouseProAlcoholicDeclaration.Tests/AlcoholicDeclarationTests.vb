@@ -129,7 +129,9 @@ Public Class AlcoholicDeclarationTests
         Find(Of NumericUpDown)(form, "udYear").Value = 2025
         Find(Of DateTimePicker)(form, "dtpDateStart").Value = New Date(2025, 4, 1)
         Find(Of DateTimePicker)(form, "dtpDateEnd").Value = New Date(2025, 6, 30)
-        Find(Of CheckBox)(form, "chbExportToXML").Checked = True
+        Dim exportToXml As CheckBox = Find(Of CheckBox)(form, "chbExportToXML")
+        Assert.True(exportToXml.Visible)
+        exportToXml.Checked = True
         Click(form, "btnOK")
     End Sub
 
@@ -170,7 +172,197 @@ Public Class AlcoholicDeclarationTests
             Assert.Equal("Б,000777", declaration.Descendants("Поставщики").Single().Element("Лицензия").Attribute("П000000000011").Value)
             Assert.Equal("ЗАО Кристалл", declaration.Descendants("ПроизводителиИмпортеры").Single().Attribute("П000000000004").Value)
             Using db As Database = OpenDatabase()
-                Assert.Equal(3, CInt(db.ExecuteScalar("SELECT COUNT(*) FROM HistoryAlko WHERE Type = 0")))
+                Assert.Equal(3, CInt(db.ExecuteScalar("SELECT COUNT(*) FROM HistoryAlko WHERE Type = 0 AND ProductionCode = 200")))
+            End Using
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Declaration8()
+        Dim form As MainForm = Start()
+        Try
+            Run(form, 1)
+            Dim declaration As XDocument = XDocument.Load(Export("R1_7701234567_08_*.xml"))
+            Assert.Equal({"0.00000", "0.00000", "1.20000", "0.00000", "1.20000", "0.00000", "0.00000", "0.00000", "1.20000", "0.60000", "0.00000", "0.00000", "0.00000", "0.60000", "0.60000"},
+                         Movement(declaration, "Магазин 1", "500"))
+            Assert.Single(declaration.Descendants("Оборот"))
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub Journal()
+        Dim form As MainForm = Start()
+        Try
+            Run(form, 2)
+            Dim ss As XNamespace = "urn:schemas-microsoft-com:office:spreadsheet"
+            Dim rows As String() = XDocument.Load(Export("Journal_7701234567_2025-04-01_2025-06-30.xls")).Descendants(ss + "Row").Select(Function(row) String.Join("|", row.Elements().Select(Function(cell) cell.Value))).ToArray()
+            Assert.Equal({"№|Дата продажи|Объект|Код вида продукции|Наименование|Объем тары, л|Количество", "1|10.04.2025|Магазин 1|200|Водка 0,5|0.5|30", "2|20.04.2025|Магазин 1|500|Пиво 0,5|0.5|12"}, rows)
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub FsrarCheck()
+        Dim form As MainForm = Start()
+        Try
+            Run(form, 3)
+            Dim check As PDF417ExportForm = Application.OpenForms.OfType(Of PDF417ExportForm)().Single()
+            Dim code As String = "22N0000123456789ABCDEFGHIJKLMNOPQRSTUVWXYZ0123456789ABCDEFGHIJKLMNOP"
+            Find(Of TextBox)(check, "tbCodes").Text = code & vbCrLf & "22n000" & vbCrLf & code
+            Click(check, "btnExport")
+            Assert.Equal({code}, IO.File.ReadAllLines(Directory.GetFiles(ExportFolder, "PDF417_*.txt").Single()))
+            Assert.EndsWith("Неверные коды: 22n000", Find(Of Label)(check, "lblInfo").Text)
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    ''' <summary>A corrective nil declaration has its number and no turnover; the window opens next on the declaration chosen last.</summary>
+    <Fact>
+    Public Sub CorrectiveNilDeclarationAndTheChoiceKept()
+        Dim form As MainForm = Start()
+        Try
+            Find(Of CheckBox)(form, "chbIsFirstType").Checked = False
+            Find(Of TextBox)(form, "tbCorrectionNumber").Text = "2"
+            Find(Of CheckBox)(form, "chbIsNullType").Checked = True
+            Run(form, 1)
+            Dim declaration As XDocument = XDocument.Load(Export("R1_7701234567_08_*.xml"))
+            Assert.Equal("2", declaration.Root.Element("ФормаОтч").Element("Корректирующая").Attribute("НомерКорр").Value)
+            Assert.Empty(declaration.Descendants("Оборот"))
+            Assert.Equal(2, declaration.Descendants("ОбъемОборота").Count())
+            CloseAll()
+            form = Start()
+            Assert.Equal({1, 1, 2025}, {Find(Of ComboBox)(form, "cmbDeclarationType").SelectedIndex, Find(Of ComboBox)(form, "cmbPeriod").SelectedIndex, CInt(Find(Of NumericUpDown)(form, "udYear").Value)})
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Theory>
+    <InlineData(True, 0)>
+    <InlineData(False, 1)>
+    Public Sub InactiveKindsAreLeftOutWhenIgnored(ignore As Boolean, declared As Integer)
+        Using db As Database = OpenDatabase()
+            db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Catalog3) VALUES ('W', 'Вино', ?)", Catalog3("000000001234", "0.75", "211"))
+            db.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, Qtty, Sign, Date) SELECT 2, 11, ID, 1, 1, 1, -1, ? FROM goods WHERE Code = 'W'", New Date(2025, 5, 5))
+        End Using
+        Try
+            Run(Start("<Setting Name=""BoolOption0"" Value=""" & ignore & """/>"), 0)
+            Assert.Equal(declared, XDocument.Load(Export("R1_7701234567_07_*.xml")).Descendants("Оборот").Count(Function(o) o.Attribute("П000000000003").Value = "211"))
+        Finally
+            CloseAll()
+            Using db As Database = OpenDatabase()
+                db.ExecuteNonQuery("DELETE FROM operations WHERE Acct = 11")
+                db.ExecuteNonQuery("DELETE FROM goods WHERE Code = 'W'")
+            End Using
+        End Try
+    End Sub
+
+    ''' <summary>Opening the window reports goods and suppliers with wrong alcohol data, and gives producers and suppliers empty licences.</summary>
+    <Fact>
+    Public Sub OpeningChecksGoodsAndPartnersAndFillsMissingLicences()
+        Using db As Database = OpenDatabase()
+            db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Catalog3) VALUES ('X1', 'Коньяк', ?)", Catalog3("000000001234", "1,5л", "200"))
+            db.ExecuteNonQuery("INSERT INTO partners (Code, Company, Bulstat, TaxNo, GroupID) VALUES ('S2', 'ИП Петров', '123', '770901001', 1)")
+            db.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, Qtty, Sign, Date) SELECT 1, 12, g.ID, p.ID, 3, 1, 1, ? FROM goods g, partners p WHERE g.Code = 'X1' AND p.Code = 'S2'", New Date(2024, 5, 5))
+            db.ExecuteNonQuery("UPDATE partners SET BankVATName = '' WHERE ID = 2")
+            db.ExecuteNonQuery("UPDATE partners SET Note1 = '' WHERE ID = 3")
+            Try
+                Start()
+                Dim log As String = IO.File.ReadAllText(Managers.Logger.LogFileName)
+                Assert.Contains("X1 - (Расфасовка.Не число)", log)
+                Assert.Contains("X1 - (Расфасовка.Разделитель запятая)", log)
+                Assert.Contains("S2 - (ИНН поставщика не заполнен или указан не верно)", log)
+                Assert.Equal({"Пусто@Пусто@01.01.2016@01.01.2016@03@Пусто@1", "Пусто@Пусто@01.01.2016@01.01.2016@03@Пусто@0"},
+                             {db.ExecuteScalar("SELECT BankVATName FROM partners WHERE ID = 2"), db.ExecuteScalar("SELECT Note1 FROM partners WHERE ID = 3")})
+            Finally
+                CloseAll()
+                db.ExecuteNonQuery("DELETE FROM operations WHERE Acct = 12")
+                db.ExecuteNonQuery("DELETE FROM goods WHERE Code = 'X1'")
+                db.ExecuteNonQuery("DELETE FROM partners WHERE Code = 'S2'")
+            End Try
+        End Using
+    End Sub
+
+    ''' <summary>A licence added is saved with its type 06, and deleted again.</summary>
+    <Fact>
+    Public Sub CompanyLicenceIsAddedAndDeleted()
+        Dim form As MainForm = Start()
+        Try
+            Click(form, "btnAddLicense")
+            Dim grid As DataGridView = Find(Of DataGridView)(form, "dgvCompanyLicenses")
+            Dim values As String() = {"В", "000456", "01.02.2024", "01.02.2029", "", "ФСРАР"}
+            For Each i As Integer In {0, 1, 2, 3, 5}
+                grid.Rows(1).Cells(i).Value = values(i)
+            Next
+            Click(form, "btnSaveLicense")
+            Using db As Database = OpenDatabase()
+                Assert.Equal({"А@000123@01.01.2020@01.01.2030@06@ФСРАР", "В@000456@01.02.2024@01.02.2029@06@ФСРАР"},
+                             {db.ExecuteScalar("SELECT Note1 FROM registration WHERE Code = '999'"), db.ExecuteScalar("SELECT Note2 FROM registration WHERE Code = '999'")})
+                grid.ClearSelection()
+                grid.Rows(1).Selected = True
+                Click(form, "btnDelLicense", DialogResult.Yes)
+                Assert.Equal("", db.ExecuteScalar("SELECT Note2 FROM registration WHERE Code = '999'"))
+            End Using
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub SupplierLicencesAreSavedAndDeleted()
+        Dim form As MainForm = Start()
+        Try
+            Dim grid As DataGridView = Find(Of DataGridView)(form, "dgvSuppliersLicenses")
+            Dim row As Func(Of String, DataGridViewRow) = Function(company) grid.Rows.Cast(Of DataGridViewRow)().Single(Function(r) r.Cells(6).Value.ToString() = company)
+            Click(form, "btnEditLicenseSupplier")
+            row("ООО Оптторг").Cells(5).Value = "ФСРАР по ЦФО"
+            Click(form, "btnSaveSupplier")
+            grid.ClearSelection()
+            row("ЗАО Кристалл").Selected = True
+            Click(form, "btnDelLicenseSupplier", DialogResult.Yes)
+            Using db As Database = OpenDatabase()
+                Assert.Equal({"Б@000777@01.01.2021@01.01.2031@08@ФСРАР по ЦФО@0", ""}, {db.ExecuteScalar("SELECT BankVATName FROM partners WHERE ID = 3"), db.ExecuteScalar("SELECT BankVATName FROM partners WHERE ID = 2")})
+            End Using
+            Assert.Equal({"ООО Оптторг"}, grid.Rows.Cast(Of DataGridViewRow)().Select(Function(r) r.Cells(6).Value.ToString()))
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub ObjectsAreAddedEditedAndDeleted()
+        Dim form As MainForm = Start()
+        Try
+            Click(form, "btnAddObject", fields:=New Dictionary(Of String, String) From {{"КПП", "770101009"}, {"Улица", "Складская"}})
+            Dim grid As DataGridView = Find(Of DataGridView)(form, "dgvObjects")
+            Assert.Equal({"Склад", "643^101000^77^^^Складская^1^^^", "770101009"}, {grid.Rows(2).Cells(2).Value, grid.Rows(2).Cells(3).Value, grid.Rows(2).Cells(4).Value})
+            grid.CurrentCell = grid.Rows(2).Cells(2)
+            Click(form, "btnEditObject", fields:=New Dictionary(Of String, String) From {{"КПП", "770101010"}})
+            Assert.Equal("770101010", grid.Rows(2).Cells(4).Value)
+            grid.CurrentCell = grid.Rows(2).Cells(2)
+            Click(form, "btnDeleteObject", DialogResult.Yes)
+            Using db As Database = OpenDatabase()
+                Assert.Equal(2, CInt(db.ExecuteScalar("SELECT COUNT(*) FROM ObjectsAlko")))
+            End Using
+        Finally
+            CloseAll()
+        End Try
+    End Sub
+
+    <Fact>
+    Public Sub CompanyDetailsAreSaved()
+        Dim form As MainForm = Start()
+        Try
+            Click(form, "btnChangeAddress", fields:=New Dictionary(Of String, String) From {{"Телефон", "+74951111111"}, {"Главный бухгалтер", "Сидорова Ольга Петровна"}})
+            Using db As Database = OpenDatabase()
+                Assert.Equal({"+74951111111", "Иванов Иван Иванович^Сидорова Ольга Петровна", "643^101000^77^^^Тверская^1^^^"},
+                             {db.ExecuteScalar("SELECT Phone FROM registration WHERE Code = '999'"), db.ExecuteScalar("SELECT MOL FROM registration WHERE Code = '999'"), db.ExecuteScalar("SELECT Address FROM registration WHERE Code = '999'")})
             End Using
         Finally
             CloseAll()
