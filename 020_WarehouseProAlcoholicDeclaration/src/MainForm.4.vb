@@ -850,8 +850,8 @@ Partial Public Class MainForm
 
         ' Кнопка OK активна, только если есть хотя бы один объект
         If Me.dgvObjects.Rows.Count <> 0 Then
-            ' The button is only ever enabled here. When dgvObjects has no rows at this point, OK
-            ' keeps its designer state.
+            ' Loading enables the button only here (adding or deleting objects sets it again). When
+            ' dgvObjects has no rows at this point, OK keeps its designer state.
             Me.btnOK.Enabled = True
         End If
     End Sub

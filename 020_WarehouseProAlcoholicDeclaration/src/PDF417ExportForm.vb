@@ -29,7 +29,7 @@ Public Class PDF417ExportForm
         Dim lines As String() = tbCodes.Lines.Select(Function(line) line.Trim()).Where(Function(line) line <> "").ToArray()
         Dim codes As String() = lines.Where(Function(line) Regex.IsMatch(line, "^[0-9A-Z]{68}$")).Distinct().ToArray()
         Dim wrong As String() = lines.Except(codes).ToArray()
-        Dim fileName As String = Path.Combine(ExportFolder, "PDF417_" & Now.ToString("yyyyMMdd_HHmmss") & ".txt")
+        Dim fileName As String = Path.Combine(ExportFolder, "PDF417_" & Now.ToString("yyyyMMdd_HHmmss", Globalization.CultureInfo.InvariantCulture) & ".txt")
         Try
             File.WriteAllLines(fileName, codes)
             lblInfo.Text = String.Format("Марок: {0}, файл: {1}", codes.Length, fileName) & If(wrong.Length > 0, vbNewLine & "Неверные коды: " & String.Join(", ", wrong), "")
