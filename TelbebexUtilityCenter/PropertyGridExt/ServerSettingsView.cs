@@ -29,7 +29,8 @@ namespace TelbebexUtilityCenter.PropertyGridExt
             foreach (PropertyDescriptor property in TypeDescriptor.GetProperties(server, attributes))
             {
                 PropertyAttributes entry = server.AttributesList.LastOrDefault(a => a.PropertyName == property.Name);
-                FieldInfo flag = typeof(DeviceServer).GetField("_" + property.Name);
+                // The flag of a list of group IDs (PartnersGroupsIDList) is named without "ID".
+                FieldInfo flag = typeof(DeviceServer).GetField("_" + property.Name) ?? typeof(DeviceServer).GetField("_" + property.Name.Replace("IDList", "List"));
                 if (entry != null ? entry.IsBrowsable : flag != null && (bool)flag.GetValue(server))
                     shown.Add(new SettingDescriptor(property, server, entry));
             }

@@ -356,6 +356,14 @@ Public Class AlcoholicDeclarationTests
     End Sub
 
     <Fact>
+    Public Sub TheSettingsGridShowsThePartnerGroupsAndTheOption()
+        Start().Close()
+        Dim shown As ComponentModel.PropertyDescriptorCollection = New PropertyGridExt.ServerSettingsView(ServerHost.Servers(0)).GetProperties()
+        Assert.NotNull(shown("PartnersGroupsIDList"))
+        Assert.Equal("Игнорировать неактивные коды алкопродукции", shown("BoolOption0").DisplayName)
+    End Sub
+
+    <Fact>
     Public Sub CompanyDetailsAreSaved()
         Dim form As MainForm = Start()
         Try
