@@ -101,7 +101,8 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
-        public bool _HTTPAddress, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _UserLogin, _UserPassword, _Usability;
+        public bool _HTTPAddress, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
+            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;
@@ -155,6 +156,8 @@ namespace TelbebexUtilityCenter
         public string HTTPAddress { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
+        /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
+        public string PartnersGroupsIDList { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }
