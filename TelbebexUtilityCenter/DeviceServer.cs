@@ -59,6 +59,12 @@ namespace TelbebexUtilityCenter
         mioOutput, mioInvoice,
     }
 
+    /// <summary>A goods price column: PriceOut1 … PriceOut10 of the goods table.</summary>
+    public enum MIPrices
+    {
+        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10,
+    }
+
     /// <summary>Goods columns that identify a good (GoodsIDField…); NoValue is "no column".</summary>
     public enum GoodIDFields
     {
@@ -109,6 +115,7 @@ namespace TelbebexUtilityCenter
         public int ServerTypeID { get; set; }
         public string AssemblyVersion { get; set; }
         public bool LicenseRequired { get; set; }
+        public bool WarehouseRequired { get; set; }
         public bool ExtendedLicenseRequired { get; set; }
         public List<Interfaces> SupportedInterfaces { get; set; } = new List<Interfaces>();
         public List<MIOperation> DocumentTypes { get; set; } = new List<MIOperation>();
@@ -153,6 +160,11 @@ namespace TelbebexUtilityCenter
         public DateTime OnlyTimeToSendData { get; set; } = System.DateTime.Today;
         public string GoodsGroup { get; set; } = "";
         public string GoodsGroupsIDList { get; set; } = "";
+        public string GoodsGroupList { get; set; } = "";
+        public string ObjectsGroupsList { get; set; } = "";
+        public MIPrices MIPrice { get; set; } = MIPrices.PriceOut1;
+        public MIPrices MIPrice1 { get; set; } = MIPrices.PriceOut1;
+        public MIOperation DocumentType { get; set; }
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";

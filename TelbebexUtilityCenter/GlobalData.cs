@@ -47,6 +47,10 @@ namespace TelbebexUtilityCenter
         public static ListView ListViewOption4 { get; set; }
         public static ListView ListViewOption5 { get; set; }
 
+        /// <summary>The names of the warehouse's goods groups by ID.</summary>
+        public static Dictionary<int, string> WHGroups =>
+            WHPro.dbApp.ExecuteDataset("SELECT ID, Name FROM goodsgroups").Tables[0].AsEnumerable().ToDictionary(r => Convert.ToInt32(r["ID"]), r => r["Name"] as string);
+
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
 
@@ -92,6 +96,9 @@ namespace TelbebexUtilityCenter
         public Objects objects;
         public Users users;
         public VATGroups vatgroups;
+        public Groups groups;
+        /// <summary>The order an OrderOperation fills, from its creation on.</summary>
+        public Telbebex.Operations.Order order;
 
         public WarehousePro()
         {
@@ -102,7 +109,11 @@ namespace TelbebexUtilityCenter
             objects = new Objects(dbApp);
             users = new Users(dbApp);
             vatgroups = new VATGroups(dbApp);
+            groups = new Groups(dbApp);
         }
+
+        /// <summary>The user the warehouse is worked as (ActiveUserID of the settings).</summary>
+        public CommonModule.TUser activeUser => new CommonModule.TUser { ID = config.ActiveUserID };
 
         /// <summary>Opens the database; Success when it answers.</summary>
         public WhProInitResult Init()

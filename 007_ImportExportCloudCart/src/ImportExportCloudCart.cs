@@ -576,12 +576,12 @@ namespace ImportExportCloudCart
                         }
                     case StartTypes.Hourly:
                         {
-                            // Hourly compares only hour and minute with TimeToGetData, so in
+                            // Hourly compares only hour and minute with OnlyTimeToGetData, so in
                             // practice it runs once a day at that minute. Polling each second
                             // restarts the timer after the run. A run that ends within the same
                             // minute can fire again; a run that ends after the minute has passed
                             // cannot.
-                            if (DateTime.Now.ToString("HH:mm") == TimeToGetData.ToString("HH:mm"))
+                            if (DateTime.Now.ToString("HH:mm") == OnlyTimeToGetData.ToString("HH:mm"))
                             {
                                 ImportToWarehousePro();
                             }
@@ -598,6 +598,8 @@ namespace ImportExportCloudCart
                                 ImportToWarehousePro();
                                 getDataTimer.Tag = true;
                             }
+                            else
+                                getDataTimer.Start();
                             break;
                         }
                 }
@@ -651,7 +653,7 @@ namespace ImportExportCloudCart
                         }
                     case StartTypes.Hourly:
                         {
-                            if (DateTime.Now.ToString("HH:mm") == TimeToSendData.ToString("HH:mm"))
+                            if (DateTime.Now.ToString("HH:mm") == OnlyTimeToSendData.ToString("HH:mm"))
                             {
                                 ExportFromWarehousePro();
                             }
@@ -665,6 +667,8 @@ namespace ImportExportCloudCart
                                 ExportFromWarehousePro();
                                 sendDataTimer.Tag = true;
                             }
+                            else
+                                sendDataTimer.Start();
                             break;
                         }
                 }

@@ -1,3 +1,4 @@
+using System;
 using System.IO;
 using System.Xml.Serialization;
 
@@ -15,10 +16,18 @@ namespace TelbebexUtilityCenter.Managers
             }
         }
 
+        /// <summary>The object of the XML text; default (null) when the text is no such object.</summary>
         public static T Deserialize<T>(string xml)
         {
-            using (var reader = new StringReader(xml))
-                return (T)new XmlSerializer(typeof(T)).Deserialize(reader);
+            try
+            {
+                using (var reader = new StringReader(xml))
+                    return (T)new XmlSerializer(typeof(T)).Deserialize(reader);
+            }
+            catch (InvalidOperationException)
+            {
+                return default(T);
+            }
         }
     }
 }

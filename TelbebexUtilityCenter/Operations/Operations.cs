@@ -58,7 +58,10 @@ namespace Telbebex.Operations
         public int OperatorID { get; set; }
         public DateTime DocDate { get; set; } = DateTime.Today;
         public string DocNote { get; set; } = "";
-        public int DocNumber { get; private set; }
+        /// <summary>The document's number: the next one of its type unless set before Save.</summary>
+        public int DocNumber { get; set; }
+        /// <summary>The number of the document the operation comes from (SrcDocID).</summary>
+        public int[] DocSourceNumber { get; } = new int[1];
         public DataTable OperationTable { get; } = new DataTable("Operations");
         public OperationOptions Options { get; }
         public OperationPayment Payment { get; private set; } = new OperationPayment();
@@ -138,7 +141,7 @@ namespace Telbebex.Operations
         public bool Save(bool updateStore)
         {
             if (!Validate()) return false;
-            int acct = GetSupposedNextAcct();
+            int acct = DocNumber > 0 ? DocNumber : GetSupposedNextAcct();
             DateTime now = DateTime.Now;
             foreach (DataRow line in OperationTable.Rows)
             {
@@ -146,9 +149,9 @@ namespace Telbebex.Operations
                 double priceIn = Convert.ToDouble(line["PriceIn"]), priceOut = Convert.ToDouble(line["PriceOut"]);
                 int goodID = Convert.ToInt32(line["GoodID"]);
                 dbApp.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VatIn, VatOut, " +
-                    "Discount, CurrencyID, CurrencyRate, Note, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                    "Discount, CurrencyID, CurrencyRate, Note, SrcDocID, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
-                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note ? note : DocNote, DocDate, now);
+                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note ? note : DocNote, DocSourceNumber[0], DocDate, now);
                 if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ?", StoreSign * qtty, ObjectID, goodID) == 0)
                     dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, 1, ?)", ObjectID, goodID, StoreSign * qtty);
             }

@@ -19,7 +19,7 @@ namespace TelbebexUtilityCenter.Operations
     /// </summary>
     public class WarehouseProOperation
     {
-        protected readonly WarehousePro whPro;
+        public readonly WarehousePro whPro;
 
         public operations baseOperation { get; }
         public InvalidValue? InvalidData { get; private set; }
@@ -60,6 +60,14 @@ namespace TelbebexUtilityCenter.Operations
                 PriceOut = !receives && !double.IsNaN(price) ? price : good.PriceOut1,
                 Note = string.Join(" ", new[] { option1, option2, option3 }.Where(o => !string.IsNullOrEmpty(o))),
             });
+            return true;
+        }
+
+        /// <summary>Adds a line of the good with this ID at price less a discount in percent.</summary>
+        public bool AddByID(int goodID, double quantity, double price, double discount)
+        {
+            if (!AddByID(goodID, quantity, price * (1 - discount / 100))) return false;
+            baseOperation.OperationTable.Rows[RowCount - 1]["Discount"] = discount;
             return true;
         }
 
@@ -114,6 +122,6 @@ namespace TelbebexUtilityCenter.Operations
 
     public class OrderOperation : WarehouseProOperation
     {
-        public OrderOperation(WarehousePro whPro) : base(whPro, new Order(whPro.dbApp, whPro.dbApp, whPro.config)) { }
+        public OrderOperation(WarehousePro whPro) : base(whPro, whPro.order = new Order(whPro.dbApp, whPro.dbApp, whPro.config)) { }
     }
 }

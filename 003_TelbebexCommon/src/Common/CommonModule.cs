@@ -103,7 +103,8 @@ namespace Telbebex.Common {
 
 		/// <summary>A partner of the warehouse; the Display fields are the names printed on documents (the "2" columns).</summary>
 		public class TPartner {
-			public int ID, GroupID, PriceGroup;
+			public int ID, GroupID;
+			public GoodPriceGroup PriceGroup;
 			public PartnerType Type;
 			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", City = "", DisplayCity = "",
 				Address = "", DisplayAddress = "", Phone = "", DisplayPhone = "", Fax = "", email = "", TaxNo = "", Bulstat = "",
@@ -123,6 +124,9 @@ namespace Telbebex.Common {
 			public int ID, GroupID, UserLevel;
 			public string Code = "", Name = "";
 		}
+
+		/// <summary>The goods price a partner buys at (partners.PriceGroup): 0 is PriceOut1.</summary>
+		public enum GoodPriceGroup { miPriceGroup1 = 0 }
 
 		/// <summary>The kind of a partner (partners.Type).</summary>
 		public enum PartnerType { Client = 0 }

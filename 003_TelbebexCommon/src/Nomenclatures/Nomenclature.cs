@@ -6,7 +6,7 @@ using static Telbebex.Common.CommonModule;
 namespace Telbebex.Nomenclatures {
 	public interface INomenclature {
 		/// <summary>Whether a search found its record.</summary>
-		public enum SearchResultsType { srtNone = 0, rtFind = 1 }
+		public enum SearchResultsType { rtFind = 0, srtNone = 1 }
 	}
 
 	/// <summary>
@@ -32,7 +32,7 @@ namespace Telbebex.Nomenclatures {
 		protected abstract string TableName { get; }
 
 		/// <summary>Reads the table, again when reload is set; deleted records only when includeDeleted.</summary>
-		public void Load(bool reload, bool includeDeleted = false) {
+		public void Load(bool reload = true, bool includeDeleted = false) {
 			if (data == null || reload)
 				data = db.ExecuteDataset(SelectSql + (includeDeleted || !HasDeleted ? "" : " WHERE Deleted = 0"), TableName);
 		}
@@ -47,6 +47,17 @@ namespace Telbebex.Nomenclatures {
 			if (rows.Length == 0) return INomenclature.SearchResultsType.srtNone;
 			SetCurrent(rows[0]);
 			return INomenclature.SearchResultsType.rtFind;
+		}
+
+		/// <summary>Makes the record with this code or name (or, when partial, a name starting so) the current one.</summary>
+		public INomenclature.SearchResultsType Find(string text, bool partial) {
+			Load(false);
+			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
+				if (Text(row, "Code") == text || Text(row, "Name") == text || partial && Text(row, "Name").StartsWith(text, StringComparison.CurrentCultureIgnoreCase)) {
+					SetCurrent(row);
+					return INomenclature.SearchResultsType.rtFind;
+				}
+			return INomenclature.SearchResultsType.srtNone;
 		}
 
 		/// <summary>Makes the record with this name the current one.</summary>
@@ -121,7 +132,7 @@ namespace Telbebex.Nomenclatures {
 			g.MinQtty, g.NominalQtty, g.VATGroupID, g.GroupID, g.Type, g.IsRecipe ? 1 : 0, g.IsVeryUsed ? 1 : 0, g.Discontinued ? 1 : 0 };
 
 		/// <summary>Adds Good as a new good; it stays the current one unless clear is set.</summary>
-		public bool Add(bool clear) {
+		public bool Add(bool clear = false) {
 			int id = Insert(string.Join(", ", Columns), Values(Good));
 			if (clear) Good = default(TGood); else Find(id);
 			return id > 0;
@@ -159,7 +170,7 @@ namespace Telbebex.Nomenclatures {
 				Address = Text(row, "Address"), DisplayAddress = Text(row, "Address2"), Phone = Text(row, "Phone"), DisplayPhone = Text(row, "Phone2"),
 				Fax = Text(row, "Fax"), email = Text(row, "eMail"), TaxNo = Text(row, "TaxNo"), Bulstat = Text(row, "Bulstat"),
 				BankName = Text(row, "BankName"), BankCode = Text(row, "BankCode"), BankAcct = Text(row, "BankAcct"), BankVATAcct = Text(row, "BankVATAcct"),
-				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = Whole(row, "PriceGroup"),
+				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = (GoodPriceGroup)Whole(row, "PriceGroup"),
 				Discount = Number(row, "Discount"), Type = (PartnerType)Whole(row, "Type"), GroupID = Whole(row, "GroupID"),
 				IsVeryUsed = Whole(row, "IsVeryUsed") != 0, Disabled = Whole(row, "Deleted") != 0,
 			};
@@ -168,10 +179,10 @@ namespace Telbebex.Nomenclatures {
 		private object[] Values(TPartner p) => new object[] { p.Code ?? "", p.Company ?? "", p.DisplayCompany ?? "", p.MOL ?? "", p.DisplayMOL ?? "",
 			p.City ?? "", p.DisplayCity ?? "", p.Address ?? "", p.DisplayAddress ?? "", p.Phone ?? "", p.DisplayPhone ?? "", p.Fax ?? "", p.email ?? "",
 			p.TaxNo ?? "", p.Bulstat ?? "", p.BankName ?? "", p.BankCode ?? "", p.BankAcct ?? "", p.BankVATAcct ?? "", p.CardNumber ?? "", p.Note1 ?? "",
-			p.Note2 ?? "", p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
+			p.Note2 ?? "", (int)p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
 
 		/// <summary>Adds Partner as a new partner; it stays the current one unless clear is set.</summary>
-		public bool Add(bool clear) {
+		public bool Add(bool clear = false) {
 			int id = Insert(string.Join(", ", Columns), Values(Partner));
 			if (clear) Partner = new TPartner(); else Find(id);
 			return id > 0;
@@ -205,6 +216,17 @@ namespace Telbebex.Nomenclatures {
 		protected override void SetCurrent(DataRow row) {
 			User = new TUser { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID"), UserLevel = Whole(row, "UserLevel") };
 		}
+	}
+
+	/// <summary>The groups of one nomenclature: table goodsgroups for GroupTable "Goods", partnersgroups for "Partners" ….</summary>
+	public class Groups : Nomenclature {
+		public string GroupTable { get; set; } = "Goods";
+
+		public Groups(Database db) : base(db) { }
+
+		protected override string TableName => GroupTable + "groups";
+
+		protected override void SetCurrent(DataRow row) { }
 	}
 
 	/// <summary>The VAT groups (table vatgroups).</summary>

@@ -19,7 +19,7 @@ namespace ImportExportCloudCart.Application.Infrastructure
             }
             set
             {
-                if (value != null && !value.ToLower().StartsWith("https"))
+                if (value != null && !value.ToLower().StartsWith("http"))
                 {
                     value = "https://" + value;
                 }

@@ -5,7 +5,7 @@ using System;
 using System.Data;
 using System.Collections.Generic;
 using System.Windows.Forms;
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 
 namespace ImportExportCloudCart.Application.Infrastructure
 {
@@ -76,8 +76,8 @@ namespace ImportExportCloudCart.Application.Infrastructure
         /// data for the choosen price and groups</returns>
         internal DataTable GetStore(MIPrices priceGroup, string goodsGroupList, string objectsGroupsList, bool ignoreZeroQuantity)
         {
-            string goodsGroups = goodsGroupList.Replace("'", "''").TrimEnd(';').Replace(";", "','");
-            string objectsGroups = objectsGroupsList.Replace("'", "''").TrimEnd(';').Replace(";", "','");
+            string goodsGroups = goodsGroupList.TrimEnd(';').Replace(";", "','");
+            string objectsGroups = objectsGroupsList.TrimEnd(';').Replace(";", "','");
             string query = string.Empty;
             string includeQuantity = ignoreZeroQuantity ? "AND s.Qtty >= 0.001" : "";
 

@@ -1,11 +1,11 @@
 namespace ImportExportCloudCart.Application.Managers
 {
-    using ImportExportCloudCart.Application.Helpers;
-    using ImportExportCloudCart.Application.Infrastructure;
-    using ImportExportCloudCart.Models.ApplicationModels;
-    using ImportExportCloudCart.Models.CloudCartModels;
-    using Telbebex.Common.CommonModule;
-    using Telbebex.Nomenclatures;
+    using global::ImportExportCloudCart.Application.Helpers;
+    using global::ImportExportCloudCart.Application.Infrastructure;
+    using global::ImportExportCloudCart.Models.ApplicationModels;
+    using global::ImportExportCloudCart.Models.CloudCartModels;
+    using static Telbebex.Common.CommonModule;
+    using Nomenclature = Telbebex.Nomenclatures.Nomenclature;
     using TelbebexUtilityCenter;
     using TelbebexUtilityCenter.Managers;
     using TelbebexUtilityCenter.Managers.Wrappers;
@@ -121,7 +121,7 @@ namespace ImportExportCloudCart.Application.Managers
                         // export in the catch block below.
                         qtty += Double.Parse(qRow["Qtty"].ToString());
                     }
-                    good.Qtty = qtty.ToString();
+                    good.Qtty = qtty.ToString(System.Globalization.CultureInfo.InvariantCulture);
 
                     // A value that fails to parse leaves the matching property at its default
                     // instead of stopping the export.
@@ -309,7 +309,7 @@ namespace ImportExportCloudCart.Application.Managers
             {
                 var sendedCount = 0;
                 var j = 0;
-                var store = new ImportExportCloudCart.Models.CloudCartModels.Store();
+                var store = new global::ImportExportCloudCart.Models.CloudCartModels.Store();
                 var item = new Item();
                 var groups = string.Empty;
                 DataTable dtStore = new DataTable();
@@ -411,9 +411,6 @@ namespace ImportExportCloudCart.Application.Managers
                     store.IsFirst = false;
                     store.IsLast = true;
                 }
-
-                store.IsLast = true;
-                store.IsFirst = false;
 
                 var response = CloudCartRepository.SendRequest(SyncType.UploadStoreQuantities, 0, 0,
                     XML.Serialize(store));

@@ -158,7 +158,7 @@ namespace ImportExportCloudCart.Application.Managers
                             Catalog2 = cLGood.Catalog2,
                             Catalog3 = cLGood.Catalog3,
                             PriceOut2 = cLGood.PriceOut2,
-                            Qtty = double.Parse(cLGood.Qtty),
+                            Qtty = double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture),
                             NominalQtty = cLGood.NormalQtty,
                             GroupID = _databaseRepository.GetGoodGroupID(ref dtGoodsGroups, pathGroupList, 3, null),
                             IsVeryUsed = true,
@@ -168,11 +168,11 @@ namespace ImportExportCloudCart.Application.Managers
                         // pair use the current Good.
                         GlobalData.WHPro.goods.Good = this.ValidateStringFields<TGood>(tgood);
                         GlobalData.WHPro.goods.Add();
-                        if (importParameters.ImportQuantities && double.Parse(cLGood.Qtty) > 0)
+                        if (importParameters.ImportQuantities && double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture) > 0)
                         {
                             // The delivery must come after Add because ExecuteDeliveryOfGood books
                             // against the current good's ID.
-                            ExecuteDeliveryOfGood(double.Parse(cLGood.Qtty), importParameters.ObjectName);
+                            ExecuteDeliveryOfGood(double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture), importParameters.ObjectName);
                         }
 
                         telbebexID = GlobalData.WHPro.goods.Good.ID;
