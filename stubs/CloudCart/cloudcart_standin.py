@@ -66,8 +66,9 @@ class Shop:
         self.products = self.data["products"]
 
     def save(self):
-        with open(self.file, "w", encoding="utf-8") as f:
+        with open(self.file + ".new", "w", encoding="utf-8") as f:
             json.dump(self.data, f, ensure_ascii=False, indent=1)
+        os.replace(self.file + ".new", self.file)
 
     def product(self, key, value):
         return next((p for p in self.products if value and str(p.get(key, "")) == str(value)), None)
