@@ -59,6 +59,12 @@ namespace TelbebexUtilityCenter
         mioOutput, mioInvoice,
     }
 
+    /// <summary>A goods price column: PriceOut1 … PriceOut10 of the goods table.</summary>
+    public enum MIPrices
+    {
+        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10,
+    }
+
     /// <summary>Goods columns that identify a good (GoodsIDField…); NoValue is "no column".</summary>
     public enum GoodIDFields
     {
@@ -75,9 +81,6 @@ namespace TelbebexUtilityCenter
 
     /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (False), -1 (Editable) or both (True).</summary>
     public enum Usability : byte { False, Editable, True }
-
-    /// <summary>The goods' selling price columns.</summary>
-    public enum MIPrices { PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10 }
 
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
     public enum WhProInitResult { Success, ConfigurationError, DatabaseError }
@@ -121,6 +124,7 @@ namespace TelbebexUtilityCenter
         public int ServerTypeID { get; set; }
         public string AssemblyVersion { get; set; }
         public bool LicenseRequired { get; set; }
+        public bool WarehouseRequired { get; set; }
         public bool ExtendedLicenseRequired { get; set; }
         public List<Interfaces> SupportedInterfaces { get; set; } = new List<Interfaces>();
         public List<MIOperation> DocumentTypes { get; set; } = new List<MIOperation>();
@@ -170,6 +174,11 @@ namespace TelbebexUtilityCenter
         public DateTime OnlyTimeToSendData { get; set; } = System.DateTime.Today;
         public string GoodsGroup { get; set; } = "";
         public string GoodsGroupsIDList { get; set; } = "";
+        public string GoodsGroupList { get; set; } = "";
+        public string ObjectsGroupsList { get; set; } = "";
+        public MIPrices MIPrice { get; set; } = MIPrices.PriceOut1;
+        public MIPrices MIPrice1 { get; set; } = MIPrices.PriceOut1;
+        public MIOperation DocumentType { get; set; }
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";
@@ -183,15 +192,8 @@ namespace TelbebexUtilityCenter
         public string Option2 { get; set; } = "";
         public string Option3 { get; set; } = "";
         public string ObjectsGroupsIDList { get; set; } = "";
-
-        /// <summary>The goods and location groups a server takes, as the grid shows them: their ID lists (",1,2,").</summary>
-        public string GoodsGroupList { get { return GoodsGroupsIDList; } set { GoodsGroupsIDList = value; } }
-        public string ObjectsGroupsList { get { return ObjectsGroupsIDList; } set { ObjectsGroupsIDList = value; } }
         public string DocumentTypesList { get; set; } = "";
-        public MIOperation DocumentType { get; set; }
         public Usability Usability { get; set; }
-        public MIPrices MIPrice { get; set; }
-        public MIPrices MIPrice1 { get; set; }
         public string Company { get; set; } = "";
         public bool UsePrefixes { get; set; }
         public string Prefix { get; set; } = "";

@@ -54,6 +54,10 @@ namespace TelbebexUtilityCenter
         /// <summary>The receipts that servers have queued for the fiscal printer (SUPTO mode).</summary>
         public static List<Receipt> Receipts { get; } = new List<Receipt>();
 
+        /// <summary>The names of the warehouse's goods groups by ID.</summary>
+        public static Dictionary<int, string> WHGroups =>
+            WHPro.dbApp.ExecuteDataset("SELECT ID, Name FROM goodsgroups").Tables[0].AsEnumerable().ToDictionary(r => Convert.ToInt32(r["ID"]), r => r["Name"] as string);
+
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
 
@@ -145,6 +149,9 @@ namespace TelbebexUtilityCenter
         public Objects objects;
         public Users users;
         public VATGroups vatgroups;
+        public Groups groups;
+        /// <summary>The order an OrderOperation fills, from its creation on.</summary>
+        public Telbebex.Operations.Order order;
 
         public WarehousePro()
         {
@@ -161,7 +168,11 @@ namespace TelbebexUtilityCenter
             objects = new Objects(dbApp);
             users = new Users(dbApp);
             vatgroups = new VATGroups(dbApp);
+            groups = new Groups(dbApp);
         }
+
+        /// <summary>The user the warehouse is worked as (ActiveUserID of the settings).</summary>
+        public CommonModule.TUser activeUser => new CommonModule.TUser { ID = config.ActiveUserID };
 
         /// <summary>Opens the database; Success when it answers.</summary>
         public WhProInitResult Init()

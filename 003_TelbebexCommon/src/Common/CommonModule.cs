@@ -143,7 +143,7 @@ namespace Telbebex.Common {
 		public enum GoodType { Normal = 0, Product = 0 }
 
 		/// <summary>A partner's price group (partners.PriceGroup): group n sells at PriceOut(n + 1).</summary>
-		public enum GoodPriceGroup { PriceOut1 = 0 }
+		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0 }
 
 		/// <summary>The payment types as paymenttypes numbers them.</summary>
 		public enum TPaymentType { Cash = 1 }
