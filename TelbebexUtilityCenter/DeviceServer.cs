@@ -73,6 +73,15 @@ namespace TelbebexUtilityCenter
         Bulgaria = TCountry.Bulgaria, Russian = TCountry.Russia, Romania = TCountry.Romania, Moldova = TCountry.Moldova, Belarus = TCountry.Belarus,
     }
 
+    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0, -1 or both.</summary>
+    public enum Usability { NotUsedOnly, UsedOnly, All }
+
+    /// <summary>The goods' selling price columns.</summary>
+    public enum MIPrices { PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10 }
+
+    /// <summary>A client of a server (a device or program that it serves).</summary>
+    public class Client { }
+
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
     public enum WhProInitResult { Success, ConfigurationError, DatabaseError }
 
@@ -95,6 +104,7 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
+        public bool _DriverID, _IDString, _MIPrice, _MultiDevice, _StringOption00, _UserLogin, _UserPassword, _Usability;
 
         private string serverMessage = "";
         private string serverName;
@@ -139,6 +149,16 @@ namespace TelbebexUtilityCenter
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
         public string HTTPAddress { get; set; } = "";
+        public string IPAddress { get; set; } = "";
+        public string IPPort { get; set; } = "";
+        public int PortNumber { get; set; }
+        public int BaudRate { get; set; }
+        /// <summary>The device driver chosen among DriversList (driver ID → name), which the server fills.</summary>
+        public int DriverID { get; set; }
+        public Dictionary<int, string> DriversList { get; set; }
+        /// <summary>Whether several servers of this type may run, one per device.</summary>
+        public bool MultiDevice { get; set; }
+        public string IDString { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
@@ -156,6 +176,8 @@ namespace TelbebexUtilityCenter
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";
+        public Usability Usability { get; set; }
+        public MIPrices MIPrice { get; set; }
         public string OptionList { get; set; } = "";
         public string OptionList1 { get; set; } = "";
         public string OptionList2 { get; set; } = "";

@@ -47,6 +47,12 @@ namespace TelbebexUtilityCenter
         public static ListView ListViewOption4 { get; set; }
         public static ListView ListViewOption5 { get; set; }
 
+        /// <summary>The device drivers that servers found, by server type (each a list of driver ID → name).</summary>
+        public static Dictionary<string, object> GlobalDriverList { get; } = new Dictionary<string, object>();
+
+        /// <summary>The driver devices that servers found, indexed by driver ID (an object[]).</summary>
+        public static object DeviceArray { get; set; }
+
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
 
@@ -117,6 +123,12 @@ namespace TelbebexUtilityCenter
                 Managers.Logger.RegisterMessage(this, ex);
                 return WhProInitResult.DatabaseError;
             }
+        }
+
+        /// <summary>Makes the goods' PriceOut the price of this location's price group.</summary>
+        public void SetDisplayPriceOut(ref CommonModule.TObject location)
+        {
+            goods.DisplayPriceGroup = location.PriceGroup;
         }
 
         /// <summary>Loads the nomenclatures; false when one can't be read.</summary>
@@ -257,7 +269,7 @@ namespace TelbebexUtilityCenter
     /// <summary>One server's saved settings, by setting name.</summary>
     public class ServerSectionConfig
     {
-        public string Interface { get { return this["Interface"]; } set { this["Interface"] = value; } }
+        public Interfaces Interface { get { Interfaces value; Enum.TryParse(this["Interface"], out value); return value; } set { this["Interface"] = value.ToString(); } }
         public string IPAddress { get { return this["IPAddress"]; } set { this["IPAddress"] = value; } }
         public string IPPort { get { return this["IPPort"]; } set { this["IPPort"] = value; } }
         public string OptionList1 { get { return this["OptionList1"]; } set { this["OptionList1"] = value; } }

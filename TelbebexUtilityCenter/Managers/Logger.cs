@@ -32,6 +32,12 @@ namespace TelbebexUtilityCenter.Managers
             RegisterMessage(sender, type + ": " + message);
         }
 
+        /// <summary>A message that the server marks as important; it is logged as any other.</summary>
+        public static void RegisterMessage(object sender, string message, bool important)
+        {
+            RegisterMessage(sender, message);
+        }
+
         public static void RegisterMessage(object sender, Exception exception)
         {
             RegisterMessage(sender, exception.ToString());

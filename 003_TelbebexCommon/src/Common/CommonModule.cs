@@ -96,6 +96,8 @@ namespace Telbebex.Common {
 		public struct TGood {
 			public int ID, GroupID, VATGroupID, Type;
 			public string Code, Name, DisplayName, Measure1, Measure2, BarCode1, BarCode2, BarCode3, Catalog1, Catalog2, Catalog3, Description;
+			/// <summary>The good's selling price: its price of the price group that Goods.DisplayPriceGroup names.</summary>
+			public double PriceOut;
 			public double Ratio, PriceIn, PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10;
 			public double MinQtty, NominalQtty, VATValue, Qtty;
 			public bool IsRecipe, IsVeryUsed, Discontinued;
@@ -115,6 +117,8 @@ namespace Telbebex.Common {
 		/// <summary>A location (store, shop) of the warehouse.</summary>
 		public class TObject {
 			public int ID, GroupID;
+			/// <summary>The location's price group: group n sells at PriceOut(n + 1).</summary>
+			public int PriceGroup;
 			public string Code = "", Name = "";
 		}
 

@@ -6,7 +6,7 @@ using static Telbebex.Common.CommonModule;
 namespace Telbebex.Nomenclatures {
 	public interface INomenclature {
 		/// <summary>Whether a search found its record.</summary>
-		public enum SearchResultsType { srtNone = 0, rtFind = 1 }
+		public enum SearchResultsType { srtNone = 0, rtFind = 1, FullMatch = 1, OK = 1 }
 	}
 
 	/// <summary>
@@ -37,8 +37,15 @@ namespace Telbebex.Nomenclatures {
 				data = db.ExecuteDataset(SelectSql + (includeDeleted || !HasDeleted ? "" : " WHERE Deleted = 0"), TableName);
 		}
 
+		/// <summary>Reads the records that a query with '?' parameters selects.</summary>
+		protected void Load(string sql, params object[] parameters) {
+			data = db.ExecuteDataset(sql, parameters);
+			data.Tables[0].TableName = TableName;
+		}
+
 		protected virtual string SelectSql => "SELECT * FROM " + TableName;
 		protected virtual bool HasDeleted => false;
+		protected virtual string NameColumn => "Name";
 
 		/// <summary>Makes the record with this ID the current one.</summary>
 		public INomenclature.SearchResultsType Find(long id) {
@@ -49,11 +56,17 @@ namespace Telbebex.Nomenclatures {
 			return INomenclature.SearchResultsType.rtFind;
 		}
 
+		/// <summary>Makes the record with this name the current one; deleted ones only when includeDeleted.</summary>
+		public INomenclature.SearchResultsType Find(string name, bool includeDeleted = false) {
+			Load(false, includeDeleted);
+			return QuickFind(name);
+		}
+
 		/// <summary>Makes the record with this name the current one.</summary>
 		public INomenclature.SearchResultsType QuickFind(string name) {
 			Load(false);
 			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
-				if (string.Equals(row["Name"] as string, name, StringComparison.CurrentCultureIgnoreCase)) {
+				if (string.Equals(row[NameColumn] as string, name, StringComparison.CurrentCultureIgnoreCase)) {
 					SetCurrent(row);
 					return INomenclature.SearchResultsType.rtFind;
 				}
@@ -93,6 +106,9 @@ namespace Telbebex.Nomenclatures {
 
 		public TGood Good { get; set; }
 
+		/// <summary>The price group whose price Good.PriceOut is (WarehousePro.SetDisplayPriceOut).</summary>
+		public int DisplayPriceGroup { get; set; }
+
 		public Goods(Database db) : base(db) { }
 
 		protected override string TableName => "goods";
@@ -110,6 +126,7 @@ namespace Telbebex.Nomenclatures {
 				PriceOut4 = Number(row, "PriceOut4"), PriceOut5 = Number(row, "PriceOut5"), PriceOut6 = Number(row, "PriceOut6"), PriceOut7 = Number(row, "PriceOut7"),
 				PriceOut8 = Number(row, "PriceOut8"), PriceOut9 = Number(row, "PriceOut9"), PriceOut10 = Number(row, "PriceOut10"),
 				MinQtty = Number(row, "MinQtty"), NominalQtty = Number(row, "NormalQtty"), VATGroupID = Whole(row, "TaxGroup"), VATValue = Number(row, "VATValue") / 100,
+				PriceOut = Number(row, "PriceOut" + (DisplayPriceGroup + 1)),
 				GroupID = Whole(row, "GroupID"), Type = Whole(row, "Type"), IsRecipe = Whole(row, "IsRecipe") != 0, IsVeryUsed = Whole(row, "IsVeryUsed") != 0,
 				Discontinued = Whole(row, "Deleted") != 0, Qtty = Number(row, "Qtty"),
 			};
@@ -125,6 +142,12 @@ namespace Telbebex.Nomenclatures {
 			int id = Insert(string.Join(", ", Columns), Values(Good));
 			if (clear) Good = default(TGood); else Find(id);
 			return id > 0;
+		}
+
+		/// <summary>Reads the goods of a group (0: all) with their stock in one location.</summary>
+		public void Load(long objectID, long groupID = 0) {
+			Load("SELECT * FROM (SELECT g.*, v.VATValue, (SELECT SUM(s.Qtty) FROM store s WHERE s.GoodID = g.ID AND s.ObjectID = ?) AS Qtty " +
+				"FROM goods g LEFT JOIN vatgroups v ON v.ID = g.TaxGroup) goods WHERE Deleted = 0 AND (? = 0 OR GroupID = ?)", objectID, groupID, groupID);
 		}
 
 		/// <summary>Writes Good over the good with its ID.</summary>
@@ -151,6 +174,7 @@ namespace Telbebex.Nomenclatures {
 
 		protected override string TableName => "partners";
 		protected override bool HasDeleted => true;
+		protected override string NameColumn => "Company";
 
 		protected override void SetCurrent(DataRow row) {
 			Partner = new TPartner {
@@ -190,7 +214,7 @@ namespace Telbebex.Nomenclatures {
 		protected override string TableName => "objects";
 
 		protected override void SetCurrent(DataRow row) {
-			Object = new TObject { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID") };
+			Object = new TObject { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID"), PriceGroup = Whole(row, "PriceGroup") };
 		}
 	}
 
