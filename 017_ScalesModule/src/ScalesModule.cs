@@ -14,7 +14,8 @@ using System.Diagnostics;
 using System.Net.Sockets;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers;
-using TelbebexUtilityCenter.GlobalData;
+using static TelbebexUtilityCenter.GlobalData;
+using PropertyGridExt = TelbebexUtilityCenter.PropertyGridExt;
 
 namespace ScalesModule
 {
@@ -529,6 +530,10 @@ namespace ScalesModule
                                 SendDataToERP();
                                 SendDataTimer.Tag = true;
                             }
+                            else
+                            {
+                                SendDataTimer.Start();
+                            }
                             break;
                         }
                 }
@@ -579,6 +584,10 @@ namespace ScalesModule
                                 GetDataFromERP();
                                 GetDataTimer.Tag = true;
                             }
+                            else
+                            {
+                                GetDataTimer.Start();
+                            }
                             break;
                         }
                 }
@@ -615,7 +624,7 @@ namespace ScalesModule
             // missing. This is needed because the export deletes and rewrites files there.
             if (String.IsNullOrEmpty(dmPath))
             {
-                dmPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Telbebex\\Device Test Tool");
+                dmPath = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Telbebex", "Device Test Tool");
             }
             if (!Directory.Exists(dmPath))
             {
@@ -715,7 +724,7 @@ namespace ScalesModule
                 _fpMain.GetType().InvokeMember("ParentAppPath", BindingFlags.SetProperty, null, _fpMain, parameters);
                 tmpString = _fpMain.GetType().InvokeMember("ParentAppPath", BindingFlags.GetProperty, null, _fpMain, null).ToString();
 
-                Type fpResManagerType = Type.GetTypeFromProgID("DeviceManager.FPResManager");
+                Type fpResManagerType = ComClasses.GetTypeFromProgID("DeviceManager.FPResManager");
                 object fpResManager = Activator.CreateInstance(fpResManagerType);
                     // Points the resource manager at the dictionary file in the working directory.
                     parameters[0] = System.IO.Path.Combine(DMPath(), "Dictionary_DTT.lng");
@@ -732,7 +741,7 @@ namespace ScalesModule
                 // A second, late-bound instance is set up the same way and used to program the
                 // items. It saves its settings under ToString(), the server type name, instead of
                 // ServerName. Its country value is 0, while the first instance uses 1.
-                dynamic fpMain1 = Activator.CreateInstance(Type.GetTypeFromProgID("DeviceManager.FPMain"));
+                dynamic fpMain1 = Activator.CreateInstance(ComClasses.GetTypeFromProgID("DeviceManager.FPMain"));
                 fpMain1.Device = selectedDevice;
                 fpMain1.BaudRate = BaudRate;
                 fpMain1.Port = PortNumber;
@@ -760,7 +769,7 @@ namespace ScalesModule
 
 
 
-                dynamic fpResManag = Activator.CreateInstance(Type.GetTypeFromProgID("DeviceManager.FPResManager"));
+                dynamic fpResManag = Activator.CreateInstance(ComClasses.GetTypeFromProgID("DeviceManager.FPResManager"));
                 fpResManag.DictionaryFile = System.IO.Path.Combine(DMPath(), "Dictionary_DTT.lng");
 
 
@@ -886,13 +895,11 @@ namespace ScalesModule
                                         barCode1,
                                         (string)(row["Description"]));
 
-                            // The device call receives the price rounded to 2 decimals and then
-                            // cast to int, so 12.34 is sent as 12. This differs from the CSV
-                            // value.
+                            // The device call receives the price in hundredths, as the CSV does.
                             fpMain1.ScaleItemPrograming((string)(row["Code"]),
                                                                 goodsName,
                                                                 0,
-                                                                (int)Math.Round(Convert.ToDouble(row["Price"]), 2),
+                                                                (int)Math.Round(Convert.ToDouble(row["Price"]) * 100, 0),
                                                                 barCode1,
                                                                 (string)(row["Description"]));
                         }
@@ -1226,13 +1233,13 @@ namespace ScalesModule
             try
             {
                 string deviceManagerFPMainAppID = "DeviceManager.FPMain";
-                Type fpMainType = Type.GetTypeFromProgID(deviceManagerFPMainAppID);
+                Type fpMainType = ComClasses.GetTypeFromProgID(deviceManagerFPMainAppID);
                 if (fpMainType == null)
                 {
                     RegisterDeviceManager();
                     Thread.Sleep(3000);
                     Logger.RegisterMessage(this, deviceManagerFPMainAppID + " Registered");
-                    fpMainType = Type.GetTypeFromProgID(deviceManagerFPMainAppID);
+                    fpMainType = ComClasses.GetTypeFromProgID(deviceManagerFPMainAppID);
                 }
                 // CreateInstance throws on a null type, so an unregistered ProgID also ends in the
                 // catch below.
@@ -1243,7 +1250,7 @@ namespace ScalesModule
                 RegisterDeviceManager();
                 Thread.Sleep(3000);
                 Logger.RegisterMessage(this, "DeviceManager.FPMain registration failed. " + ex.Message);
-                tmpFpMain = Activator.CreateInstance(Type.GetTypeFromProgID("DeviceManager.FPMain"));
+                tmpFpMain = Activator.CreateInstance(ComClasses.GetTypeFromProgID("DeviceManager.FPMain"));
             }
             return tmpFpMain;
         }

@@ -1,0 +1,57 @@
+using System;
+using System.Globalization;
+using System.IO;
+using System.Linq;
+using System.Reflection;
+using System.Threading;
+using TelbebexUtilityCenter;
+using Xunit;
+
+namespace ScalesModule.Tests {
+	/// <summary>The scales server (017) on the scale drivers of the DeviceManager stand-in.</summary>
+	public class ScalesModuleTests {
+		private const string Type = "ScalesModule.ScalesModule";
+		private static readonly string ToolFolder = Path.Combine(Environment.GetFolderPath(Environment.SpecialFolder.CommonApplicationData), "Telbebex", "Device Test Tool");
+
+		private static void AddGood(string code, string name, string barcode, int group) {
+			using (var db = Warehouse.Open())
+				db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2, PriceOut1, PriceOut2, BarCode1, Description, GroupID) VALUES (?, ?, ?, 9, 2.35, ?, 'Fresh', ?)", code, name, name, barcode, group);
+		}
+
+		[Fact]
+		public void TheScaleGetsTheChosenWeighedGoodsAndTheirCsvIsWritten() {
+			AddGood("101", "Apples", "2100101wwwwwc", 10);
+			AddGood("102", "Bread", "3800102", 10);
+			AddGood("103", "Cheese", "2100103wwwwwc", 11);
+			string name = "scales-" + Guid.NewGuid().ToString("N"), record = Path.Combine(ToolFolder, "Device Manager Scales.txt");
+			File.Delete(record);
+
+			DeviceServer server = Warehouse.Start(Type, ("ServerName", name), ("DriverID", "4"), ("StartTypeSendData", "Immediately"), ("StartTypeGetData", "Manual"),
+				("GoodsGroupsIDList", "10"), ("MIPrice", "PriceOut2"));
+			Assert.True(Warehouse.Await(() => !server.Started));
+			// The scale drivers of the library, by name, and the chosen one's interface.
+			Assert.Equal(new[] { "4 ScaleStandIn RS-232", "3 ScaleStandIn TCP/IP" }, server.DriversList.Select(d => d.Key + " " + d.Value));
+			Assert.Equal(Interfaces.ComPort, GlobalData.Config.GetSection("1").Interface);
+			Assert.Equal(new[] { "ScaleItemPrograming|101|Apples|0|235|2100101|Fresh", "ScaleItemPrograming|Send|Send|0|0|Send|Send" }, File.ReadAllLines(record));
+			Assert.Equal("101;Apples;0;235;2100101;Fresh;\r\n", File.ReadAllText(Path.Combine(ToolFolder, name + ".csv")));
+		}
+
+		[Theory]
+		[InlineData("Timer")]
+		[InlineData("OnlyDaily")]
+		[InlineData("OnlyOnce")]
+		public void EachStartTypeSendsAtItsTime(string startType) {
+			AddGood("201", "Pears", "2100201wwwwwc", 12);
+			if (DateTime.Now.Second > 57) Thread.Sleep(3000);
+			// The once mode waits for the next minute, then sends and stops the server.
+			DateTime at = startType == "OnlyOnce" ? DateTime.Now.AddMinutes(1) : DateTime.Now;
+			string name = "scales-" + Guid.NewGuid().ToString("N"), csv = Path.Combine(ToolFolder, name + ".csv");
+
+			DeviceServer server = Warehouse.Start(Type, ("ServerName", name), ("DriverID", "4"), ("StartTypeSendData", startType), ("StartTypeGetData", "Manual"),
+				("SendDataInterval", "1"), ("TimeToSendData", at.ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture)), ("GoodsGroupsIDList", "12"));
+			// The server looks at the clock every minute; here every 0.2 s.
+			((System.Windows.Forms.Timer)typeof(global::ScalesModule.ScalesModule).GetField("SendDataTimer", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(server)).Interval = 200;
+			Assert.True(Warehouse.Await(() => File.Exists(csv) && (startType != "OnlyOnce" || !server.Started)));
+		}
+	}
+}
