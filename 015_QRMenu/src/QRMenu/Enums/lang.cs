@@ -1,5 +1,5 @@
-using TelbebexUtilityCenter.Json.Converters;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json.Converters;
+using Newtonsoft.Json;
 
 namespace QRMenu.Enums
 {
