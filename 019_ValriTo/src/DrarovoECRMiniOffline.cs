@@ -6,6 +6,7 @@ using System.Windows.Forms;
 using Telbebex.Common;
 using Telbebex.Nomenclatures;
 using TelbebexUtilityCenter;
+using Managers = TelbebexUtilityCenter.Managers;
 
 namespace ValriTo
 {
@@ -142,7 +143,7 @@ namespace ValriTo
                     if (TelbebexUtilityCenter.GlobalData.WHPro == null) { return; }
 
                     // Драйвер COM компонента для устройства фискализации
-                    _ecr = new Mini_OffOLE.OffLine();
+                    _ecr = (Mini_OffOLE.IOffLine)Activator.CreateInstance(ComClasses.GetTypeFromProgID("Mini_OffOLE.OffLine"));
                     this.Started = true;
 
                     ThreadTimer = new Timer() { Interval = 1000 };
@@ -308,6 +309,10 @@ namespace ValriTo
                         // marks the timer finished.
                         SendDataTimer.Tag = true;
                     }
+                    else
+                    {
+                        SendDataTimer.Start();
+                    }
                     break;
             }
             deviceBusy = false;
@@ -348,6 +353,10 @@ namespace ValriTo
                     {
                         GetOperations();
                         GetDataTimer.Tag = true;
+                    }
+                    else
+                    {
+                        GetDataTimer.Start();
                     }
 
                     break;

@@ -71,7 +71,7 @@ namespace ValriTo
                 // The register driver is created late through its CLSID. It has to be registered
                 // as a COM class on the machine, or the constructor throws and StartWorking stops
                 // the server.
-                omObjectType = Type.GetTypeFromCLSID(new System.Guid("CCC213E0-B747-4FFC-9F45-30BC87ECB16E"));
+                omObjectType = ComClasses.GetTypeFromCLSID(new System.Guid("CCC213E0-B747-4FFC-9F45-30BC87ECB16E"));
                 _ecr = (ecrmini.t400)Activator.CreateInstance(omObjectType);
             }
 
@@ -100,8 +100,9 @@ namespace ValriTo
                 try
                 {
                     // Command fields are joined with ';'. A ';' inside the name or barcode would
-                    // shift every field after it. Booleans go as 0 or 1 through Convert.ToByte.
-                    command = string.Format("add_plu;{0};{1};{2};{3};{4};{5};{6};{7};{8};{9};{10};", item.plu, item.tax, Convert.ToByte(item.isweight), Convert.ToByte(item.denysale), Convert.ToByte(item.denyqtty), Convert.ToByte(item.denyone), item.section, item.price, item.barcode, item.name, item.qtty);
+                    // shift every field after it. Booleans go as 0 or 1 through Convert.ToByte,
+                    // numbers with a '.'.
+                    command = string.Format(System.Globalization.CultureInfo.InvariantCulture, "add_plu;{0};{1};{2};{3};{4};{5};{6};{7};{8};{9};{10};", item.plu, item.tax, Convert.ToByte(item.isweight), Convert.ToByte(item.denysale), Convert.ToByte(item.denyqtty), Convert.ToByte(item.denyone), item.section, item.price, item.barcode, item.name, item.qtty);
                     _ecr.t400me(ref command);
                     Logger.RegisterMessage(this, "command:" + command);
                     result = command;
@@ -143,17 +144,16 @@ namespace ValriTo
                 string[] result_arr = result.Split(';');
                 item.plu = Convert.ToInt32(result_arr[0]);
                 item.tax = Convert.ToInt32(result_arr[1]);
-                item.isweight = Convert.ToBoolean(result_arr[2]);
-                item.denysale = Convert.ToBoolean(result_arr[3]);
-                item.denyqtty = Convert.ToBoolean(result_arr[4]);
-                item.denyone = Convert.ToBoolean(result_arr[5]);
+                item.isweight = Convert.ToBoolean(Convert.ToByte(result_arr[2]));
+                item.denysale = Convert.ToBoolean(Convert.ToByte(result_arr[3]));
+                item.denyqtty = Convert.ToBoolean(Convert.ToByte(result_arr[4]));
+                item.denyone = Convert.ToBoolean(Convert.ToByte(result_arr[5]));
                 item.section = Convert.ToInt32(result_arr[6]);
-                // Convert.ToDecimal uses the current culture, so the decimal separator in the
-                // reply has to match the machine's locale.
-                item.price = Convert.ToDecimal(result_arr[7]);
+                // The reply's numbers are written as add_plu sends them, with a '.'.
+                item.price = Convert.ToDecimal(result_arr[7], System.Globalization.CultureInfo.InvariantCulture);
                 item.barcode = result_arr[8];
                 item.name = result_arr[9];
-                item.qtty = Convert.ToDecimal(result_arr[10]);
+                item.qtty = Convert.ToDecimal(result_arr[10], System.Globalization.CultureInfo.InvariantCulture);
                 return item;
             }
             public void close_port()
@@ -399,8 +399,8 @@ namespace ValriTo
                         SendItems();
                         SendDataTimer.Tag = true;
                     }
-                    // TimeOnce does not restart the timer here, so after this tick it checks no
-                    // more.
+                    else
+                        SendDataTimer.Start();
                     break;
             }
 
@@ -437,6 +437,8 @@ namespace ValriTo
                         GetOperations();
                         GetDataTimer.Tag = true;
                     }
+                    else
+                        GetDataTimer.Start();
                     break;
             }
 
@@ -717,12 +719,10 @@ namespace ValriTo
 namespace Mini_OffOLE
 {
     /// <summary>
-    /// This is a dispatch interface whose DispIds must match the COM server. TypeIdentifier makes
-    /// it an embedded local copy of the interop type.
+    /// This is a dispatch interface whose DispIds must match the COM server.
     /// </summary>
     [ComImport()]
     [GuidAttribute("95199CE4-4678-4200-A32D-B13057C2FA0D")]
-    [TypeIdentifierAttribute()]
     public interface IOffLine
     {
 
