@@ -1,0 +1,107 @@
+using System;
+using System.Data;
+using System.Globalization;
+using System.Linq;
+using System.Reflection;
+using Mini_OffOLE;
+using OfflineEcr;
+using TelbebexUtilityCenter;
+using Xunit;
+
+namespace ValriTo.Tests {
+	/// <summary>The offline cash register servers (019) on the register stand-ins, one register (port) per test.</summary>
+	public class RegisterTests {
+		private const string Mini = "ValriTo.DrarovoECRMiniOffline", T400 = "ValriTo.DrarovoECRMiniT400Offline";
+
+		private static (string, (string, string)[]) Server(string type, (string shop, string client, int objectID, int group) shop, string send, string get, params (string, string)[] more) =>
+			(type, new[] { ("PortNumber", shop.objectID.ToString()), ("BaudRate", "9600"), ("IDString", "MINI;1.0"), ("ServerObject", shop.shop), ("ServerPartner", shop.client),
+				("GoodsGroupsIDList", $",{shop.group},"), ("StartTypeSendData", send), ("StartTypeGetData", get) }.Concat(more).ToArray());
+
+		/// <summary>Runs the server once, loading the register (send) or reading it (get), until it stops itself.</summary>
+		private static void Run(string type, (string shop, string client, int objectID, int group) shop, bool send) {
+			string first = type == Mini ? "OnApplicationStart" : "ImmediateyAfterStarting", never = type == Mini ? "DontStart" : "Manually";
+			DeviceServer server = Warehouse.Start(Server(type, shop, send ? first : never, send ? never : first)).Single();
+			Assert.True(Warehouse.Await(() => !server.Started));
+		}
+
+		private static string[] Operations(int objectID) {
+			using (var db = Warehouse.Open())
+				return db.ExecuteDataset("SELECT OperType, Qtty, PriceOut, Note FROM operations WHERE ObjectID = ? ORDER BY OperType", objectID).Tables[0].Rows
+					.Cast<DataRow>().Select(r => string.Join(" ", r.ItemArray).Trim()).ToArray();
+		}
+
+		/// <summary>Goods of the register's group and goods it must not get (a code that is no number, a group whose ID is in the register's).</summary>
+		private static (string shop, string client, int objectID, int group) ShopWithGoods() {
+			var shop = Warehouse.NewShop(1);
+			Warehouse.AddGood("8", "Golden Delicious Apples", 9, 2.25, "2100008ww.wwwc", shop.group);
+			Warehouse.AddGood("9", "Pears", 9, 2.25, "3800009", shop.group);
+			Warehouse.AddGood("A10", "Plums", 9, 2.25, "", shop.group);
+			Warehouse.AddGood("11", "Figs", 9, 2.25, "", shop.group % 1000);
+			return shop;
+		}
+
+		[Fact]
+		public void TheMiniIsProgrammedAndItsSalesAndRefundsComeBackAsDocuments() {
+			var shop = Warehouse.NewShop(1);
+			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
+			Run(Mini, shop, true);
+			OffLine.Plu plu = OffLine.Registers[shop.objectID][7];
+			Assert.Equal(("Apples", 2.5, 1), (plu.Name, plu.Price, plu.TaxGroup));
+
+			OffLine.Sell(shop.objectID, 7, 3);
+			OffLine.Refund(shop.objectID, 7, 1);
+			Run(Mini, shop, false);
+			string register = "DM" + shop.objectID.ToString("D6");
+			Assert.Equal(new[] { "2 3 2.5 " + register, "34 1 2.5 " + register }, Operations(shop.objectID));
+		}
+
+		[Fact]
+		public void TheMiniGetsItsGroupsNumberedGoodsWithoutTheirWeightTemplateAndNamesCut() {
+			var shop = ShopWithGoods();
+			Run(Mini, shop, true);
+			Assert.Equal(new[] { "8 2100008 Golden Delicious App 2.25 1 1", "9 3800009 Pears 2.25 1 1" },
+				OffLine.Registers[shop.objectID].Select(p => $"{p.Key} {p.Value.GoodsCode} {p.Value.Name} {p.Value.Price} {p.Value.Dep} {p.Value.TaxGroup}"));
+		}
+
+		[Fact]
+		public void TheT400IsProgrammedAndWhatItSoldComesBackAsASale() {
+			var shop = Warehouse.NewShop(1);
+			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
+			Run(T400, shop, true);
+			Assert.Equal("7;1;0;0;0;0;1;2.5;;Apples;1000000", OfflineEcr.T400.Registers[shop.objectID][7]);
+
+			OfflineEcr.T400.Sell(shop.objectID, 7, 12);
+			Run(T400, shop, false);
+			Assert.Equal(new[] { "2 12 2.5" }, Operations(shop.objectID));
+		}
+
+		[Fact]
+		public void TheT400GetsItsGroupsNumberedGoodsWeighedByTheirBarcodeInAnyCulture() {
+			var shop = ShopWithGoods();
+			CultureInfo culture = CultureInfo.CurrentCulture;
+			CultureInfo.CurrentCulture = new CultureInfo("bg-BG");
+			try {
+				Run(T400, shop, true);
+			} finally {
+				CultureInfo.CurrentCulture = culture;
+			}
+			Assert.Equal(new[] { "8;1;1;0;0;0;1;2.25;2100008;Golden Delicious App;1000000", "9;1;0;0;0;0;1;2.25;3800009;Pears;1000000" },
+				OfflineEcr.T400.Registers[shop.objectID].Values);
+		}
+
+		[Fact]
+		public void BothRegistersAreProgrammedAtTheMinuteSetOnce() {
+			var mini = Warehouse.NewShop(0);
+			var t400 = Warehouse.NewShop(0);
+			Warehouse.AddGood("7", "Apples", 2.5, 9, "", mini.group);
+			Warehouse.AddGood("7", "Apples", 2.5, 9, "", t400.group);
+			var at = ("TimeToSendData", DateTime.Now.AddMinutes(1).ToString("MM/dd/yyyy HH:mm:ss", CultureInfo.InvariantCulture));
+			DeviceServer[] servers = Warehouse.Start(Server(Mini, mini, "TimeStamp", "DontStart", at), Server(T400, t400, "TimeOnce", "Manually", at));
+			// The servers look at the clock every minute; here every 0.2 s.
+			foreach (DeviceServer server in servers)
+				((System.Windows.Forms.Timer)server.GetType().GetField("SendDataTimer", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(server)).Interval = 200;
+			Assert.True(Warehouse.Await(() => servers.All(s => !s.Started)));
+			Assert.True(OffLine.Registers[mini.objectID].ContainsKey(7) && OfflineEcr.T400.Registers[t400.objectID].ContainsKey(7));
+		}
+	}
+}
