@@ -79,8 +79,11 @@ namespace TelbebexUtilityCenter
         Bulgaria = TCountry.Bulgaria, Russian = TCountry.Russia, Romania = TCountry.Romania, Moldova = TCountry.Moldova, Belarus = TCountry.Belarus,
     }
 
-    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (False), -1 (Editable) or both (True).</summary>
-    public enum Usability : byte { False, Editable, True }
+    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (not used), -1 (used) or both.</summary>
+    public enum Usability : byte { False = 0, NotUsedOnly = 0, Editable = 1, UsedOnly = 1, True = 2, All = 2 }
+
+    /// <summary>A client of a server (a device or program that it serves).</summary>
+    public class Client { }
 
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
     public enum WhProInitResult { Success, ConfigurationError, DatabaseError }
@@ -105,7 +108,7 @@ namespace TelbebexUtilityCenter
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
         public bool _HTTPAddress, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
-            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability;
+            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;
@@ -158,6 +161,16 @@ namespace TelbebexUtilityCenter
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
         public string HTTPAddress { get; set; } = "";
+        public string IPAddress { get; set; } = "";
+        public string IPPort { get; set; } = "";
+        public int PortNumber { get; set; }
+        public int BaudRate { get; set; }
+        /// <summary>The device driver chosen among DriversList (driver ID → name), which the server fills.</summary>
+        public int DriverID { get; set; }
+        public Dictionary<int, string> DriversList { get; set; }
+        /// <summary>Whether several servers of this type may run, one per device.</summary>
+        public bool MultiDevice { get; set; }
+        public string IDString { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
         /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>

@@ -6,7 +6,7 @@ using static Telbebex.Common.CommonModule;
 namespace Telbebex.Nomenclatures {
 	public interface INomenclature {
 		/// <summary>Whether a search found its record.</summary>
-		public enum SearchResultsType { rtFind = 0, Success = 0, Found = 0, srtNone = 1 }
+		public enum SearchResultsType { rtFind = 0, Success = 0, Found = 0, FullMatch = 0, OK = 0, srtNone = 1 }
 	}
 
 	/// <summary>
@@ -50,6 +50,7 @@ namespace Telbebex.Nomenclatures {
 
 		protected virtual string SelectSql => "SELECT * FROM " + TableName;
 		protected virtual bool HasDeleted => false;
+		protected virtual string NameColumn => "Name";
 
 		/// <summary>Makes the record with this ID the current one.</summary>
 		public INomenclature.SearchResultsType Find(long id) {
@@ -61,10 +62,11 @@ namespace Telbebex.Nomenclatures {
 		}
 
 		/// <summary>Makes the record with this code or name (or, when partial, a name starting so) the current one.</summary>
-		public INomenclature.SearchResultsType Find(string text, bool partial) {
+		public INomenclature.SearchResultsType Find(string text, bool partial = false) {
 			Load(false);
 			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
-				if (Text(row, "Code") == text || Text(row, "Name") == text || partial && Text(row, "Name").StartsWith(text, StringComparison.CurrentCultureIgnoreCase)) {
+				if (Text(row, "Code") == text || string.Equals(Text(row, NameColumn), text, StringComparison.CurrentCultureIgnoreCase)
+					|| partial && Text(row, NameColumn).StartsWith(text, StringComparison.CurrentCultureIgnoreCase)) {
 					SetCurrent(row);
 					return INomenclature.SearchResultsType.rtFind;
 				}
@@ -75,7 +77,7 @@ namespace Telbebex.Nomenclatures {
 		public INomenclature.SearchResultsType QuickFind(string name) {
 			Load(false);
 			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
-				if (string.Equals(row["Name"] as string, name, StringComparison.CurrentCultureIgnoreCase)) {
+				if (string.Equals(row[NameColumn] as string, name, StringComparison.CurrentCultureIgnoreCase)) {
 					SetCurrent(row);
 					return INomenclature.SearchResultsType.rtFind;
 				}
@@ -115,6 +117,9 @@ namespace Telbebex.Nomenclatures {
 
 		public TGood Good { get; set; }
 
+		/// <summary>The price group whose price Good.PriceOut is (WarehousePro.SetDisplayPriceOut).</summary>
+		public int DisplayPriceGroup { get; set; }
+
 		public Goods(Database db) : base(db) { }
 
 		protected override string TableName => "goods";
@@ -132,7 +137,8 @@ namespace Telbebex.Nomenclatures {
 				PriceOut4 = Number(row, "PriceOut4"), PriceOut5 = Number(row, "PriceOut5"), PriceOut6 = Number(row, "PriceOut6"), PriceOut7 = Number(row, "PriceOut7"),
 				PriceOut8 = Number(row, "PriceOut8"), PriceOut9 = Number(row, "PriceOut9"), PriceOut10 = Number(row, "PriceOut10"),
 				MinQtty = Number(row, "MinQtty"), NominalQtty = Number(row, "NormalQtty"), VATGroupID = Whole(row, "TaxGroup"), VATValue = Number(row, "VATValue") / 100,
-				GroupID = Whole(row, "GroupID"), Type = (GoodType)Whole(row, "Type"), PriceOut = Number(row, "PriceOut1"), IsRecipe = Whole(row, "IsRecipe") != 0, IsVeryUsed = Whole(row, "IsVeryUsed") != 0,
+				PriceOut = Number(row, "PriceOut" + (DisplayPriceGroup + 1)),
+				GroupID = Whole(row, "GroupID"), Type = (GoodType)Whole(row, "Type"), IsRecipe = Whole(row, "IsRecipe") != 0, IsVeryUsed = Whole(row, "IsVeryUsed") != 0,
 				Discontinued = Whole(row, "Deleted") != 0, Qtty = Number(row, "Qtty"),
 			};
 		}
@@ -150,7 +156,7 @@ namespace Telbebex.Nomenclatures {
 		}
 
 		/// <summary>Reads the goods of a group (0: all) with their stock in one location.</summary>
-		public void Load(long objectID, long groupID) {
+		public void Load(long objectID, long groupID = 0) {
 			Load("SELECT * FROM (SELECT g.*, v.VATValue, (SELECT SUM(s.Qtty) FROM store s WHERE s.GoodID = g.ID AND s.ObjectID = ?) AS Qtty " +
 				"FROM goods g LEFT JOIN vatgroups v ON v.ID = g.TaxGroup) goods WHERE Deleted = 0 AND (? = 0 OR GroupID = ?)", objectID, groupID, groupID);
 		}
@@ -179,6 +185,7 @@ namespace Telbebex.Nomenclatures {
 
 		protected override string TableName => "partners";
 		protected override bool HasDeleted => true;
+		protected override string NameColumn => "Company";
 
 		protected override void SetCurrent(DataRow row) {
 			Partner = new TPartner {
@@ -221,7 +228,7 @@ namespace Telbebex.Nomenclatures {
 		protected override string TableName => "objects";
 
 		protected override void SetCurrent(DataRow row) {
-			Object = new TObject { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID") };
+			Object = new TObject { ID = Whole(row, "ID"), Code = Text(row, "Code"), Name = Text(row, "Name"), GroupID = Whole(row, "GroupID"), PriceGroup = Whole(row, "PriceGroup") };
 		}
 
 		/// <summary>Makes the location with this name the current one; deleted ones only when includeDeleted.</summary>
