@@ -59,6 +59,9 @@ namespace TelbebexUtilityCenter
         mioOutput, mioInvoice,
     }
 
+    /// <summary>The goods price columns a server reads (MIPrice).</summary>
+    public enum MIPrices { PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10, PriceIn }
+
     /// <summary>Goods columns that identify a good (GoodsIDField…); NoValue is "no column".</summary>
     public enum GoodIDFields
     {
@@ -94,7 +97,7 @@ namespace TelbebexUtilityCenter
             _ServerName, _ServerObject, _ServerPartner, _ServerType, _StartDate, _Started, _StartTime, _StartTypeGetData,
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
-            _TimeToGetData, _TimeToSendData;
+            _TimeToGetData, _TimeToSendData, _MIPrice, _Option1, _Option2, _Option3, _ObjectsGroupsList;
 
         private string serverMessage = "";
         private string serverName;
@@ -214,6 +217,15 @@ namespace TelbebexUtilityCenter
         public string StringOption21 { get; set; } = "";
         public string StringOption22 { get; set; } = "";
         public string StringOption23 { get; set; } = "";
+        public string DocumentTypesList { get; set; } = "";
+        public MIOperation DocumentType { get; set; }
+        public MIPrices MIPrice { get; set; }
+        public string Option1 { get; set; } = "";
+        public string Option2 { get; set; } = "";
+        public string Option3 { get; set; } = "";
+        public string ObjectsGroupsList { get; set; } = "";
+        public string ObjectsGroupsIDList { get; set; } = "";
+        public bool IsSUPTOModeEnabled { get; set; }
 
         /// <summary>Called by the host once the saved settings are restored.</summary>
         public virtual void Init() { }
@@ -231,6 +243,12 @@ namespace TelbebexUtilityCenter
             string culture = GlobalData.GetApplicationProperty("Culture", "");
             if (culture.Length > 0)
                 Thread.CurrentThread.CurrentUICulture = new CultureInfo(culture);
+        }
+
+        /// <summary>The caption of a key in the server's translations (the key itself when it has none).</summary>
+        public string LocaleString(string key)
+        {
+            return GlobalData.GlobalTranslateManager[ToString()].Localize(key);
         }
 
         /// <summary>Shows or hides a setting in the grid, in the given order.</summary>

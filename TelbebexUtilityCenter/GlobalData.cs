@@ -18,7 +18,7 @@ namespace TelbebexUtilityCenter
     /// What the program shares with its servers: the warehouse, the settings file, translations
     /// and the lists that the settings grid offers for the OptionList settings.
     /// </summary>
-    public static class GlobalData
+    public static partial class GlobalData
     {
         public static WarehousePro WHPro { get; set; }
 
@@ -65,6 +65,16 @@ namespace TelbebexUtilityCenter
         public static DataSet ExecuteDataset(string sql, object[] parameters)
         {
             return WHPro.dbApp.ExecuteDataset(sql, parameters);
+        }
+
+        public static int ExecuteNonQuery(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteNonQuery(sql, parameters);
+        }
+
+        public static object ExecuteScalar(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteScalar(sql, parameters);
         }
 
         public static string GetApplicationProperty(string name, string defaultValue)

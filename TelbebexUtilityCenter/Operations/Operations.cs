@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Linq;
 using Telbebex.Data;
 using Telbebex.Setup;
 using static Telbebex.Common.CommonModule;
@@ -89,6 +90,16 @@ namespace Telbebex.Operations
                     default:
                         return 0;
                 }
+            }
+        }
+
+        /// <summary>The lines' total: quantities at their delivery prices when the operation receives goods, else at their sale prices.</summary>
+        public double SumToPay
+        {
+            get
+            {
+                string price = StoreSign > 0 && OperType != TOperType.otReturn ? "PriceIn" : "PriceOut";
+                return MIRound(OperationTable.AsEnumerable().Sum(r => r.Field<double>("Quantity") * r.Field<double>(price)), 2);
             }
         }
 

@@ -23,6 +23,7 @@ namespace TelbebexUtilityCenter.Operations
 
         public operations baseOperation { get; }
         public InvalidValue? InvalidData { get; private set; }
+        private (TPaymentType Type, double Sum)? payment;
 
         protected WarehouseProOperation(WarehousePro whPro, operations baseOperation)
         {
@@ -71,13 +72,20 @@ namespace TelbebexUtilityCenter.Operations
             return good != null && AddByID(Convert.ToInt32(good["ID"]), quantity);
         }
 
+        /// <summary>Has the operation paid by this payment type, for this sum, when it is saved.</summary>
+        public void Payment(TPaymentType type, double sum)
+        {
+            payment = (type, sum);
+        }
+
         public void Clear()
         {
             baseOperation.ClearOperation();
+            payment = null;
             InvalidData = null;
         }
 
-        /// <summary>Saves the operation, paid in cash for its total, and moves the store.</summary>
+        /// <summary>Saves the operation, paid as Payment set (else in cash for its total), and moves the store.</summary>
         public bool Save()
         {
             if (!baseOperation.Validate())
@@ -87,9 +95,9 @@ namespace TelbebexUtilityCenter.Operations
             }
             if (baseOperation.Options.HasPayment)
             {
-                string price = baseOperation.StoreSign > 0 && baseOperation.OperType != TOperType.otReturn ? "PriceIn" : "PriceOut";
                 baseOperation.InitPayment(true, baseOperation.GetSupposedNextAcct());
-                baseOperation.Payment.PaymentTable.Rows[0]["Qtty"] = MIRound(baseOperation.OperationTable.AsEnumerable().Sum(r => r.Field<double>("Quantity") * r.Field<double>(price)), 2);
+                baseOperation.Payment.PaymentTable.Rows[0]["Qtty"] = payment?.Sum ?? baseOperation.SumToPay;
+                baseOperation.Payment.PaymentTable.Rows[0]["Type"] = (int)(payment?.Type ?? TPaymentType.Cash);
             }
             InvalidData = null;
             return baseOperation.Save(true);

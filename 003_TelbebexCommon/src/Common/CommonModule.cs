@@ -26,6 +26,7 @@ namespace Telbebex.Common {
 			MSDE = 1, SQLDE = 1,
 			MySql = 2, MySQL = 2,
 			MSSQL = 3, SQLServer = 3, OleDb = 3, Files = 3,
+			SQLite = 4,
 			None = 10, Administrator = 11, Supervisor = 12, User = 13, ReadOnly = 14,
 		}
 
@@ -103,7 +104,8 @@ namespace Telbebex.Common {
 
 		/// <summary>A partner of the warehouse; the Display fields are the names printed on documents (the "2" columns).</summary>
 		public class TPartner {
-			public int ID, GroupID, PriceGroup;
+			public int ID, GroupID;
+			public GoodPriceGroup PriceGroup;
 			public PartnerType Type;
 			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", City = "", DisplayCity = "",
 				Address = "", DisplayAddress = "", Phone = "", DisplayPhone = "", Fax = "", email = "", TaxNo = "", Bulstat = "",
@@ -125,10 +127,13 @@ namespace Telbebex.Common {
 		}
 
 		/// <summary>The kind of a partner (partners.Type).</summary>
-		public enum PartnerType { Client = 0 }
+		public enum PartnerType { Client = 0, ctRetailBuyer = 0 }
 
 		/// <summary>The payment types as paymenttypes numbers them.</summary>
-		public enum TPaymentType { Cash = 1 }
+		public enum TPaymentType { Cash = 1, ptCashSumUp = 1, ptBank = 2, ptBankSumUp = 2 }
+
+		/// <summary>A partner's price group (partners.PriceGroup): level 1 sells at PriceOut1.</summary>
+		public enum GoodPriceGroup { pgLevel1 = 0 }
 
 		/// <summary>How a price revaluation changes the target price (by an amount, a factor or a percent).</summary>
 		public enum TRevaluation { SubtractAtFixedAmount = 0, AddAtFixedAmount = 1, MulInReverse = 2, Mul = 3, IncIn = 4, DecIn = 5, MulPerc = 6 }

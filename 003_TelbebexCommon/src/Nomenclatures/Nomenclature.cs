@@ -49,6 +49,17 @@ namespace Telbebex.Nomenclatures {
 			return INomenclature.SearchResultsType.rtFind;
 		}
 
+		/// <summary>Makes the record with this code (with byName, this name) the current one.</summary>
+		public INomenclature.SearchResultsType Find(string code, bool byName) {
+			Load(false);
+			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
+				if (Text(row, byName ? "Name" : "Code") == code) {
+					SetCurrent(row);
+					return INomenclature.SearchResultsType.rtFind;
+				}
+			return INomenclature.SearchResultsType.srtNone;
+		}
+
 		/// <summary>Makes the record with this name the current one.</summary>
 		public INomenclature.SearchResultsType QuickFind(string name) {
 			Load(false);
@@ -159,7 +170,7 @@ namespace Telbebex.Nomenclatures {
 				Address = Text(row, "Address"), DisplayAddress = Text(row, "Address2"), Phone = Text(row, "Phone"), DisplayPhone = Text(row, "Phone2"),
 				Fax = Text(row, "Fax"), email = Text(row, "eMail"), TaxNo = Text(row, "TaxNo"), Bulstat = Text(row, "Bulstat"),
 				BankName = Text(row, "BankName"), BankCode = Text(row, "BankCode"), BankAcct = Text(row, "BankAcct"), BankVATAcct = Text(row, "BankVATAcct"),
-				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = Whole(row, "PriceGroup"),
+				CardNumber = Text(row, "CardNumber"), Note1 = Text(row, "Note1"), Note2 = Text(row, "Note2"), PriceGroup = (GoodPriceGroup)Whole(row, "PriceGroup"),
 				Discount = Number(row, "Discount"), Type = (PartnerType)Whole(row, "Type"), GroupID = Whole(row, "GroupID"),
 				IsVeryUsed = Whole(row, "IsVeryUsed") != 0, Disabled = Whole(row, "Deleted") != 0,
 			};
@@ -168,7 +179,7 @@ namespace Telbebex.Nomenclatures {
 		private object[] Values(TPartner p) => new object[] { p.Code ?? "", p.Company ?? "", p.DisplayCompany ?? "", p.MOL ?? "", p.DisplayMOL ?? "",
 			p.City ?? "", p.DisplayCity ?? "", p.Address ?? "", p.DisplayAddress ?? "", p.Phone ?? "", p.DisplayPhone ?? "", p.Fax ?? "", p.email ?? "",
 			p.TaxNo ?? "", p.Bulstat ?? "", p.BankName ?? "", p.BankCode ?? "", p.BankAcct ?? "", p.BankVATAcct ?? "", p.CardNumber ?? "", p.Note1 ?? "",
-			p.Note2 ?? "", p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
+			p.Note2 ?? "", (int)p.PriceGroup, p.Discount, (int)p.Type, p.GroupID, p.IsVeryUsed ? 1 : 0, p.Disabled ? 1 : 0 };
 
 		/// <summary>Adds Partner as a new partner; it stays the current one unless clear is set.</summary>
 		public bool Add(bool clear) {
