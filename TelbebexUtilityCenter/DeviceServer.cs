@@ -97,7 +97,7 @@ namespace TelbebexUtilityCenter
             _ServerName, _ServerObject, _ServerPartner, _ServerType, _StartDate, _Started, _StartTime, _StartTypeGetData,
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
-            _TimeToGetData, _TimeToSendData, _MIPrice, _Option1, _Option2, _Option3, _ObjectsGroupsList;
+            _TimeToGetData, _TimeToSendData, _MIPrice, _Option1, _Option2, _Option3, _ObjectsGroupsList, _HTTPAddress, _UserPassword;
 
         private string serverMessage = "";
         private string serverName;

@@ -3,21 +3,14 @@ using System.Collections.Generic;
 using System.Data;
 using System.Xml.Serialization;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers;
 using System.Windows.Forms;
 
-using TelbebexUtilityCenter.SqlServer;
 using System.Web.Services;
-using OpenCartDataExchange.Database;
-using TranslatorService;
 using System.Web;
-using OpenCartDataExchange.UI.Messages;
-using TelbebexUtilityCenter.DeviceServer;
-using OpenCartDataExchange.Properties;
-using SmallAndSimpleSettingsClass;
+using static TelbebexUtilityCenter.DeviceServer;
 using System.Net.Sockets;
-using TelbebexUtilityCenter.Setup.StartupWithWindows;
 
 namespace OpenCartDataExchange
 {

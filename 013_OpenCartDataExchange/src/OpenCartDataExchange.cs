@@ -2,7 +2,7 @@ using System;
 using System.Linq;
 using System.Data;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers;
 using System.Collections.Generic;
 using System.Web;
