@@ -185,6 +185,12 @@ namespace TelbebexUtilityCenter
             string text;
             return TryLocalize(key, out text) ? text : key;
         }
+
+        /// <summary>The caption with its {0}, {1} … filled in.</summary>
+        public string Localize(string key, string[] arguments)
+        {
+            return string.Format(Localize(key), arguments);
+        }
     }
 
     /// <summary>Translations by server type name, made on first use.</summary>

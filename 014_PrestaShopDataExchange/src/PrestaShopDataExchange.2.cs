@@ -4,7 +4,7 @@ using System.Data;
 using System.Windows.Forms;
 using Telbebex.Common;
 using TelbebexUtilityCenter;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.Operations;
 using PrestaShopDataExchange.PrestaShopClient.Entities;
@@ -13,6 +13,8 @@ using PrestaShopDataExchange.PrestaShopClient.PrestaShopConnector.Authenticators
 using TPartner = Telbebex.Common.CommonModule.TPartner;
 using GoodPriceGroup = Telbebex.Common.CommonModule.GoodPriceGroup;
 using PartnerType = Telbebex.Common.CommonModule.PartnerType;
+using TDBAccessType = Telbebex.Common.CommonModule.TDBAccessType;
+using TPaymentType = Telbebex.Common.CommonModule.TPaymentType;
 
 namespace PrestaShopDataExchange
 {
@@ -321,9 +323,9 @@ namespace PrestaShopDataExchange
                     catch { }
                 }
 
-                // The condition is kept as written: a Find result other than srtNone leads to
-                // adding a new partner, and srtNone leads to editing the current one.
-                if (WHPro.partners.Find(partnerID) != Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
+                // A customer with no partner of that e-mail is added as a new partner; a found one
+                // is edited.
+                if (WHPro.partners.Find(partnerID) == Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
                 {
                     TPartner newPartner = new TPartner();
                     newPartner.Code = customer.id.ToString();
@@ -403,9 +405,9 @@ namespace PrestaShopDataExchange
         public void SaveCustomerAddress(address customerAddress)
         {
             // Partners are found by code, which SaveCustomer fills with the shop customer id; the
-            // edit runs only when Find returns srtNone, and then acts on WHPro.partners.Partner.
+            // found partner, WHPro.partners.Partner, is edited.
             if (WHPro.partners.Find(customerAddress.id_customer.ToString(), false)
-                == Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
+                != Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
             {
                 TPartner partner = new TPartner();
                 // partner refers to the same object as WHPro.partners.Partner, so each fallback
@@ -442,9 +444,8 @@ namespace PrestaShopDataExchange
             {
                 GetPartner(order);
 
-                // When the configured object is found, the code falls back to object 1, as
-                // written.
-                if (WHPro.objects.Find(ServerObject, false) != Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
+                // When the configured object is not found, object 1 is used.
+                if (WHPro.objects.Find(ServerObject, false) == Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
                     WHPro.objects.Find(1);
                 
                 // The DocNote "ID:<id>#Document:<reference>#" is the duplicate key; a sale or
@@ -574,7 +575,7 @@ namespace PrestaShopDataExchange
                 IsSUPTOModeEnabled = false;
                 GetPartner(order);
 
-                if (WHPro.objects.Find(ServerObject, false) != Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
+                if (WHPro.objects.Find(ServerObject, false) == Telbebex.Nomenclatures.INomenclature.SearchResultsType.srtNone)
                     WHPro.objects.Find(1);
 
                 SalesNote = string.Format("ID:{0}#Document:{1}#", order.id, order.reference);

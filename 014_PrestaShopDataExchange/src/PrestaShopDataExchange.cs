@@ -179,7 +179,7 @@ namespace PrestaShopDataExchange
                         }
                         catch (Exception ex)
                         {
-                            TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, TelbebexUtilityCenter.Json.JsonConvert.SerializeObject(psProduct));
+                            TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, Newtonsoft.Json.JsonConvert.SerializeObject(psProduct));
                             TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, ex);
                         }
                         // Stores the shop id on the catalogue product so later passes can find the
@@ -202,7 +202,7 @@ namespace PrestaShopDataExchange
                                 // row to 0 and the variant rows take their own quantities.
                                 if (noOptions == false)
                                 {
-                                    catalog.products[ind].quantity = 0;
+                                    product.quantity = 0;
                                 }
                             }
 
@@ -358,7 +358,7 @@ namespace PrestaShopDataExchange
             }
             catch (Exception ex)
             {
-                TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, TelbebexUtilityCenter.Json.JsonConvert.SerializeObject(newProducts));
+                TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, Newtonsoft.Json.JsonConvert.SerializeObject(newProducts));
                 TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, ex);
             }
             // Shop products are read again so that products created above are present for the
@@ -380,7 +380,7 @@ namespace PrestaShopDataExchange
                 {
 
                     ServerMessage = string.Format("Option Values {0} from {1}, Product {2}", i, catalog.products.Count, product.sku);
-                    catalog.products[i].prestashop_id = Convert.ToInt32(psProducts.FindLast(m => m.id_manufacturer == product.product_id).id);
+                    catalog.products[i].prestashop_id = Convert.ToInt32(psProducts.FindLast(m => m.id == product.product_id).id);
                     product = catalog.products[i];
                     List<PrestaShopDataExchange.Product_Option_Value> product_Option_Values = new List<Product_Option_Value>();
                     product_Option_Values = catalog.product_option_values.FindAll(m => m.product_id == product.product_id);
@@ -454,7 +454,7 @@ namespace PrestaShopDataExchange
                         }
                         catch (Exception ex)
                         {
-                            TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, TelbebexUtilityCenter.Json.JsonConvert.SerializeObject(product) + "\r\n" + ex.Message);
+                            TelbebexUtilityCenter.Managers.Logger.RegisterMessage(this, Newtonsoft.Json.JsonConvert.SerializeObject(product) + "\r\n" + ex.Message);
                         }
                     }
                 }
@@ -495,7 +495,7 @@ namespace PrestaShopDataExchange
                 {
                     Application.DoEvents();
                     PrestaShopDataExchange.Product product = catalog.products[i];
-                    catalog.products[i].prestashop_id = Convert.ToInt32(psProducts.FindLast(m => m.id_manufacturer == product.product_id).id);
+                    catalog.products[i].prestashop_id = Convert.ToInt32(psProducts.FindLast(m => m.id == product.product_id).id);
                     product = catalog.products[i];
                     List<PrestaShopClient.Entities.specific_price> specs = specificPrices.FindAll(m => m.id_product == product.prestashop_id);
                     if (specs.Count > 0)
@@ -591,7 +591,7 @@ namespace PrestaShopDataExchange
                                     PrestaShopClient.Entities.product psProduct = psProducts.FindLast(m => m.id == product.prestashop_id);
                                     PrestaShopClient.Entities.product_option_value psProductOptionValue = productOptionValues.FindLast(m => m.id_attribute_group == productOptionValue.option_key && m.name.value == option_value_description.name);
                                     PrestaShopClient.Entities.combination c = combinations.FindAll(m => m.id_product == stockAvailable.id_product).Find(m => m.id_product_attribute == stockAvailable.id_product_attribute);
-                                    if (psProductOptionValue != null && c != null)
+                                    if (psProductOptionValue != null && c != null && c.associations.product_option_values.Exists(v => v.id == psProductOptionValue.id))
                                     {
                                         quantity = productOptionValue.quantity;
                                     }

@@ -10,7 +10,7 @@ namespace Telbebex.Operations
     /// <summary>One line of an operation: a good, its quantity and prices.</summary>
     public class OperationData
     {
-        public string Location, Code, Barcode1, Catalog1, Name, Measure, Note;
+        public string Location, Code, Barcode1, Catalog1, Name, Measure, Note, Lot;
         public int GoodID, CurrencyID = 1;
         public double Quantity, Discount, PriceIn, PriceOut, VATValue, Ratio = 1, CurrencyRate = 1, StoreQuantity;
         public bool IsRecipe, IsFixedPrice;
@@ -157,9 +157,9 @@ namespace Telbebex.Operations
                 double priceIn = Convert.ToDouble(line["PriceIn"]), priceOut = Convert.ToDouble(line["PriceOut"]);
                 int goodID = Convert.ToInt32(line["GoodID"]);
                 dbApp.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VatIn, VatOut, " +
-                    "Discount, CurrencyID, CurrencyRate, Note, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                    "Discount, CurrencyID, CurrencyRate, Note, Date, UserRealTime, Lot) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
-                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note ? note : DocNote, DocDate, now);
+                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note && note.Length > 0 ? note : DocNote, DocDate, now, line["Lot"] as string ?? "");
                 if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ?", StoreSign * qtty, ObjectID, goodID) == 0)
                     dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, 1, ?)", ObjectID, goodID, StoreSign * qtty);
             }

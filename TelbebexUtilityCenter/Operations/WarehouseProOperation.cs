@@ -59,7 +59,7 @@ namespace TelbebexUtilityCenter.Operations
                 Quantity = quantity, VATValue = good.VATValue, StoreQuantity = good.Qtty,
                 PriceIn = receives && !double.IsNaN(price) ? price : good.PriceIn,
                 PriceOut = !receives && !double.IsNaN(price) ? price : good.PriceOut1,
-                Note = string.Join(" ", new[] { option1, option2, option3 }.Where(o => !string.IsNullOrEmpty(o))),
+                Lot = option1, Note = string.Join(" ", new[] { option2, option3 }.Where(o => !string.IsNullOrEmpty(o))),
             });
             return true;
         }

@@ -18,7 +18,7 @@ using static Telbebex.Common.CommonModule;
 namespace OpenCartDataExchange.Tests {
 	/// <summary>A warehouse of its own (a new MS SQL database through the stand-in) and the OpenCart bridge stand-in of .ci/services.</summary>
 	public static class Warehouse {
-		public const string Bridge = "http://127.0.0.1:8097", Key = "ockey";
+		public const string Bridge = "http://127.0.0.1:8130", Key = "ockey";
 		public static readonly string Server = Environment.GetEnvironmentVariable("TELBEBEX_TEST_SERVER") ?? "127.0.0.1,3307";
 		public static readonly string Folder = Path.Combine(Path.GetTempPath(), "whpro-opencart-" + Guid.NewGuid().ToString("N"));
 		public static readonly string Name = "ocwh_" + Guid.NewGuid().ToString("N").Substring(0, 8);

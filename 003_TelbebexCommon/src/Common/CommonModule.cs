@@ -109,7 +109,7 @@ namespace Telbebex.Common {
 			public PartnerType Type;
 			public string Code = "", Company = "", DisplayCompany = "", MOL = "", DisplayMOL = "", City = "", DisplayCity = "",
 				Address = "", DisplayAddress = "", Phone = "", DisplayPhone = "", Fax = "", email = "", TaxNo = "", Bulstat = "",
-				BankName = "", BankCode = "", BankAcct = "", BankVATAcct = "", CardNumber = "", Note1 = "", Note2 = "";
+				BankName = "", BankCode = "", BankAcct = "", BankVATAcct = "", CardNumber = "", Note1 = "", Note2 = "", Search = "";
 			public double Discount;
 			public bool IsVeryUsed, Disabled;
 		}
