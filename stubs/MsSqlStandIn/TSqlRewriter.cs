@@ -1,7 +1,7 @@
 // Part of the MS SQL Server stand-in: the T-SQL expressions that MariaDB writes differently, read
 // token by token so that they are found inside subqueries and function arguments too. TOP n
 // becomes LIMIT n, CAST(x AS nvarchar) CAST(x AS CHAR), CONVERT(type, x[, style]) a CAST or a
-// DATE_FORMAT, and '+' between strings CONCAT.
+// DATE_FORMAT, '+' between strings CONCAT, and SET IDENTITY_INSERT goes.
 using System.Collections.Generic;
 using System.Linq;
 using System.Text;
@@ -34,6 +34,9 @@ namespace MsSqlStandIn {
 		public static string Rewrite(string sql) {
 			int position = 0;
 			List<Node> statement = Parse(sql, ref position, out string tail);
+			// SET IDENTITY_INSERT t ON|OFF goes: MariaDB takes the ids an INSERT gives as they are.
+			for (int i = 0; i + 3 < statement.Count; i++)
+				if (statement[i].Upper == "SET" && statement[i + 1].Upper == "IDENTITY_INSERT") statement.RemoveRange(i--, 4);
 			Rewrite(statement, true);
 			return string.Concat(statement) + tail;
 		}

@@ -68,11 +68,15 @@ def matches(entity, field, condition):
     return value == condition
 
 
+def texts(name):
+    return "".join("<%s><language id=\"1\">%s</language></%s>" % (f, v, f) for f, v in (("name", name), ("description", ""), ("meta_description", "")))
+
+
 def seed():
     for resource, xml in (("languages", "<language><id>1</id><iso_code>en</iso_code></language>"),
                           ("languages", "<language><id>2</id><iso_code>bg</iso_code></language>"),
-                          ("categories", "<category><id>1</id><id_parent>0</id_parent><name><language id=\"1\">Root</language></name></category>"),
-                          ("categories", "<category><id>2</id><id_parent>1</id_parent><name><language id=\"1\">Home</language></name></category>")):
+                          ("categories", "<category><id>1</id><id_parent>0</id_parent>" + texts("Root") + "</category>"),
+                          ("categories", "<category><id>2</id><id_parent>1</id_parent>" + texts("Home") + "</category>")):
         add(resource, ET.fromstring(xml))
 
 

@@ -96,6 +96,22 @@ namespace PrestaShopDataExchange.Tests {
 			Assert.Equal("2", (string)Warehouse.Call("GET", "/orders/" + order).Descendants("current_state").Single());
 		}
 
+		[Fact]
+		public void ARebuildReplacesTheGoodsAndGroupsByTheShopsProductsAndCategories() {
+			int category = Warehouse.NewID(), product = Warehouse.NewID();
+			Warehouse.Call("POST", "/categories", $"<category><id>{category}</id><id_parent>2</id_parent><name><language id=\"1\">Fruit {category}</language></name>" +
+				"<description><language id=\"1\">Fresh</language></description><meta_description><language id=\"1\"></language></meta_description></category>");
+			Warehouse.Call("POST", "/products", $"<product><id>{product}</id><id_category_default>{category}</id_category_default><reference>RB{product}</reference><price>9</price>" +
+				$"<name><language id=\"1\">Plum {product}</language></name></product>");
+
+			Warehouse.Run(Import.Append(("BoolOption1", "True")).ToArray());
+			using (Database db = Warehouse.Open()) {
+				Assert.Equal(0, Convert.ToInt32(db.ExecuteScalar("SELECT COUNT(*) FROM operations")));
+				Assert.Equal($"Fruit {category} 3", string.Join(" ", db.ExecuteDataset("SELECT Name, LEN(Code) FROM goodsgroups WHERE ID = ?", category).Tables[0].Rows[0].ItemArray));
+				Assert.Equal($"Plum {product} 9 {category}", string.Join(" ", db.ExecuteDataset("SELECT Name, PriceOut1, GroupID FROM goods WHERE Code = ?", "RB" + product).Tables[0].Rows[0].ItemArray));
+			}
+		}
+
 		/// <summary>A shop order of two of the good, in the state "Awaiting bank wire payment" (10), of a customer with an address.</summary>
 		private static void Order(int good, int customer, int order, string email, string module) {
 			Warehouse.Call("POST", "/products", $"<product><id>{good}</id><reference>X{good}</reference><price>5</price></product>");
