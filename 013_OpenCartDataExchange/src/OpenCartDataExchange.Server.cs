@@ -40,7 +40,7 @@ namespace OpenCartDataExchange
         public OpenCartDataExchange()
         {
             _AutoStart = _Enabled = _ServerName = _ServerType = _Started = true;
-            _StartTypeSendData = _SendDataInterval = _HTTPAddress = _UserPassword = _GoodsGroupList = _DocumentTypesList = true;
+            _StartTypeSendData = _SendDataInterval = _HTTPAddress = _UserPassword = _DocumentTypesList = true;
             _StringOption0 = _StringOption1 = _BoolOption0 = _BoolOption1 = _BoolOption2 = _Option1 = _Option2 = _Option3 = _ObjectsGroupsList = true;
             SupportedInterfaces = new List<Interfaces> { Interfaces.HTTP };
             AssemblyVersion = Assembly.GetExecutingAssembly().GetName().ToString();
@@ -61,7 +61,10 @@ namespace OpenCartDataExchange
                 { "BoolOption0", "Independent options", "Независими опции" }, { "BoolOption1", "Only update", "Само обновяване" },
                 { "BoolOption2", "Only new products", "Само нови продукти" }, { "Option1", "Lot option", "Опция за партида" },
                 { "Option2", "Serial number option", "Опция за сериен номер" }, { "Option3", "Location option", "Опция за местоположение" },
+                { "GoodsGroupsIDList", "Goods groups (,1,2,)", "Групи стоки (,1,2,)" }, { "ObjectsGroupsIDList", "Object groups (,1,2,)", "Групи обекти (,1,2,)" },
             };
+            SetPropertyAttribute("GoodsGroupsIDList", 0, true);
+            SetPropertyAttribute("ObjectsGroupsIDList", 0, true);
             for (int i = 0; i < captions.GetLength(0); i++)
             {
                 GlobalData.GlobalTranslateManager[ToString()].en[captions[i, 0]] = captions[i, 1];

@@ -58,7 +58,7 @@ namespace PrestaShopDataExchange
         public PrestaShopDataExchange()
         {
             _AutoStart = _Enabled = _ServerName = _ServerType = _Started = true;
-            _StartTypeSendData = _SendDataInterval = _StartTypeGetData = _GetDataInterval = _HTTPAddress = _UserPassword = _GoodsGroupList = true;
+            _StartTypeSendData = _SendDataInterval = _StartTypeGetData = _GetDataInterval = _HTTPAddress = _UserPassword = true;
             _GoodsIDField = _GoodsIDField1 = _MIPrice = _DocumentType = _DocumentTypesList = _ServerObject = _OptionList = _OptionList1 = _GlobalExchangeFolder = true;
             _Option1 = _Option2 = _Option3 = _BoolOption0 = _BoolOption1 = _BoolOption3 = _BoolOption4 = true;
             DocumentTypes = new List<MIOperation> { MIOperation.mioInvoice, MIOperation.Order };
@@ -82,7 +82,9 @@ namespace PrestaShopDataExchange
                 { "BoolOption0", "Delete other combinations", "Изтриване на другите комбинации" }, { "BoolOption1", "Rebuild goods from the shop", "Нова номенклатура от магазина" },
                 { "BoolOption3", "Only new products", "Само нови продукти" }, { "BoolOption4", "Minimal quantity and weight", "Минимално количество и тегло" },
                 { "GoodsIDField1", "Reference field", "Поле за код" }, { "GoodsIDField", "Manufacturer field", "Поле за производител" },
+                { "GoodsGroupsIDList", "Goods groups (,1,2,)", "Групи стоки (,1,2,)" },
             };
+            SetPropertyAttribute("GoodsGroupsIDList", 0, true);
             for (int i = 0; i < captions.GetLength(0); i++)
             {
                 GlobalData.GlobalTranslateManager[ToString()].en[captions[i, 0]] = captions[i, 1];
