@@ -62,7 +62,7 @@ namespace TelbebexUtilityCenter
     /// <summary>A goods price column: PriceOut1 … PriceOut10 of the goods table.</summary>
     public enum MIPrices
     {
-        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10,
+        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10, PriceIn,
     }
 
     /// <summary>Goods columns that identify a good (GoodsIDField…); NoValue is "no column".</summary>
@@ -281,6 +281,12 @@ namespace TelbebexUtilityCenter
             string culture = GlobalData.GetApplicationProperty("Culture", "");
             if (culture.Length > 0)
                 Thread.CurrentThread.CurrentUICulture = new CultureInfo(culture);
+        }
+
+        /// <summary>The caption of a key in the server's translations (the key itself when it has none).</summary>
+        public string LocaleString(string key)
+        {
+            return GlobalData.GlobalTranslateManager[ToString()].Localize(key);
         }
 
         /// <summary>Shows or hides a setting in the grid, in the given order.</summary>

@@ -19,7 +19,7 @@ namespace TelbebexUtilityCenter
     /// What the program shares with its servers: the warehouse, the settings file, translations
     /// and the lists that the settings grid offers for the OptionList settings.
     /// </summary>
-    public static class GlobalData
+    public static partial class GlobalData
     {
         public static WarehousePro WHPro { get; set; }
 
@@ -115,7 +115,7 @@ namespace TelbebexUtilityCenter
             var data = new ECRReceipt();
             data.SourceDocs.Add(new ReceiptSource { OperType = queued.ReceiptType == MIReceiptType.Reversal ? CommonModule.TOperType.otReturn : CommonModule.TOperType.Sale });
             if (new HardwareWrapper(WHPro.dbApp, WHPro.config).PrintReceipt(cash, data, false) != CommonModule.PrintResult.OK) return false;
-            queued.USN = new UniqueSaleNumber(data);
+            queued.USN = data.Description is string usn && usn.Length > 0 ? new UniqueSaleNumber(data) : queued.USN ?? GenerateUSN(creator);
             queued.Status = ReceiptStatus.Printed;
             return true;
         }
@@ -128,6 +128,16 @@ namespace TelbebexUtilityCenter
         public static DataSet ExecuteDataset(string sql, object[] parameters)
         {
             return WHPro.dbApp.ExecuteDataset(sql, parameters);
+        }
+
+        public static int ExecuteNonQuery(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteNonQuery(sql, parameters);
+        }
+
+        public static object ExecuteScalar(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteScalar(sql, parameters);
         }
 
         public static string GetApplicationProperty(string name, string defaultValue)
@@ -261,6 +271,12 @@ namespace TelbebexUtilityCenter
         {
             string text;
             return TryLocalize(key, out text) ? text : key;
+        }
+
+        /// <summary>The caption with its {0}, {1} … filled in.</summary>
+        public string Localize(string key, string[] arguments)
+        {
+            return string.Format(Localize(key), arguments);
         }
     }
 

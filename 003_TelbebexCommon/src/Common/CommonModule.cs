@@ -26,6 +26,7 @@ namespace Telbebex.Common {
 			MSDE = 1, SQLDE = 1,
 			MySql = 2, MySQL = 2,
 			MSSQL = 3, SQLServer = 3, OleDb = 3, Files = 3,
+			SQLite = 4,
 			None = 10, Administrator = 11, Supervisor = 12, User = 13, ReadOnly = 14,
 		}
 
@@ -139,16 +140,17 @@ namespace Telbebex.Common {
 		}
 
 		/// <summary>The kind of a partner (partners.Type).</summary>
-		public enum PartnerType { Client = 0, Customer = 0 }
+		public enum PartnerType { Client = 0, Customer = 0, ctRetailBuyer = 0 }
 
 		/// <summary>The kind of a good (goods.Type).</summary>
 		public enum GoodType { Normal = 0, Product = 0 }
 
 		/// <summary>A partner's price group (partners.PriceGroup): group n sells at PriceOut(n + 1).</summary>
-		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0 }
+		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0, pgLevel1 = 0 }
 
 		/// <summary>The payment types as paymenttypes numbers them.</summary>
-		public enum TPaymentType { Cash = 1 }
+		public enum TPaymentType { Cash = 1, ptCashSumUp = 1, ptBank = 2, ptBankSumUp = 2 }
+
 
 		/// <summary>How a price revaluation changes the target price (by an amount, a factor or a percent).</summary>
 		public enum TRevaluation { SubtractAtFixedAmount = 0, AddAtFixedAmount = 1, MulInReverse = 2, Mul = 3, IncIn = 4, DecIn = 5, MulPerc = 6 }
