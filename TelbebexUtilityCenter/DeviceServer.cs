@@ -95,9 +95,11 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
+        public bool _FTPServerAddress, _FTPServerPort, _KIDField, _MultiDevice, _ObjectsGroupsList, _PartnerIDField, _PartnersGroupsList, _UserLogin, _UserPassword;
 
         private string serverMessage = "";
         private string serverName;
+        private string ftpServerPort = "";
 
         /// <summary>Code pages by the names that ServerEncoding takes.</summary>
         public static readonly Dictionary<string, int> EncodingDictionary = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase)
@@ -115,6 +117,8 @@ namespace TelbebexUtilityCenter
         public List<GoodIDFields> SupportedDatabaseIDFields { get; set; } = new List<GoodIDFields>();
         public List<FileTypes> FileTypes { get; set; } = new List<FileTypes>();
         public List<PropertyAttributes> AttributesList { get; set; } = new List<PropertyAttributes>();
+        /// <summary>The port FTPServerPort stands for while it is empty.</summary>
+        public string DefaultPort { get; set; } = "";
 
         // State.
         public bool Started { get; set; }
@@ -133,6 +137,7 @@ namespace TelbebexUtilityCenter
         public string ServerType { get { return ToString(); } }
         public bool AutoStart { get; set; }
         public bool Enabled { get; set; } = true;
+        public bool MultiDevice { get; set; }
         public Interfaces Interface { get; set; }
         public string ServerObject { get; set; } = "";
         public string ServerPartner { get; set; } = "";
@@ -141,6 +146,8 @@ namespace TelbebexUtilityCenter
         public string HTTPAddress { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
+        public string FTPServerAddress { get; set; } = "";
+        public string FTPServerPort { get { return string.IsNullOrEmpty(ftpServerPort) ? DefaultPort : ftpServerPort; } set { ftpServerPort = value; } }
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }
@@ -153,6 +160,11 @@ namespace TelbebexUtilityCenter
         public DateTime OnlyTimeToSendData { get; set; } = System.DateTime.Today;
         public string GoodsGroup { get; set; } = "";
         public string GoodsGroupsIDList { get; set; } = "";
+        public string PartnersGroupsIDList { get; set; } = "";
+        public string ObjectsGroupsIDList { get; set; } = "";
+        /// <summary>Columns of partners and goods that a server reads: the partner's code, a good's pack ratio.</summary>
+        public string PartnerIDField { get; set; } = "";
+        public string KIDField { get; set; } = "";
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";

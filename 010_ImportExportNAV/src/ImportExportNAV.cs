@@ -145,8 +145,8 @@ namespace ImportExportNAV
                     // IN receives the files this server writes for upload, and OUT receives the
                     // files downloaded from the ERP. The names describe the ERP side's point of
                     // view.
-                    folderToWrite = this.GlobalExchangeFolder + "\\IN";
-                    folderToWatch = this.GlobalExchangeFolder + "\\OUT";
+                    folderToWrite = Path.Combine(this.GlobalExchangeFolder, "IN");
+                    folderToWatch = Path.Combine(this.GlobalExchangeFolder, "OUT");
 
                     if (!Directory.Exists(folderToWrite))
                     {
@@ -325,9 +325,8 @@ namespace ImportExportNAV
 
                         SendDataTimer.Start();
                         break;
-                    // Once mode neither restarts the timer nor sets Tag until the exact date and
-                    // minute match. If the match never happens, the timer stays stopped without
-                    // being marked finished.
+                    // Once mode checks every minute until the exact date and minute match, then
+                    // marks the timer finished.
                     case StartTypes.Once: //once, at this date and time
                         if (DateTime.Now.ToString("dd/MM/yyyy HH:mm") == TimeToSendData.ToString("dd/MM/yyyy HH:mm"))
                         {
@@ -335,6 +334,7 @@ namespace ImportExportNAV
 
                             SendDataTimer.Tag = true;
                         }
+                        else SendDataTimer.Start();
                         break;
                     default:
                         break;
@@ -386,6 +386,7 @@ namespace ImportExportNAV
 
                             GetDataTimer.Tag = true;
                         }
+                        else GetDataTimer.Start();
                         break;
                     default:
                         break;

@@ -43,14 +43,14 @@ namespace ImportExportNAV
             using (Zip.ZipFile zip = new Zip.ZipFile())
             {
                 zip.SaveProgress += new EventHandler<Zip.SaveProgressEventArgs>(zip_SaveProgress);
-                foreach (string file in Directory.GetFiles(GlobalExchangeFolder + "\\" + folderToArchive))
+                foreach (string file in Directory.GetFiles(Path.Combine(GlobalExchangeFolder, folderToArchive)))
                 {
                     ext_file = Path.GetFileName(file);
-                    zip.AddFile(GlobalExchangeFolder + "\\" + folderToArchive + "\\" + ext_file).FileName = ext_file;
+                    zip.AddFile(Path.Combine(GlobalExchangeFolder, folderToArchive, ext_file)).FileName = ext_file;
                 }
-                if (!Directory.Exists(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive))
+                if (!Directory.Exists(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive)))
                 {
-                    Directory.CreateDirectory(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive);
+                    Directory.CreateDirectory(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive));
                 }
                 // An empty folder produces no zip. The archive subfolder is still created
                 // beforehand.
@@ -58,7 +58,7 @@ namespace ImportExportNAV
                 {
                     // The timestamp is precise to the second, so two archives made within the same
                     // second would target the same zip name.
-                    zip.Save(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive + "\\" + DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".zip");
+                    zip.Save(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive, DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".zip"));
                 }
             }
             WaitForZip();
@@ -479,7 +479,7 @@ namespace ImportExportNAV
         {
             // The files are archived before upload, so a local copy survives the deletion after
             // each upload.
-            this.MakeArchive("in");
+            this.MakeArchive("IN");
             if (this.Interface == Interfaces.FTPClient)
             {
                 if (this.CheckFTP())
@@ -697,10 +697,9 @@ namespace ImportExportNAV
                 if (opeartion != null)
                 {
                     double ratio = 1;
-                    // A return value of 0 from Find means the good was found, and its ratio then
-                    // converts distributor units into stock units. A good that is not found keeps
-                    // a ratio of 1.
-                    if (GlobalData.WHPro.goods.Find(order.ItemNoDistr, false) == 0)
+                    // When Find finds the good, its ratio converts distributor units into stock
+                    // units. A good that is not found keeps a ratio of 1.
+                    if (GlobalData.WHPro.goods.Find(order.ItemNoDistr, false) == Telbebex.Nomenclatures.INomenclature.SearchResultsType.rtFind)
                     {
                         ratio = GlobalData.WHPro.goods.Good.Ratio;
                     }

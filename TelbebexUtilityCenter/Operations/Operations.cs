@@ -148,7 +148,7 @@ namespace Telbebex.Operations
                 dbApp.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VatIn, VatOut, " +
                     "Discount, CurrencyID, CurrencyRate, Note, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
-                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note ? note : DocNote, DocDate, now);
+                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note && note.Length > 0 ? note : DocNote, DocDate, now);
                 if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ?", StoreSign * qtty, ObjectID, goodID) == 0)
                     dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, 1, ?)", ObjectID, goodID, StoreSign * qtty);
             }

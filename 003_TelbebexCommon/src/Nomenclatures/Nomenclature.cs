@@ -49,6 +49,18 @@ namespace Telbebex.Nomenclatures {
 			return INomenclature.SearchResultsType.rtFind;
 		}
 
+		/// <summary>Makes the record whose code or name is this text (with partial, starts with it) the current one.</summary>
+		public INomenclature.SearchResultsType Find(string text, bool partial) {
+			Load(false);
+			foreach (DataRow row in NomenclatureDataSet.Tables[0].Rows)
+				foreach (string value in new[] { row["Code"] as string ?? "", row.Table.Columns.Contains("Name") ? row["Name"] as string ?? "" : "" })
+					if (partial ? value.StartsWith(text, StringComparison.CurrentCultureIgnoreCase) : string.Equals(value, text, StringComparison.CurrentCultureIgnoreCase)) {
+						SetCurrent(row);
+						return INomenclature.SearchResultsType.rtFind;
+					}
+			return INomenclature.SearchResultsType.srtNone;
+		}
+
 		/// <summary>Makes the record with this name the current one.</summary>
 		public INomenclature.SearchResultsType QuickFind(string name) {
 			Load(false);
