@@ -20,9 +20,10 @@ namespace ImportExportNAV.Tests {
 		private static string[] Lines(string file) => File.ReadAllLines(file, Cp1251);
 		private static string[] Names(string folder) => Directory.GetFiles(folder).Select(Path.GetFileName).OrderBy(f => f, StringComparer.Ordinal).ToArray();
 
-		private static string[] FtpFolder(string name) {
+		/// <summary>A folder of the ERP's FTP server, emptied.</summary>
+		private static string FtpFolder(string name) {
 			foreach (string file in Directory.GetFiles(Path.Combine(Ftp, name))) File.Delete(file);
-			return new[] { Path.Combine(Ftp, name) };
+			return Path.Combine(Ftp, name);
 		}
 
 		/// <summary>An order file of the ERP: a header, then a line per good of each order (an empty code for a line of no good).</summary>
@@ -82,8 +83,8 @@ namespace ImportExportNAV.Tests {
 		[Fact]
 		public void OrdersAndSettingsAreTakenFromTheErpsFtpFolders() {
 			string folder = Warehouse.NewFolder();
-			WriteOrders(Path.Combine(FtpFolder("sent")[0], "OO00000000601.csv"), ("N-601", "G001", "4"));
-			File.WriteAllLines(Path.Combine(FtpFolder("out")[0], "nav.ini"), new[] { "[Distributor]", "Distributor No.=D77" });
+			WriteOrders(Path.Combine(FtpFolder("sent"), "OO00000000601.csv"), ("N-601", "G001", "4"));
+			File.WriteAllLines(Path.Combine(FtpFolder("out"), "nav.ini"), new[] { "[Distributor]", "Distributor No.=D77" });
 			Assert.True(Warehouse.Run(folder, 30, FtpAccount.Concat(new[] { ("StartTypeGetData", "StartProgram") }).ToArray()));
 
 			Assert.Equal(new[] { Order("N-601", "G001", 2) }, Orders("N-601"));
