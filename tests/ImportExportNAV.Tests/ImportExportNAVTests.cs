@@ -53,7 +53,10 @@ namespace ImportExportNAV.Tests {
 			Assert.Equal(new[] { "I1;G001;3800001;Кафе Арабика;PCS;1", "I1;G002;;Tea;PCS;1" }, Lines(Path.Combine(inFolder, Written[0])));
 			// Stock in packs of the good's ratio, which counts only up to 1.
 			Assert.Equal(new[] { $"I1;{Short};G001;G001;50", $"I1;{Short};G002;G002;12" }, Lines(Path.Combine(inFolder, Written[2])));
-			Assert.Equal(new[] { $"I1;K001;;9001;{Short};2;1;G001;;8;10;;;;77", $"I1;K001;;9001;{Short};2;2;G002;;3;3;;;;" }, Lines(Path.Combine(inFolder, Written[3])));
+			// The lines of a sale, numbered in the order they come (their date is the same).
+			string[][] sales = Lines(Path.Combine(inFolder, Written[3])).Select(l => l.Split(';')).OrderBy(f => f[7]).ToArray();
+			Assert.Equal(new[] { "1", "2" }, sales.Select(f => f[6]).OrderBy(n => n));
+			Assert.Equal(new[] { $"I1;K001;;9001;{Short};2;G001;;8;10;;;;77", $"I1;K001;;9001;{Short};2;G002;;3;3;;;;" }, sales.Select(f => string.Join(";", f.Where((_, i) => i != 6))));
 			using (var zip = ZipFile.Read(Directory.GetFiles(Path.Combine(folder, "Archive", "IN")).Single()))
 				Assert.Equal(Written, zip.EntryFileNames.OrderBy(f => f, StringComparer.Ordinal));
 		}
