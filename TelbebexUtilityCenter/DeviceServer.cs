@@ -107,7 +107,7 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
-        public bool _HTTPAddress, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
+        public bool _FTPServerAddress, _FTPServerPort, _HTTPAddress, _KIDField, _PartnerIDField, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
             _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
@@ -116,6 +116,7 @@ namespace TelbebexUtilityCenter
 
         private string serverMessage = "";
         private string serverName;
+        private string ftpServerPort = "";
 
         /// <summary>Code pages by the names that ServerEncoding takes.</summary>
         public static readonly Dictionary<string, int> EncodingDictionary = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase)
@@ -134,6 +135,8 @@ namespace TelbebexUtilityCenter
         public List<GoodIDFields> SupportedDatabaseIDFields { get; set; } = new List<GoodIDFields>();
         public List<FileTypes> FileTypes { get; set; } = new List<FileTypes>();
         public List<PropertyAttributes> AttributesList { get; set; } = new List<PropertyAttributes>();
+        /// <summary>The port FTPServerPort stands for while it is empty.</summary>
+        public string DefaultPort { get; set; } = "";
 
         // State.
         public bool Started { get; set; }
@@ -175,6 +178,8 @@ namespace TelbebexUtilityCenter
         public string UserPassword { get; set; } = "";
         /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
         public string PartnersGroupsIDList { get; set; } = "";
+        public string FTPServerAddress { get; set; } = "";
+        public string FTPServerPort { get { return string.IsNullOrEmpty(ftpServerPort) ? DefaultPort : ftpServerPort; } set { ftpServerPort = value; } }
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }
@@ -192,6 +197,9 @@ namespace TelbebexUtilityCenter
         public MIPrices MIPrice { get; set; } = MIPrices.PriceOut1;
         public MIPrices MIPrice1 { get; set; } = MIPrices.PriceOut1;
         public MIOperation DocumentType { get; set; }
+        /// <summary>Columns of partners and goods that a server reads: the partner's code, a good's pack ratio.</summary>
+        public string PartnerIDField { get; set; } = "";
+        public string KIDField { get; set; } = "";
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";

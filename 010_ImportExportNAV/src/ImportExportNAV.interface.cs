@@ -43,14 +43,14 @@ namespace ImportExportNAV
             using (Zip.ZipFile zip = new Zip.ZipFile())
             {
                 zip.SaveProgress += new EventHandler<Zip.SaveProgressEventArgs>(zip_SaveProgress);
-                foreach (string file in Directory.GetFiles(GlobalExchangeFolder + "\\" + folderToArchive))
+                foreach (string file in Directory.GetFiles(Path.Combine(GlobalExchangeFolder, folderToArchive)))
                 {
                     ext_file = Path.GetFileName(file);
-                    zip.AddFile(GlobalExchangeFolder + "\\" + folderToArchive + "\\" + ext_file).FileName = ext_file;
+                    zip.AddFile(Path.Combine(GlobalExchangeFolder, folderToArchive, ext_file)).FileName = ext_file;
                 }
-                if (!Directory.Exists(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive))
+                if (!Directory.Exists(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive)))
                 {
-                    Directory.CreateDirectory(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive);
+                    Directory.CreateDirectory(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive));
                 }
                 // An empty folder produces no zip. The archive subfolder is still created
                 // beforehand.
@@ -58,7 +58,7 @@ namespace ImportExportNAV
                 {
                     // The timestamp is precise to the second, so two archives made within the same
                     // second would target the same zip name.
-                    zip.Save(GlobalExchangeFolder + "\\" + ArchiveDirectory + "\\" + folderToArchive + "\\" + DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".zip");
+                    zip.Save(Path.Combine(GlobalExchangeFolder, ArchiveDirectory, folderToArchive, DateTime.Now.ToString("yyyyMMdd_HHmmss") + ".zip"));
                 }
             }
             WaitForZip();
@@ -479,7 +479,7 @@ namespace ImportExportNAV
         {
             // The files are archived before upload, so a local copy survives the deletion after
             // each upload.
-            this.MakeArchive("in");
+            this.MakeArchive("IN");
             if (this.Interface == Interfaces.FTPClient)
             {
                 if (this.CheckFTP())
