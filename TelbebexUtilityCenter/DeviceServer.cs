@@ -80,7 +80,11 @@ namespace TelbebexUtilityCenter
     }
 
     /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (not used), -1 (used) or both.</summary>
-    public enum Usability : byte { False = 0, NotUsedOnly = 0, Editable = 1, UsedOnly = 1, True = 2, All = 2 }
+    public enum Usability : byte
+    {
+        False = 0, NotUsedOnly = 0, Editable = 1, UsedOnly = 1, True = 2, All = 2,
+        NotUsed = 0, VeryUsed = 1, NotUsedAndVeryUsed = 2, NotUsedItems = 0, VeryUsedItems = 1, AndNonUsedAndVeryUsed = 2,
+    }
 
     /// <summary>A client of a server (a device or program that it serves).</summary>
     public class Client { }

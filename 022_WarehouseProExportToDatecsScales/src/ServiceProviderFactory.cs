@@ -1,4 +1,4 @@
-using Telbebex.Database;
+using Telbebex.Data;
 using System;
 using System.Windows.Forms;
 using Microsoft.Extensions.DependencyInjection;

@@ -1,4 +1,4 @@
-using Telbebex.Database;
+using Telbebex.Data;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.Managers.Wrappers;
@@ -419,7 +419,7 @@ namespace WarehouseProExportToDatecsScales
             }
             catch (Exception ex)
             {
-                Managers.Logger.RegisterMessage(this, ex);
+                Logger.RegisterMessage(this, ex);
                 // Rethrown after logging. From the timer handler it leaves the timer event; in
                 // StartWorking the outer catch stops the server.
                 throw ex;
@@ -521,7 +521,7 @@ namespace WarehouseProExportToDatecsScales
         /// </summary>
         private void Append(ref StringBuilder sb, object value)
         {
-            sb.Append(value);
+            sb.Append(Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture));
             sb.Append(delimiter);
         }
         private List<Item> PrepareItemData()
@@ -685,8 +685,8 @@ namespace WarehouseProExportToDatecsScales
             switch (StartTypeSendData)
             {
                 case StartTypes.OnlyOnTime:
-                    // Only the time of day is compared, so this fires every day at TimeToSendData.
-                    if (DateTime.Now.ToString("HH:mm:ss") == TimeToSendData.ToString("HH:mm:ss"))
+                    // Only the time of day is compared, so this fires every day at OnlyTimeToSendData.
+                    if (DateTime.Now.ToString("HH:mm:ss") == OnlyTimeToSendData.ToString("HH:mm:ss"))
                     {
                         ProcessExport();
                     }
@@ -745,7 +745,7 @@ namespace WarehouseProExportToDatecsScales
             /// Captured when the Item is created, so each item carries the time of its own export
             /// run.
             /// </summary>
-            public string ProducedDate { set; get; } = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss");
+            public string ProducedDate { set; get; } = DateTime.Now.ToString("yyyy/MM/dd HH:mm:ss", System.Globalization.CultureInfo.InvariantCulture);
             public int FreshnessDateFrom { get; set; } = 1;
             public int FreshnessDate { set; get; }
             public int ValidDateFrom { get; set; } = 2;

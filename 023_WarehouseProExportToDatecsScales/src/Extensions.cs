@@ -15,7 +15,7 @@ namespace WarehouseProExportToDatecsScales
         /// </summary>
         internal static void AppendField(this StringBuilder sb, object value)
         {
-            sb.Append(value);
+            sb.Append(System.Convert.ToString(value, System.Globalization.CultureInfo.InvariantCulture));
             sb.Append(delimiter);
         }
     }

@@ -399,7 +399,7 @@ namespace WarehouseProExportToDatecsScales
                             Application.DoEvents();
                         }
                         // Success is reported only after the description transfer completes.
-                        _serverLogManager.WindowsNotificationWithColorLog(MessageType.Error, _translateManager.GetTranslate("strSuccessfulExport"));
+                        _serverLogManager.WindowsNotificationWithColorLog(MessageType.OK, _translateManager.GetTranslate("strSuccessfulExport"));
                     }
                     if (countTries == 10)
                     {
@@ -696,7 +696,7 @@ namespace WarehouseProExportToDatecsScales
                 case StartTypes.OnlyTime:
                     // Exact match to the second, which relies on the one-second polling; a tick
                     // that skips that second misses that day's run.
-                    if (DateTime.Now.ToString("HH:mm:ss") == TimeToSendData.ToString("HH:mm:ss"))
+                    if (DateTime.Now.ToString("HH:mm:ss") == OnlyTimeToSendData.ToString("HH:mm:ss"))
                     {
                         ProcessExport();
                     }

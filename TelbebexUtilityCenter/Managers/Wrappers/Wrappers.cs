@@ -20,7 +20,8 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
     {
         void AddTranslate(string key, string en, string bg, string ru, string ro = null, string de = null);
         void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru = null, string ro = null, string de = null);
-        string GetTranslate(string key);
+        /// <summary>The key's caption, filled in with args where given.</summary>
+        string GetTranslate(string key, params object[] args);
     }
 
     /// <summary>Sets the state a server shows.</summary>
@@ -84,9 +85,10 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
             AddTranslate(key, en, bg, ru, ro, de);
         }
 
-        public string GetTranslate(string key)
+        public string GetTranslate(string key, params object[] args)
         {
-            return GlobalData.GlobalTranslateManager[server.ToString()].Localize(key);
+            string text = GlobalData.GlobalTranslateManager[server.ToString()].Localize(key);
+            return args == null || args.Length == 0 ? text : string.Format(text, args);
         }
 
         public void ChangeActiveState(ServerActiveState state)
