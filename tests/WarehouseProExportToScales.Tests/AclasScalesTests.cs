@@ -17,7 +17,7 @@ namespace WarehouseProExportToScales.Tests {
 		public void OnDemandItSendsTheWeighedGoodsOfTheChosenGroupsAndTheirNotes() {
 			string scale = Warehouse.NewScale(out string ip);
 			Warehouse.Start(Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnDemand"), ("IPAddress", ip),
-				("GoodsGroupList", "Meat;Fish;"), ("Usability", "NotUsedAndVeryUsed"), ("BoolOption1", "True")));
+				("GoodsGroupList", ",2,3,"), ("Usability", "NotUsedAndVeryUsed"), ("BoolOption1", "True")));
 
 			// The scale's PLUs are deleted first, then the PLUs and the four notes are sent.
 			Assert.Equal(new[] { "3 0", "0 0", "0 12", "0 13", "0 14", "0 28" }, File.ReadLines(Path.Combine(scale, "tasks.log")).Select(l => l.Substring(0, l.LastIndexOf(' '))));
@@ -38,10 +38,10 @@ namespace WarehouseProExportToScales.Tests {
 		[Fact]
 		public void TheChosenGroupsAndUsabilityPickTheGoods() {
 			foreach (var (groups, usability, codes) in new[] {
-				("Fish;", "NotUsedAndVeryUsed", new[] { "102" }),
-				("Meat;Fish;", "VeryUsed", new[] { "101" }),
-				("Meat;Fish;", "NotUsed", new[] { "102" }),
-				("Misc;Vegetables;", "NotUsedAndVeryUsed", new string[0]),
+				(",3,", "NotUsedAndVeryUsed", new[] { "102" }),
+				(",2,3,", "VeryUsed", new[] { "101" }),
+				(",2,3,", "NotUsed", new[] { "102" }),
+				("x,4,9", "NotUsedAndVeryUsed", new string[0]),
 			}) {
 				string scale = Warehouse.NewScale(out string ip);
 				Warehouse.Start(Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnDemand"), ("IPAddress", ip),
@@ -55,9 +55,9 @@ namespace WarehouseProExportToScales.Tests {
 			string daily = Warehouse.NewScale(out string dailyIp), once = Warehouse.NewScale(out string onceIp);
 			DateTime at = DateTime.Now.AddSeconds(2);
 			Warehouse.Start(
-				Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnTime"), ("IPAddress", dailyIp), ("GoodsGroupList", "Meat;"),
+				Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnTime"), ("IPAddress", dailyIp), ("GoodsGroupList", ",2,"),
 					("OnlyTimeToSendData", Warehouse.Setting(at.AddDays(-100))), ("TimeToSendData", Warehouse.Setting(at.AddHours(1)))),
-				Warehouse.ServerSection("2", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnceAtTime"), ("IPAddress", onceIp), ("GoodsGroupList", "Meat;"),
+				Warehouse.ServerSection("2", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnceAtTime"), ("IPAddress", onceIp), ("GoodsGroupList", ",2,"),
 					("TimeToSendData", Warehouse.Setting(at.AddSeconds(1)))));
 			try {
 				Assert.False(File.Exists(Path.Combine(daily, "0.txt")));

@@ -17,7 +17,7 @@ namespace WarehouseProExportToScales.Tests {
 		[Fact]
 		public void ManuallyItSendsTheWeighedGoodsOfTheChosenGroupsAndTheirNotes() {
 			string scale = Warehouse.NewScale(out string ip);
-			Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", ip, "Meat;Fish;").Append(("BoolOption1", "True")).ToArray()));
+			Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", ip, ",2,3,").Append(("BoolOption1", "True")).ToArray()));
 
 			Assert.Equal(new[] { "ping", "plu_clean", "ping", "plu_unicode", "ping", "exmsg", "ping" }, File.ReadLines(Path.Combine(scale, "commands.log")).Select(l => l.Split(' ')[0]));
 			Assert.Equal(new[] {
@@ -35,10 +35,10 @@ namespace WarehouseProExportToScales.Tests {
 		[Fact]
 		public void TheChosenGroupsAndUsabilityPickTheGoods() {
 			foreach (var (groups, usability, codes) in new[] {
-				("Fish;", "AndNonUsedAndVeryUsed", new[] { "102" }),
-				("Meat;Fish;", "VeryUsedItems", new[] { "101" }),
-				("Meat;Fish;", "NotUsedItems", new[] { "102" }),
-				("Misc;Vegetables;", "AndNonUsedAndVeryUsed", new string[0]),
+				(",3,", "AndNonUsedAndVeryUsed", new[] { "102" }),
+				(",2,3,", "VeryUsedItems", new[] { "101" }),
+				(",2,3,", "NotUsedItems", new[] { "102" }),
+				(",4,9,", "AndNonUsedAndVeryUsed", new string[0]),
 			}) {
 				string scale = Warehouse.NewScale(out string ip);
 				Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", ip, groups, usability)));
@@ -48,7 +48,7 @@ namespace WarehouseProExportToScales.Tests {
 
 		[Fact]
 		public void WithNoScaleAtTheAddressNothingIsSent() {
-			Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", "127.0.2.1", "Meat;")));
+			Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", "127.0.2.1", ",2,")));
 			Assert.Equal("Error: No connection to scales!", ServerHost.Servers.Single().ServerMessage);
 		}
 
@@ -57,9 +57,9 @@ namespace WarehouseProExportToScales.Tests {
 			string daily = Warehouse.NewScale(out string dailyIp), once = Warehouse.NewScale(out string onceIp);
 			DateTime at = DateTime.Now.AddSeconds(2);
 			Warehouse.Start(
-				Warehouse.ServerSection("1", Type, Settings("OnlyTime", dailyIp, "Meat;").Append(("OnlyTimeToSendData", Warehouse.Setting(at.AddDays(-100))))
+				Warehouse.ServerSection("1", Type, Settings("OnlyTime", dailyIp, ",2,").Append(("OnlyTimeToSendData", Warehouse.Setting(at.AddDays(-100))))
 					.Append(("TimeToSendData", Warehouse.Setting(at.AddHours(1)))).ToArray()),
-				Warehouse.ServerSection("2", Type, Settings("ExpectDay", onceIp, "Meat;").Append(("TimeToSendData", Warehouse.Setting(at.AddSeconds(1)))).ToArray()));
+				Warehouse.ServerSection("2", Type, Settings("ExpectDay", onceIp, ",2,").Append(("TimeToSendData", Warehouse.Setting(at.AddSeconds(1)))).ToArray()));
 			try {
 				Assert.False(File.Exists(Path.Combine(daily, "plu_unicode.txt")));
 				Assert.True(Warehouse.Arrives(Path.Combine(daily, "plu_unicode.txt")));

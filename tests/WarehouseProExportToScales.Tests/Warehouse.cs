@@ -17,7 +17,7 @@ namespace WarehouseProExportToScales.Tests {
 	/// The warehouse the scale servers export from: an application data folder of its own whose
 	/// App.config names a new MS SQL database (through the stand-in on the test MariaDB,
 	/// .ci/services), made by Configuration.CreateServerDatabase, with weighed goods in the groups
-	/// Meat (code 001) and Fish (002), and goods that no export takes. The scales are folders of
+	/// Meat (ID 2, code 001) and Fish (ID 3, code 002), and goods that no export takes. The scales are folders of
 	/// the SDK stand-ins (stubs/AclasSDK, stubs/ElSdk).
 	/// </summary>
 	public static class Warehouse {
