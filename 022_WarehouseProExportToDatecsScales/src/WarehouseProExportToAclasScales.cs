@@ -89,7 +89,7 @@ namespace WarehouseProExportToDatecsScales
             // Gives BoolOption1 its display name. When true, items on the scale are cleared before
             // upload.
             _translateManager.AddDataToGlobalTranslateManager("BoolOption1", "Delete items", "Изтриване на стоки", "Обнуление товаров", "Delete items", "Delete items");
-            SetPropertyAttribute("GoodsGroupList", Position++, true, false);
+            SetPropertyAttribute("GoodsGroupsIDList", Position++, true, false);
             SetPropertyAttribute("Usability", Position++, true, false);
         }
 

@@ -89,7 +89,7 @@ namespace WarehouseProExportToDatecsScales
             SetPropertyAttribute("IPAddress", PropertyPosition++, true, false);
             SetPropertyAttribute("BoolOption1", PropertyPosition++, true, false);
             _translateManager.AddDataToGlobalTranslateManager("BoolOption1", "Delete items", "Изтриване на стоки", "Обнуление товаров", "Delete items", "Delete items");
-            SetPropertyAttribute("GoodsGroupList", PropertyPosition++, true, false);
+            SetPropertyAttribute("GoodsGroupsIDList", PropertyPosition++, true, false);
             SetPropertyAttribute("Usability", PropertyPosition++, true, false);
         }
 

@@ -3,6 +3,7 @@ using System.IO;
 using System.Linq;
 using System.Text;
 using TelbebexUtilityCenter;
+using TelbebexUtilityCenter.PropertyGridExt;
 using Xunit;
 
 namespace WarehouseProExportToScales.Tests {
@@ -17,7 +18,7 @@ namespace WarehouseProExportToScales.Tests {
 		public void OnDemandItSendsTheWeighedGoodsOfTheChosenGroupsAndTheirNotes() {
 			string scale = Warehouse.NewScale(out string ip);
 			Warehouse.Start(Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnDemand"), ("IPAddress", ip),
-				("GoodsGroupList", ",2,3,"), ("Usability", "NotUsedAndVeryUsed"), ("BoolOption1", "True")));
+				("GoodsGroupsIDList", ",2,3,"), ("Usability", "NotUsedAndVeryUsed"), ("BoolOption1", "True")));
 
 			// The scale's PLUs are deleted first, then the PLUs and the four notes are sent.
 			Assert.Equal(new[] { "3 0", "0 0", "0 12", "0 13", "0 14", "0 28" }, File.ReadLines(Path.Combine(scale, "tasks.log")).Select(l => l.Substring(0, l.LastIndexOf(' '))));
@@ -45,8 +46,10 @@ namespace WarehouseProExportToScales.Tests {
 			}) {
 				string scale = Warehouse.NewScale(out string ip);
 				Warehouse.Start(Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnDemand"), ("IPAddress", ip),
-					("GoodsGroupList", groups), ("Usability", usability)));
+					("GoodsGroupsIDList", groups), ("Usability", usability)));
 				Assert.Equal(codes, Read(scale, 0).Skip(1).Select(l => l.Split('\t')[1]));
+				// The grid shows the list the export reads.
+				Assert.NotNull(new ServerSettingsView(ServerHost.Servers.Single()).GetProperties()["GoodsGroupsIDList"]);
 			}
 		}
 
@@ -55,9 +58,9 @@ namespace WarehouseProExportToScales.Tests {
 			string daily = Warehouse.NewScale(out string dailyIp), once = Warehouse.NewScale(out string onceIp);
 			DateTime at = DateTime.Now.AddSeconds(2);
 			Warehouse.Start(
-				Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnTime"), ("IPAddress", dailyIp), ("GoodsGroupList", ",2,"),
+				Warehouse.ServerSection("1", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnTime"), ("IPAddress", dailyIp), ("GoodsGroupsIDList", ",2,"),
 					("OnlyTimeToSendData", Warehouse.Setting(at.AddDays(-100))), ("TimeToSendData", Warehouse.Setting(at.AddHours(1)))),
-				Warehouse.ServerSection("2", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnceAtTime"), ("IPAddress", onceIp), ("GoodsGroupList", ",2,"),
+				Warehouse.ServerSection("2", Type, ("AutoStart", "True"), ("StartTypeSendData", "OnlyOnceAtTime"), ("IPAddress", onceIp), ("GoodsGroupsIDList", ",2,"),
 					("TimeToSendData", Warehouse.Setting(at.AddSeconds(1)))));
 			try {
 				Assert.False(File.Exists(Path.Combine(daily, "0.txt")));

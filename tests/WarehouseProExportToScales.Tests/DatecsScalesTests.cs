@@ -2,6 +2,7 @@ using System;
 using System.IO;
 using System.Linq;
 using TelbebexUtilityCenter;
+using TelbebexUtilityCenter.PropertyGridExt;
 using TelbebexUtilityCenter.Managers;
 using Xunit;
 
@@ -11,7 +12,7 @@ namespace WarehouseProExportToScales.Tests {
 		private const string Type = "WarehouseProExportToDatecsScales.WarehouseProExportToDatecsScales";
 
 		private static (string, string)[] Settings(string startType, string ip, string groups, string usability = "AndNonUsedAndVeryUsed") => new[] {
-			("AutoStart", "True"), ("StartTypeSendData", startType), ("IPAddress", ip), ("GoodsGroupList", groups), ("Usability", usability),
+			("AutoStart", "True"), ("StartTypeSendData", startType), ("IPAddress", ip), ("GoodsGroupsIDList", groups), ("Usability", usability),
 		};
 
 		[Fact]
@@ -43,6 +44,8 @@ namespace WarehouseProExportToScales.Tests {
 				string scale = Warehouse.NewScale(out string ip);
 				Warehouse.Start(Warehouse.ServerSection("1", Type, Settings("Manually", ip, groups, usability)));
 				Assert.Equal(codes, File.ReadAllLines(Path.Combine(scale, "plu_unicode.txt")).Skip(1).Select(l => l.Split('\t')[0]));
+				// The grid shows the list the export reads.
+				Assert.NotNull(new ServerSettingsView(ServerHost.Servers.Single()).GetProperties()["GoodsGroupsIDList"]);
 			}
 		}
 
