@@ -101,7 +101,7 @@ namespace WooCommerceDataExchange.Startup
             _translateManager.AddDataToGlobalTranslateManager("OptionList3","New items state","Статус на нови стоки","Статус новых товаров", "New items state", "New items state");
             SetPropertyAttribute("GoodsIDField", nextPosition++, true, false);
             SetPropertyAttribute("ObjectsGroupsList", nextPosition++, exchangeIsEnabled && exchangeWay == Models.EExchangeWay.Mi2Site, false);
-            SetPropertyAttribute("GoodsGroupList", nextPosition++, exchangeIsEnabled && exchangeWay == Models.EExchangeWay.Mi2Site, false);
+            SetPropertyAttribute("GoodsGroupsIDList", nextPosition++, exchangeIsEnabled && exchangeWay == Models.EExchangeWay.Mi2Site, false);
             SetPropertyAttribute("DocumentTypesList", nextPosition++, exchangeIsEnabled && exchangeWay == Models.EExchangeWay.Mi2Site, false);
             _translateManager.AddDataToGlobalTranslateManager("DocumentTypesList", "Data for updating","Данни за актуализиране", "Данные для обновления", "Data for updating", "Datele pentru actualizarea");
             SetPropertyAttribute("StringOption0", nextPosition++, exchangeIsEnabled && exchangeWay == Models.EExchangeWay.Mi2Site, false);
