@@ -110,6 +110,7 @@ namespace TelbebexUtilityCenter
         public string AssemblyVersion { get; set; }
         public bool LicenseRequired { get; set; }
         public bool ExtendedLicenseRequired { get; set; }
+        public bool WarehouseRequired { get; set; }
         public List<Interfaces> SupportedInterfaces { get; set; } = new List<Interfaces>();
         public List<MIOperation> DocumentTypes { get; set; } = new List<MIOperation>();
         public List<GoodIDFields> SupportedDatabaseIDFields { get; set; } = new List<GoodIDFields>();
@@ -118,6 +119,7 @@ namespace TelbebexUtilityCenter
 
         // State.
         public bool Started { get; set; }
+        public bool Active { get; set; }
         public ServerActiveState ServerActiveState { get; set; }
 
         /// <summary>The server's last message; each one goes to the log.</summary>

@@ -178,7 +178,7 @@ namespace WarehouseProCRPTConnector
                 port = 8082;
             }
 
-            m_listener = new Listener(_serverLogManager, new CRPTContext(_serverLogManager, ServerName.ToLower().Contains("debug"), new CRPTClient(_serverLogManager, StringOption1, _isCompany, StringOption2, StringOption3, StringOption4)), port);
+            m_listener = new Listener(_serverLogManager, new CRPTContext(_serverLogManager, ServerName.ToLower().Contains("debug"), new CRPTClient(_serverLogManager, StringOption1, _isCompany, StringOption2, StringOption3, StringOption4) { Address = HTTPAddress }), port);
             m_listener.UseHttps = false;
             return true;
         }

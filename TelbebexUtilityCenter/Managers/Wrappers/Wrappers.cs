@@ -12,6 +12,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
         void WindowsNotificationWithColorLog(MessageType type, string text, bool advancedOnly = false);
         void WindowsNotificationWithAdvancedLog(string text);
         void WriteHtmlArea(MessageType type, string text, bool advancedOnly = true);
+        void WriteHtmlArea(string text, bool advancedOnly = true);
         void WriteException(Exception exception, bool notify = false);
     }
 
@@ -60,6 +61,11 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
         public void WriteHtmlArea(MessageType type, string text, bool advancedOnly = true)
         {
             if (!advancedOnly || AdvancedMode) WriteMessageWithColor(type, text);
+        }
+
+        public void WriteHtmlArea(string text, bool advancedOnly = true)
+        {
+            WriteHtmlArea(MessageType.Info, text, advancedOnly);
         }
 
         public void WriteException(Exception exception, bool notify = false)

@@ -1,4 +1,4 @@
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 
 namespace WarehouseProCRPTConnector.Application.Models.CRPT
 {
