@@ -147,6 +147,7 @@ namespace TelbebexUtilityCenter
 
         /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
         public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;
+        public bool Active { get; set; }
         public ServerActiveState ServerActiveState { get; set; }
 
         /// <summary>The server's last message; each one goes to the log.</summary>
