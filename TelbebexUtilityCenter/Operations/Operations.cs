@@ -11,6 +11,8 @@ namespace Telbebex.Operations
     {
         public string Location, Code, Barcode1, Catalog1, Name, Measure, Note;
         public int GoodID, CurrencyID = 1;
+        /// <summary>The lot the line takes or brings (store.LotID); 0: none in particular.</summary>
+        public int LotID;
         public double Quantity, Discount, PriceIn, PriceOut, VATValue, Ratio = 1, CurrencyRate = 1, StoreQuantity;
         public bool IsRecipe, IsFixedPrice;
         public DateTime ProductionDate, EndDate;
@@ -147,13 +149,13 @@ namespace Telbebex.Operations
             {
                 double qtty = Convert.ToDouble(line["Quantity"]), vat = Convert.ToDouble(line["VATValue"]);
                 double priceIn = Convert.ToDouble(line["PriceIn"]), priceOut = Convert.ToDouble(line["PriceOut"]);
-                int goodID = Convert.ToInt32(line["GoodID"]);
+                int goodID = Convert.ToInt32(line["GoodID"]), lotID = Convert.ToInt32(line["LotID"]);
                 dbApp.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VatIn, VatOut, " +
-                    "Discount, CurrencyID, CurrencyRate, Note, SrcDocID, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                    "Discount, CurrencyID, CurrencyRate, LotID, Note, SrcDocID, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
-                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note && note.Length > 0 ? note : DocNote, DocSourceNumber[0], DocDate, now);
-                if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ?", StoreSign * qtty, ObjectID, goodID) == 0)
-                    dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, 1, ?)", ObjectID, goodID, StoreSign * qtty);
+                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], lotID, line["Note"] is string note && note.Length > 0 ? note : DocNote, DocSourceNumber[0], DocDate, now);
+                if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ? AND (? = 0 OR LotID = ?)", StoreSign * qtty, ObjectID, goodID, lotID, lotID) == 0)
+                    dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, ?, ?)", ObjectID, goodID, lotID > 0 ? lotID : 1, StoreSign * qtty);
             }
             if (Options.HasPayment)
                 foreach (DataRow payment in Payment.PaymentTable.Rows)

@@ -1,0 +1,49 @@
+using System.Windows.Forms.Integration;
+using System.Windows.Threading;
+using SelnoLor.Properties;
+using SelnoLor.Views;
+using TelbebexUtilityCenter;
+
+namespace SelnoLor
+{
+    /// <summary>
+    /// The Ozon postings manager as a server of the Utility Center: its start opens the manager's
+    /// window on the warehouse and on the Ozon seller account of its settings (HTTPAddress: the
+    /// Seller API's address, UserLogin: Client-Id, UserPassword: Api-Key); closing it stops the server.
+    /// </summary>
+    public class PostingManagerServer : DeviceServer
+    {
+        private readonly Dispatcher dispatcher = Dispatcher.CurrentDispatcher;
+        private PostingManagerWindow window;
+
+        public PostingManagerServer()
+        {
+            _AutoStart = _Started = _HTTPAddress = _UserLogin = _UserPassword = true;
+            HTTPAddress = Settings.OzonApiUrl;
+        }
+
+        public override void StartWorking()
+        {
+            GlobalData.WHProInit(false);
+            Settings.OzonApiUrl = HTTPAddress;
+            Settings.ClientId = UserLogin;
+            Settings.ApiKey = UserPassword;
+            dispatcher.Invoke(() =>
+            {
+                window = new PostingManagerWindow();
+                ElementHost.EnableModelessKeyboardInterop(window);
+                window.Closed += (sender, e) => Started = false;
+                window.Show();
+            });
+            Started = true;
+        }
+
+        public override void StopWorking()
+        {
+            dispatcher.Invoke(() => window?.Close());
+            Started = false;
+        }
+
+        public override string ToString() => "Ozon Posting Manager";
+    }
+}
