@@ -699,6 +699,8 @@ namespace SelnoLor.ViewModels
                         {
                             UIHelper.ShowMessage("Не удалось добавить Партнера в Склад Про");
                             LogHelper.WriteLog($"Не удалось добавить Партнера в Склад Про ({SelectedPosting.Customer})");
+                            LoadMsg = string.Empty;
+                            IsLoading = false;
                         }
                     }
                     else
