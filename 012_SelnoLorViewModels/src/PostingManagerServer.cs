@@ -25,6 +25,8 @@ namespace SelnoLor
         public override void StartWorking()
         {
             GlobalData.WHProInit(false);
+            // The warehouse's own settings from its database, such as whether it keeps lots.
+            GlobalData.WHPro.config.Load(GlobalData.WHPro.dbApp);
             Settings.OzonApiUrl = HTTPAddress;
             Settings.ClientId = UserLogin;
             Settings.ApiKey = UserPassword;
