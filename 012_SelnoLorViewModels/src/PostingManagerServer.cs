@@ -1,3 +1,4 @@
+using System;
 using System.Windows.Forms.Integration;
 using System.Windows.Threading;
 using SelnoLor.Properties;
@@ -14,7 +15,9 @@ namespace SelnoLor
     public class PostingManagerServer : DeviceServer
     {
         private readonly Dispatcher dispatcher = Dispatcher.CurrentDispatcher;
-        private PostingManagerWindow window;
+        // The window is held by its Close alone: a field of a window type would keep the server's
+        // type from loading where WPF is missing, and with it the other servers of the program.
+        private Action closeWindow;
 
         public PostingManagerServer()
         {
@@ -30,20 +33,23 @@ namespace SelnoLor
             Settings.OzonApiUrl = HTTPAddress;
             Settings.ClientId = UserLogin;
             Settings.ApiKey = UserPassword;
-            dispatcher.Invoke(() =>
-            {
-                window = new PostingManagerWindow();
-                ElementHost.EnableModelessKeyboardInterop(window);
-                window.Closed += (sender, e) => Started = false;
-                window.Show();
-            });
+            dispatcher.Invoke(ShowWindow);
             Started = true;
         }
 
         public override void StopWorking()
         {
-            dispatcher.Invoke(() => window?.Close());
+            dispatcher.Invoke(() => closeWindow?.Invoke());
             Started = false;
+        }
+
+        private void ShowWindow()
+        {
+            var window = new PostingManagerWindow();
+            ElementHost.EnableModelessKeyboardInterop(window);
+            window.Closed += (sender, e) => Started = false;
+            closeWindow = window.Close;
+            window.Show();
         }
 
         public override string ToString() => "Ozon Posting Manager";

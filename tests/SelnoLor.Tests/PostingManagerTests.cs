@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.IO;
 using System.Linq;
 using SelnoLor.Facades;
 using SelnoLor.Helper;
@@ -143,6 +144,18 @@ namespace SelnoLor.Tests {
 			} finally {
 				WorkMethod(Configuration.TWorkMethod.NoLotsAveragePrice);
 			}
+		}
+
+		[Fact]
+		public void TheProgramLoadsTheServerWithItsSellersSettings() {
+			string file = Path.Combine(Warehouse.Folder, "UtilityCenter.config");
+			File.WriteAllText(file, "<UtilityCenter><Server Id=\"1\" Type=\"SelnoLor.PostingManagerServer\"><Setting Name=\"HTTPAddress\" Value=\"http://127.0.0.1:8112\"/>" +
+				"<Setting Name=\"UserLogin\" Value=\"seller\"/></Server></UtilityCenter>");
+			GlobalData.Config = new UtilityCenterConfig(file);
+			ServerHost.Servers.Clear();
+			ServerHost.LoadServers(AppDomain.CurrentDomain.BaseDirectory);
+			DeviceServer server = Assert.Single(ServerHost.Servers);
+			Assert.Equal(("Ozon Posting Manager", "http://127.0.0.1:8112", "seller"), (server.ToString(), server.HTTPAddress, server.UserLogin));
 		}
 
 		[Fact]
