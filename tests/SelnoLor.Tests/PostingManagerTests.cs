@@ -20,12 +20,12 @@ namespace SelnoLor.Tests {
 		private static string Rows(Database db, string sql, params object[] parameters) =>
 			string.Join("; ", db.ExecuteDataset(sql, parameters).Tables[0].Rows.Cast<DataRow>().Select(r => string.Join(" ", r.ItemArray)));
 
-		/// <summary>A posting of one product from a stock of 5, sold in the warehouse with this delivery cost; its sale's number.</summary>
-		private static (string number, int good, int acct) Sold(string status, string delivery, double qtty = 2) {
+		/// <summary>A posting of 2 of a good in stock 5 sold in the warehouse with this delivery cost: its number, the good and the sale's number.</summary>
+		private static (string number, int good, int acct) Sold(string status, string delivery) {
 			Warehouse.NewSeller();
 			string name = Unique("Vase");
 			int good = Warehouse.Good(name, 5);
-			string number = Warehouse.Posting(status, DateTime.Now, "Ivan Petrov", (name, qtty, 300, 45));
+			string number = Warehouse.Posting(status, DateTime.Now, "Ivan Petrov", (name, 2, 300, 45));
 			PostingInfo posting = Warehouse.Get(number);
 			posting.Delivery_price = delivery;
 			if (posting.WhPartnerRow == null) Assert.True(DbHelper.AddPartnerToDB(posting) > 0);
