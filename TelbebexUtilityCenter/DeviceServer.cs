@@ -134,6 +134,8 @@ namespace TelbebexUtilityCenter
 
         // State.
         public bool Started { get; set; }
+        /// <summary>Whether the started server is at work (its window open, its connection made).</summary>
+        public bool Active { get; set; }
 
         /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
         public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;

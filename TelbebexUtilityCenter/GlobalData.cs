@@ -189,7 +189,7 @@ namespace TelbebexUtilityCenter
             }
         }
 
-        public void LoadGoods(bool reload)
+        public void LoadGoods(bool reload = true)
         {
             goods.Load(reload);
         }

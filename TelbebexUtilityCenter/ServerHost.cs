@@ -15,7 +15,7 @@ namespace TelbebexUtilityCenter
     public static class ServerHost
     {
         // DeviceServer properties that describe the server or its state, not its settings.
-        private static readonly string[] NotSettings = { "ServerId", "ServerType", "ServerTypeID", "AssemblyVersion", "LicenseRequired", "ExtendedLicenseRequired", "WarehouseRequired", "Started", "ServerActiveState", "ServerMessage" };
+        private static readonly string[] NotSettings = { "ServerId", "ServerType", "ServerTypeID", "AssemblyVersion", "LicenseRequired", "ExtendedLicenseRequired", "WarehouseRequired", "Started", "Active", "ServerActiveState", "ServerMessage" };
 
         public static List<Type> ServerTypes { get; } = new List<Type>();
         public static List<DeviceServer> Servers { get; } = new List<DeviceServer>();

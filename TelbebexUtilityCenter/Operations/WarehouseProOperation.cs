@@ -71,6 +71,18 @@ namespace TelbebexUtilityCenter.Operations
             return true;
         }
 
+        /// <summary>
+        /// Adds a line of the good with this ID bought at priceIn and sold at priceOut; the price the
+        /// operation is paid at is less a discount in percent.
+        /// </summary>
+        public bool AddByID(int goodID, double quantity, double priceIn, double discount, double priceOut)
+        {
+            bool receives = baseOperation.StoreSign > 0 && baseOperation.OperType != TOperType.otReturn;
+            if (!AddByID(goodID, quantity, receives ? priceIn : priceOut, discount)) return false;
+            baseOperation.OperationTable.Rows[RowCount - 1][receives ? "PriceOut" : "PriceIn"] = receives ? priceOut : priceIn;
+            return true;
+        }
+
         /// <summary>Adds a line of the good with this code at its own price.</summary>
         public bool AddByCode(string code, double quantity)
         {
@@ -102,6 +114,13 @@ namespace TelbebexUtilityCenter.Operations
             InvalidData = null;
             return baseOperation.Save(true);
         }
+    }
+
+    /// <summary>A location of the warehouse as a server offers it for choosing.</summary>
+    public class WhObject
+    {
+        public int Id { get; set; }
+        public string Name { get; set; }
     }
 
     public class DeliveryOperation : WarehouseProOperation

@@ -140,7 +140,7 @@ namespace Telbebex.Common {
 		public enum PartnerType { Client = 0, Customer = 0 }
 
 		/// <summary>The kind of a good (goods.Type).</summary>
-		public enum GoodType { Normal = 0, Product = 0 }
+		public enum GoodType { Normal = 0, Product = 0, gtNormal = 0, gtService = 1 }
 
 		/// <summary>A partner's price group (partners.PriceGroup): group n sells at PriceOut(n + 1).</summary>
 		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0 }

@@ -142,12 +142,18 @@ namespace Telbebex.Nomenclatures {
 			g.PriceOut1, g.PriceOut2, g.PriceOut3, g.PriceOut4, g.PriceOut5, g.PriceOut6, g.PriceOut7, g.PriceOut8, g.PriceOut9, g.PriceOut10,
 			g.MinQtty, g.NominalQtty, g.VATGroupID, g.GroupID, (int)g.Type, g.IsRecipe ? 1 : 0, g.IsVeryUsed ? 1 : 0, g.Discontinued ? 1 : 0 };
 
-		/// <summary>Adds Good as a new good; it stays the current one unless clear is set.</summary>
-		public bool Add(bool clear = false) {
+		/// <summary>
+		/// Adds Good as a new good, which then is the current one with its new ID: the servers read
+		/// it after Add(false) and after Add(true) (016) alike, so the flag changes nothing.
+		/// </summary>
+		public bool Add(bool unused = false) {
 			int id = Insert(string.Join(", ", Columns), Values(Good));
-			if (clear) Good = default(TGood); else Find(id);
+			Find(id);
 			return id > 0;
 		}
+
+		/// <summary>Whether Good can be saved: it has a name.</summary>
+		public bool Validate() => !string.IsNullOrWhiteSpace(Good.Name);
 
 		/// <summary>Reads the goods of a group (0: all) with their stock in one location.</summary>
 		public void Load(long objectID, long groupID) {
