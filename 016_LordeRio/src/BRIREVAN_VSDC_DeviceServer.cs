@@ -9,7 +9,7 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 using LordeRio.Infrastructure.Services.WhDataService;
 using LordeRio.ViewModels;
 using LordeRio.Views;
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 using System;
 using System.Net.Http;
 using System.Reflection;

@@ -1,25 +1,21 @@
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Operations;
 using LordeRio.Command;
 using LordeRio.Infrastructure.Models.Data;
 using LordeRio.Infrastructure.Models.Dto;
 using LordeRio.Infrastructure.Models.Enums;
-using LordeRio.Infrastructure.Models.JSON.Imports.SelectItems;
 using LordeRio.Infrastructure.Models.JSON.Items.SaveItems;
-using LordeRio.Infrastructure.Models.JSON.Purchases.SavePurchaseTrader;
 using LordeRio.Infrastructure.Models.JSON.Stock.SaveStockItems;
 using LordeRio.Infrastructure.Models.ValueObjects;
 using LordeRio.Infrastructure.Services.ApiClients.ImportsApiClient;
 using LordeRio.Infrastructure.Services.ApiClients.ItemsApiClient;
-using LordeRio.Infrastructure.Services.ApiClients.PurchasesApiClient;
 using LordeRio.Infrastructure.Services.ApiClients.StockApiClient;
 using LordeRio.Infrastructure.Services.WhDataService;
 using LordeRio.Models;
 using LordeRio.Models.Common;
 using LordeRio.Models.Dto;
 using LordeRio.Models.Entities;
-using LordeRio.Models.JSON.Common;
 using LordeRio.Views.ImportationTaskItems;
 using System;
 using System.Collections.Generic;
@@ -475,7 +471,8 @@ namespace LordeRio.ViewModels
                     var spltItemCode = _whDataService.GetGoodsById(selectedItem.Id).Catalog1.Split('-');
                     var itemClfcCode = spltItemCode[5];
                     // The item code is the first five parts joined without dashes, e.g.
-                    // "RW-2-NT-U-0000042-" gives "RW2NTU0000042" and classification code "".
+                    // "RW-2-NT-U-0000042-5020230100" gives "RW2NTU0000042" and classification code
+                    // "5020230100".
                     var itemCode = String.Join("", spltItemCode.Take(5));
 
                     var response = await _importsApiClient.UpdateImportItemsAsync(
@@ -759,7 +756,7 @@ namespace LordeRio.ViewModels
                 string pching = this.SelectedPackagingUnit.Code;
                 string cnt = this.SelectedUnitOfQuantity.Code;
                 string measure1 = "шт.";
-                string internalCode = "";
+                string internalCode = this.ItemClassificationCode;
                 Telbebex.Common.CommonModule.TGood good = new Telbebex.Common.CommonModule.TGood();
                 good.BarCode1 = " ";
                 good.BarCode3 = " ";
@@ -777,7 +774,7 @@ namespace LordeRio.ViewModels
                 good.DisplayName = good.Name;
                 good.Code = "";
                 good.Description = " ";
-                good.VATGroupID = 1;
+                good.VATGroupID = this.TaxTypes.ToList().IndexOf(this.SelectedTaxType);
 
                 // Add must run before the catalog string is built, because the padded new ID is
                 // part of it.
@@ -787,8 +784,7 @@ namespace LordeRio.ViewModels
                 goodId = GlobalData.WHPro.goods.Good.ID;
                 cost = good.PriceOut2;
                 // Builds the six-part string that the later splits depend on, e.g. goods ID 42
-                // gives "RW-2-NT-U-0000042-"; the internal code is always empty, so the sixth part
-                // is "".
+                // gives "RW-2-NT-U-0000042-" followed by the chosen item class as the sixth part.
                 var gs1 = country + "-" + prodType + "-" + pching + "-" + cnt + "-" + goodId.ToString().PadLeft(7,'0') + "-" + internalCode;
                 _whDataService.UpdateGoodsCatalog1(goodId, gs1);
             }

@@ -1,5 +1,7 @@
 using System.Collections.ObjectModel;
 using System.Windows;
+using LordeRio.Models.Entities;
+using Operations = TelbebexUtilityCenter.Operations;
 
 namespace LordeRio.ViewModels {
     public class IncomingPurchaseItemsViewModel : BaseViewModel {

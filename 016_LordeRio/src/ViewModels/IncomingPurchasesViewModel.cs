@@ -94,8 +94,8 @@ namespace LordeRio.ViewModels
         }
 
         /// <summary>
-        /// HideDetailsPanelCommand's CanExecute depends on this status, but the setter raises
-        /// CanExecuteChanged only for HideSelectWHGoodsPanelCommand.
+        /// HideDetailsPanelCommand's CanExecute depends on this status, so the setter raises its
+        /// CanExecuteChanged.
         /// </summary>
         private LoadDataStatus sendNewPurchaseStatus;
         public LoadDataStatus SendNewPurchaseStatus
@@ -105,7 +105,7 @@ namespace LordeRio.ViewModels
             {
                 sendNewPurchaseStatus = value;
                 OnPropertyChanged(nameof(SendNewPurchaseStatus));
-                ((DelegateCommand)HideSelectWHGoodsPanelCommand).RaiseCanExecuteChanged();
+                ((DelegateCommand)HideDetailsPanelCommand).RaiseCanExecuteChanged();
             }
         }
 

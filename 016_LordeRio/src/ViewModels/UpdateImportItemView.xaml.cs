@@ -3,7 +3,6 @@ using LordeRio.Infrastructure.Models.Enums;
 using LordeRio.Infrastructure.Models.ValueObjects;
 using LordeRio.Infrastructure.Services.ApiClients.ImportsApiClient;
 using LordeRio.Infrastructure.Models.JSON.Imports.UpdateImportItems;
-using LordeRio.Models.Wrapper;
 using LordeRio.Models.Wrapper.UpdateImportItem;
 using System;
 using System.Collections;

@@ -1,4 +1,4 @@
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 
 namespace LordeRio.Infrastructure.Services.WhDataService
 {

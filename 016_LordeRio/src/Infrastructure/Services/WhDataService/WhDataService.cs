@@ -1,12 +1,5 @@
-using EM;
-using Telbebex.CommonLibrary;
 using Telbebex.Common;
-using Telbebex.Common.CommonModule;
-using Telbebex.CommonLibrary.Attributes;
-using Telbebex.CommonLibrary.Container;
-using Telbebex.CommonLibrary.Interfaces;
-using Telbebex.DeviceServer;
-using Telbebex.DeviceServer.ReceiptElements;
+using static Telbebex.Common.CommonModule;
 using Telbebex.Nomenclatures;
 using System;
 using System.Data;
