@@ -42,7 +42,24 @@ namespace TelbebexUtilityCenter
                 {
                     continue;
                 }
-                ServerTypes.AddRange(types.Where(t => t.IsSubclassOf(typeof(DeviceServer)) && !t.IsAbstract && t.GetConstructor(Type.EmptyTypes) != null && !ServerTypes.Contains(t)));
+                ServerTypes.AddRange(types.Where(t => t.IsSubclassOf(typeof(DeviceServer)) && !t.IsAbstract && CanCreate(t) && !ServerTypes.Contains(t)));
+            }
+        }
+
+        /// <summary>
+        /// Whether a server of this type can be created here: a server whose fields need libraries
+        /// this machine lacks (a WPF window under Mono) is left out, with a line in the log.
+        /// </summary>
+        private static bool CanCreate(Type type)
+        {
+            try
+            {
+                return type.GetConstructor(Type.EmptyTypes) != null;
+            }
+            catch (TypeLoadException ex)
+            {
+                Logger.RegisterMessage(type.FullName, "Server type can't be loaded here: " + ex.Message);
+                return false;
             }
         }
 
