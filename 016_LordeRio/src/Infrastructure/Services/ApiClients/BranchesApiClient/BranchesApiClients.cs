@@ -9,7 +9,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.BranchesApiClient
 {
     /// <summary>
-    /// The routes of IBranchesApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IBranchesApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class BranchesApiClientBase : ApiClient, IBranchesApiClient
     {

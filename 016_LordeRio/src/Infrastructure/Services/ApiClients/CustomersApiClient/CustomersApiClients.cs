@@ -6,7 +6,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.CustomersApiClient
 {
     /// <summary>
-    /// The routes of ICustomersApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of ICustomersApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class CustomersApiClientBase : ApiClient, ICustomersApiClient
     {

@@ -7,7 +7,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.ImportsApiClient
 {
     /// <summary>
-    /// The routes of IImportsApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IImportsApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class ImportsApiClientBase : ApiClient, IImportsApiClient
     {

@@ -6,7 +6,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.InitializationApiClient
 {
     /// <summary>
-    /// The routes of IInitializationApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IInitializationApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class InitializationApiClientBase : ApiClient, IInitializationApiClient
     {

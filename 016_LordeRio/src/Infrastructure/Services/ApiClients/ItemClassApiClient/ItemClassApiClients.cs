@@ -6,7 +6,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.ItemClassApiClient
 {
     /// <summary>
-    /// The routes of IItemClassApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IItemClassApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class ItemClassApiClientBase : ApiClient, IItemClassApiClient
     {

@@ -7,7 +7,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.ItemsApiClient
 {
     /// <summary>
-    /// The routes of IItemsApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IItemsApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class ItemsApiClientBase : ApiClient, IItemsApiClient
     {

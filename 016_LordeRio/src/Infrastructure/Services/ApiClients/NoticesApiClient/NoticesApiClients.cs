@@ -6,7 +6,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.NoticesApiClient
 {
     /// <summary>
-    /// The routes of INoticesApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of INoticesApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class NoticesApiClientBase : ApiClient, INoticesApiClient
     {

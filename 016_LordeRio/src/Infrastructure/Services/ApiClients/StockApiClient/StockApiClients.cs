@@ -8,7 +8,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.StockApiClient
 {
     /// <summary>
-    /// The routes of IStockApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of IStockApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class StockApiClientBase : ApiClient, IStockApiClient
     {

@@ -7,7 +7,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.TransactionsPurchaseApiClient
 {
     /// <summary>
-    /// The routes of ITransactionsPurchaseApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of ITransactionsPurchaseApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class TransactionsPurchaseApiClientBase : ApiClient, ITransactionsPurchaseApiClient
     {

@@ -6,7 +6,8 @@ using LordeRio.Infrastructure.Services.JsonSerializer;
 namespace LordeRio.Infrastructure.Services.ApiClients.TransactionsSaleApiClient
 {
     /// <summary>
-    /// The routes of ITransactionsSaleApiClient, which the controllers of Kenya, Rwanda and Zambia take alike.
+    /// The routes of ITransactionsSaleApiClient, which the controllers of Kenya, Rwanda and Zambia
+    /// take alike.
     /// </summary>
     public abstract class TransactionsSaleApiClientBase : ApiClient, ITransactionsSaleApiClient
     {
