@@ -147,6 +147,7 @@ namespace TelbebexUtilityCenter
 
         /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
         public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;
+        /// <summary>Whether the started server is at work (its window open, its connection made).</summary>
         public bool Active { get; set; }
         public ServerActiveState ServerActiveState { get; set; }
 

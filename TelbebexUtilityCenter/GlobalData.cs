@@ -205,7 +205,7 @@ namespace TelbebexUtilityCenter
             }
         }
 
-        public void LoadGoods(bool reload)
+        public void LoadGoods(bool reload = true)
         {
             goods.Load(reload);
         }

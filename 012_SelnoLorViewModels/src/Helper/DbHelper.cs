@@ -9,6 +9,7 @@ using Telbebex.Operations;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Operations;
 using static Telbebex.Common.CommonModule;
+using WhObject = SelnoLor.Models.WhObject;
 
 namespace SelnoLor.Helper
 {
