@@ -106,6 +106,7 @@ namespace TelbebexUtilityCenter
             _TimeToGetData, _TimeToSendData;
         public bool _HTTPAddress, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
             _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability;
+        public bool _FTPServerAddress, _FTPServerPort, _HTTPPort, _MailFrom, _MailTo, _Password0, _Password1, _Password2, _Password3;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;
@@ -134,6 +135,9 @@ namespace TelbebexUtilityCenter
 
         // State.
         public bool Started { get; set; }
+        public bool Active { get; set; }
+        /// <summary>Whether the server drives several devices at once; set by its constructor.</summary>
+        public bool MultiDevice { get; set; }
 
         /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
         public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;
@@ -160,6 +164,9 @@ namespace TelbebexUtilityCenter
         public string HTTPAddress { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
+        public string Password0 { get; set; } = "";
+        public string Password1 { get; set; } = "";
+        public string Password2 { get; set; } = "";
         /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
         public string PartnersGroupsIDList { get; set; } = "";
         public DateTime StartDate { get; set; } = System.DateTime.Today;
