@@ -1,7 +1,7 @@
 namespace InvoiceKazakhstan.ENUMs
 {
-    using TelbebexUtilityCenter.Json;
-    using TelbebexUtilityCenter.Json.Converters;
+    using Newtonsoft.Json;
+    using Newtonsoft.Json.Converters;
     
     /// <summary>
     /// Every enum here is written to JSON by member name rather than number, so renaming a member

@@ -3,8 +3,6 @@ using System.Windows.Controls;
 using System.ComponentModel;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.Models.ViewModels;
-using InvoiceKazakhstan.Operations;
-using Common;
 using System.Windows.Interop;
 using System.Windows.Input;
 

@@ -1,9 +1,10 @@
-using InvoiceKazakhstan.Models;
+﻿using InvoiceKazakhstan.Models;
 using InvoiceKazakhstan.Models.ViewModels;
+using InvoiceKazakhstan.TaxpayerStoreWebService;
+using Operations;
 using System.Collections.ObjectModel;
 using System.Windows;
 using System.Windows.Controls;
-using Common.Models;
 
 namespace InvoiceKazakhstan.UserControls
 {

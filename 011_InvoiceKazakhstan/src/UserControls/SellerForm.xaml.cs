@@ -1,8 +1,6 @@
 using InvoiceKazakhstan.Models;
 using System.Windows;
 using System.Windows.Controls;
-using InvoiceKazakhstan.dsInvoiceTableAdapters;
-using Libraries.ApplicationInformation;
 using InvoiceKazakhstan.UserControls;
 using System.Security.Cryptography.X509Certificates;
 using System.Windows.Forms.Integration;

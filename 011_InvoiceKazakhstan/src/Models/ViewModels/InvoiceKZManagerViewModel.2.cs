@@ -11,16 +11,7 @@ using System.Windows.Controls;
 using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.Models;
-using InvoiceKazakhstan.ModelsV2.ViewModel;
 using InvoiceKazakhstan.UFormWebService;
-using InvoiceKazakhstan.Validators;
-using Zenvirex.SynchroERP.DataObjects.Database.model;
-using Warehouse;
-using Warehouse.Data;
-using Warehouse.Nomenclatures;
-using Warehouse.Operations;
-using Warehouse.Proxy;
-using CloseApplication = InvoiceKazakhstan.Facades.CloseApplication;
 using SntDirection = InvoiceKazakhstan.SntWebService.SntDirection;
 namespace InvoiceKazakhstan.Models.ViewModels
 {

@@ -1,10 +1,7 @@
-using InvoiceKazakhstan.Entities;
 using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.InvoiceService;
-using InvoiceKazakhstan.Models.WrapperModels;
 using TelbebexUtilityCenter.Managers;
-using TelbebexUtilityCenter.Models.ViewModels;
 using Operations;
 using System;
 using System.ComponentModel;

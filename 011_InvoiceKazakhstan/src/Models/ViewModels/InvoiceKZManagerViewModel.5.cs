@@ -6,24 +6,12 @@ using System.Linq;
 using System.Runtime.CompilerServices;
 using System.Threading;
 using System.Windows;
-using Telbebex.ErpProServerService;
-using InvoiceKazakhstan.Actions;
-using InvoiceKazakhstan.Command;
 using InvoiceKazakhstan.Converters;
-using InvoiceKazakhstan.Database;
-using InvoiceKazakhstan.Database.Accounting;
-using InvoiceKazakhstan.Database.Nomenclatures;
-using InvoiceKazakhstan.Database.Operations;
 using InvoiceKazakhstan.Facades;
-using InvoiceKazakhstan.ProxyService;
-using TelbebexUtilityCenter.Constants;
-using TelbebexUtilityCenter.Exceptions;
 using TelbebexUtilityCenter.Managers;
-using InvoiceKazakhstan.Views;
 using InvoiceKazakhstan.SntWebService;
 using InvoiceKazakhstan.ENUMs;
 using System.Collections.ObjectModel;
-using InvoiceKazakhstan.Classes;
 
 namespace InvoiceKazakhstan.Models.ViewModels
 {

@@ -13,9 +13,7 @@ using InvoiceKazakhstan.InvoiceService;
 using InvoiceKazakhstan.Models.WhProDB.InvoiceKZ;
 using InvoiceKazakhstan.SntWebService;
 using InvoiceKazakhstan.UFormWebService;
-using InvoiceKazakhstan.Utilities;
 using InvoiceKazakhstan.VstoreBalanceWebService;
-using Telbebex.CommonLibrary.ExtensionTools;
 using TelbebexUtilityCenter;
 
 

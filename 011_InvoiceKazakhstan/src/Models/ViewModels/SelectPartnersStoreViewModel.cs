@@ -108,7 +108,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                               if (SessionServiceOperationsFacade.StartSession())
                               {
                                   TaxpayerStoreListByTinResponse outData = new TaxpayerStoreListByTinResponse();
-                                  TaxpayerStoreWebServiceOperationsFacade.getTaxpayerStoreByTin(out outData, tin);
+                                  TaxpayerStoreWebServiceOperationsFacade.getTaxpayerStoreByTin(out outData, tin, null, null);
                                   // A null store list would throw in FillStores.
                                   this.FillStores(outData.taxpayerStoreList);
                                   this.Refilter();

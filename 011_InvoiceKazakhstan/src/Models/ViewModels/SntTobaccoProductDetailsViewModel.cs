@@ -1,4 +1,3 @@
-using InvoiceKazakhstan.Models.Additional;
 using System;
 using System.ComponentModel;
 using System.Data.SqlClient;

@@ -95,7 +95,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
         }
 
         //Обновляет информацию и выводить в окно. 
-        public void CriteriaChanged(Object sender, PropertyChangedEventArgs args)
+        public void CriteriaChanged(object sender, PropertyChangedEventArgs args)
         {
             RefilterSnt();
         }
