@@ -9,6 +9,7 @@ using System.Windows.Threading;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers;
 using TelbebexUtilityCenter.PropertyGridExt;
+using PropertyAttributes = TelbebexUtilityCenter.PropertyGridExt.PropertyAttributes;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.UserControls;
 

@@ -22,7 +22,7 @@ namespace InvoiceKazakhstan.Facades
             {
                 // This endpoint is fixed here and not read from ConfigManagerFacade, so changing
                 // the configured addresses does not affect this client.
-                var address = new EndpointAddress("https://test3.esf.kgd.gov.kz:8443/esf-web/vstore-ws/api1/VstoreXsdService?wsdl");
+                var address = new EndpointAddress(ConfigManagerFacade.getVstoreXsdService_EndpointAddress());
                 var binding = new CustomBinding();
                 TextMessageEncodingBindingElement textElement = new TextMessageEncodingBindingElement();
                 XmlDictionaryReaderQuotas quotas = new XmlDictionaryReaderQuotas();

@@ -53,6 +53,7 @@ namespace InvoiceKazakhstan.UserControls
         private void pin_PasswordChanged(object sender, RoutedEventArgs e)
         {
             var passbox = sender as PasswordBox;
+            SessionDataManagerFacade.setAuthCertPin(passbox.Password);
         }
 
         /// <summary>

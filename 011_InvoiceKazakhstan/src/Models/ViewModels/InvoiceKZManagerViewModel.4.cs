@@ -655,7 +655,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                         // On success the loading flag is not cleared in this
                                         // method. The view model created here and its Notify
                                         // handler take over from this point.
-                                        CreatSntVievModel(mSnt, isTransit: false).Notify += CreateSntVievModelComplete_Notify;
+                                        CreatSntVievModel(mSnt, isDraft: false).Notify += CreateSntVievModelComplete_Notify;
 
                                         Logger.RegisterMessage(SessionDataManagerFacade.server, "final stage complete");
 

@@ -17,6 +17,7 @@ using System.Collections.Specialized;
 using KalkanCryptCOMLib;
 using System.Windows.Threading;
 
+using InvoiceType = InvoiceKazakhstan.ENUMs.InvoiceType;
 namespace InvoiceKazakhstan.Models.ViewModels
 {
     public class InvoiceViewModel2 : INotifyPropertyChanged
@@ -1098,7 +1099,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                     var signedInfoInvoice = ParsingManager.GenerateSignedData(SessionDataManagerFacade.getInvoiceIdWithReasonsList_LocalService());
 
                                     var cert_ref_string = "";
-                                    Type classType = Type.GetTypeFromCLSID(new Guid("0F1065E7-5D87-4693-BE33-E42A299D685A"));
+                                    Type classType = typeof(KalkanCryptCOM);
                                     var kalc = (KalkanCryptCOM)Activator.CreateInstance(classType);
 
                                     kalc.Init();
@@ -1185,7 +1186,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
             var signObj = SessionDataManagerFacade.getInvoiceBodyString();
 
             var signed = "";
-            Type classType = Type.GetTypeFromCLSID(new Guid("0F1065E7-5D87-4693-BE33-E42A299D685A"));
+            Type classType = typeof(KalkanCryptCOM);
             var kalc = (KalkanCryptCOM)Activator.CreateInstance(classType);
 
             kalc.Init();
@@ -1238,7 +1239,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
             var signObj = SessionDataManagerFacade.getInvoiceBodyString();
 
             var signed = "";
-            Type classType = Type.GetTypeFromCLSID(new Guid("0F1065E7-5D87-4693-BE33-E42A299D685A"));
+            Type classType = typeof(KalkanCryptCOM);
             var kalc = (KalkanCryptCOM)Activator.CreateInstance(classType);
 
             kalc.Init();
@@ -1321,7 +1322,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
             var signObj = SessionDataManagerFacade.getInvoiceBodyString();
             var signed = "";
-            Type classType = Type.GetTypeFromCLSID(new Guid("0F1065E7-5D87-4693-BE33-E42A299D685A"));
+            Type classType = typeof(KalkanCryptCOM);
             var kalc = (KalkanCryptCOM)Activator.CreateInstance(classType);
 
             kalc.Init();
@@ -1513,7 +1514,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                     var signedInfoInvoice = ParsingManager.GenerateSignedData(SessionDataManagerFacade.getInvoiceIdWithReasonsList_LocalService());
 
                                     var cert_ref_string = "";
-                                    Type classType = System.Runtime.InteropServices.Marshal.GetTypeFromCLSID(new Guid("0F1065E7-5D87-4693-BE33-E42A299D685A"));
+                                    Type classType = typeof(KalkanCryptCOM);
                                     var kalc = (KalkanCryptCOM)Activator.CreateInstance(classType);
 
                                     kalc.Init();
@@ -1539,8 +1540,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         }
                     },
                     (obj) => SelectedInvoice != null
-                    && SelectedInvoice.invoiceStatus == InvoiceStatus.CREATED
-                    && SelectedInvoice.invoiceStatus == InvoiceStatus.DECLINED));
+                    && SelectedInvoice.invoiceStatus == InvoiceStatus.CREATED));
             }
         }
 
