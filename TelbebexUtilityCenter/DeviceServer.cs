@@ -62,7 +62,7 @@ namespace TelbebexUtilityCenter
     /// <summary>A goods price column: PriceOut1 … PriceOut10 of the goods table.</summary>
     public enum MIPrices
     {
-        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10,
+        PriceOut1 = 1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10, PriceIn,
     }
 
     /// <summary>Goods columns that identify a good (GoodsIDField…); NoValue is "no column".</summary>
@@ -79,8 +79,15 @@ namespace TelbebexUtilityCenter
         Bulgaria = TCountry.Bulgaria, Russian = TCountry.Russia, Romania = TCountry.Romania, Moldova = TCountry.Moldova, Belarus = TCountry.Belarus,
     }
 
-    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (False), -1 (Editable) or both (True).</summary>
-    public enum Usability : byte { False, Editable, True }
+    /// <summary>Which goods an export takes by goods.IsVeryUsed: 0 (not used), -1 (used) or both.</summary>
+    public enum Usability : byte
+    {
+        False = 0, NotUsedOnly = 0, Editable = 1, UsedOnly = 1, True = 2, All = 2,
+        NotUsed = 0, VeryUsed = 1, NotUsedAndVeryUsed = 2, NotUsedItems = 0, VeryUsedItems = 1, AndNonUsedAndVeryUsed = 2,
+    }
+
+    /// <summary>A client of a server (a device or program that it serves).</summary>
+    public class Client { }
 
     /// <summary>Result of opening the warehouse (WarehousePro.Init).</summary>
     public enum WhProInitResult { Success, ConfigurationError, DatabaseError }
@@ -104,9 +111,9 @@ namespace TelbebexUtilityCenter
             _StartTypeSendData, _StopBit, _StringOption0, _StringOption1, _StringOption2, _StringOption3, _StringOption4,
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
-        public bool _HTTPAddress, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
-            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability;
-        public bool _FTPServerAddress, _FTPServerPort, _HTTPPort, _MailFrom, _MailTo, _Password0, _Password1, _Password2, _Password3;
+        public bool _FTPServerAddress, _FTPServerPort, _HTTPAddress, _KIDField, _PartnerIDField, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
+            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00;
+        public bool _HTTPPort, _MailFrom, _MailTo, _Password0, _Password1, _Password2, _Password3;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;
@@ -114,6 +121,7 @@ namespace TelbebexUtilityCenter
 
         private string serverMessage = "";
         private string serverName;
+        private string ftpServerPort = "";
 
         /// <summary>Code pages by the names that ServerEncoding takes.</summary>
         public static readonly Dictionary<string, int> EncodingDictionary = new Dictionary<string, int>(StringComparer.OrdinalIgnoreCase)
@@ -132,15 +140,15 @@ namespace TelbebexUtilityCenter
         public List<GoodIDFields> SupportedDatabaseIDFields { get; set; } = new List<GoodIDFields>();
         public List<FileTypes> FileTypes { get; set; } = new List<FileTypes>();
         public List<PropertyAttributes> AttributesList { get; set; } = new List<PropertyAttributes>();
+        /// <summary>The port FTPServerPort stands for while it is empty.</summary>
+        public string DefaultPort { get; set; } = "";
 
         // State.
         public bool Started { get; set; }
-        public bool Active { get; set; }
-        /// <summary>Whether the server drives several devices at once; set by its constructor.</summary>
-        public bool MultiDevice { get; set; }
 
         /// <summary>Whether the warehouse, once open, sells under Regulation N-18, so that SUPTO mode can be set.</summary>
         public bool IsSUPTOAvailable => GlobalData.WHPro != null && GlobalData.WHPro.config.isRegulation18;
+        public bool Active { get; set; }
         public ServerActiveState ServerActiveState { get; set; }
 
         /// <summary>The server's last message; each one goes to the log.</summary>
@@ -162,6 +170,16 @@ namespace TelbebexUtilityCenter
         public string ServerEncoding { get; set; } = "windows-1251";
         public string GlobalExchangeFolder { get; set; } = "";
         public string HTTPAddress { get; set; } = "";
+        public string IPAddress { get; set; } = "";
+        public string IPPort { get; set; } = "";
+        public int PortNumber { get; set; }
+        public int BaudRate { get; set; }
+        /// <summary>The device driver chosen among DriversList (driver ID → name), which the server fills.</summary>
+        public int DriverID { get; set; }
+        public Dictionary<int, string> DriversList { get; set; }
+        /// <summary>Whether several servers of this type may run, one per device.</summary>
+        public bool MultiDevice { get; set; }
+        public string IDString { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
         public string Password0 { get; set; } = "";
@@ -169,6 +187,8 @@ namespace TelbebexUtilityCenter
         public string Password2 { get; set; } = "";
         /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
         public string PartnersGroupsIDList { get; set; } = "";
+        public string FTPServerAddress { get; set; } = "";
+        public string FTPServerPort { get { return string.IsNullOrEmpty(ftpServerPort) ? DefaultPort : ftpServerPort; } set { ftpServerPort = value; } }
         public DateTime StartDate { get; set; } = System.DateTime.Today;
         public DateTime EndDate { get; set; } = System.DateTime.Today;
         public StartTypes StartTypeGetData { get; set; }
@@ -186,6 +206,9 @@ namespace TelbebexUtilityCenter
         public MIPrices MIPrice { get; set; } = MIPrices.PriceOut1;
         public MIPrices MIPrice1 { get; set; } = MIPrices.PriceOut1;
         public MIOperation DocumentType { get; set; }
+        /// <summary>Columns of partners and goods that a server reads: the partner's code, a good's pack ratio.</summary>
+        public string PartnerIDField { get; set; } = "";
+        public string KIDField { get; set; } = "";
         public bool UseEnter { get; set; }
         public bool AlternativeUnload { get; set; }
         public string SelectedDocuments { get; set; } = "";
@@ -275,6 +298,12 @@ namespace TelbebexUtilityCenter
             string culture = GlobalData.GetApplicationProperty("Culture", "");
             if (culture.Length > 0)
                 Thread.CurrentThread.CurrentUICulture = new CultureInfo(culture);
+        }
+
+        /// <summary>The caption of a key in the server's translations (the key itself when it has none).</summary>
+        public string LocaleString(string key)
+        {
+            return GlobalData.GlobalTranslateManager[ToString()].Localize(key);
         }
 
         /// <summary>Shows or hides a setting in the grid, in the given order.</summary>

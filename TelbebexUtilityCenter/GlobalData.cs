@@ -19,7 +19,7 @@ namespace TelbebexUtilityCenter
     /// What the program shares with its servers: the warehouse, the settings file, translations
     /// and the lists that the settings grid offers for the OptionList settings.
     /// </summary>
-    public static class GlobalData
+    public static partial class GlobalData
     {
         public static WarehousePro WHPro { get; set; }
 
@@ -57,6 +57,12 @@ namespace TelbebexUtilityCenter
         /// <summary>The names of the warehouse's goods groups by ID.</summary>
         public static Dictionary<int, string> WHGroups =>
             WHPro.dbApp.ExecuteDataset("SELECT ID, Name FROM goodsgroups").Tables[0].AsEnumerable().ToDictionary(r => Convert.ToInt32(r["ID"]), r => r["Name"] as string);
+
+        /// <summary>The device drivers that servers found, by server type (each a list of driver ID → name).</summary>
+        public static Dictionary<string, object> GlobalDriverList { get; } = new Dictionary<string, object>();
+
+        /// <summary>The driver devices that servers found, indexed by driver ID (an object[]).</summary>
+        public static object DeviceArray { get; set; }
 
         /// <summary>Payment types as a server last read them.</summary>
         public static DataTable dtPTypes { get; set; }
@@ -109,7 +115,7 @@ namespace TelbebexUtilityCenter
             var data = new ECRReceipt();
             data.SourceDocs.Add(new ReceiptSource { OperType = queued.ReceiptType == MIReceiptType.Reversal ? CommonModule.TOperType.otReturn : CommonModule.TOperType.Sale });
             if (new HardwareWrapper(WHPro.dbApp, WHPro.config).PrintReceipt(cash, data, false) != CommonModule.PrintResult.OK) return false;
-            queued.USN = new UniqueSaleNumber(data);
+            queued.USN = data.Description is string usn && usn.Length > 0 ? new UniqueSaleNumber(data) : queued.USN ?? GenerateUSN(creator);
             queued.Status = ReceiptStatus.Printed;
             return true;
         }
@@ -122,6 +128,16 @@ namespace TelbebexUtilityCenter
         public static DataSet ExecuteDataset(string sql, object[] parameters)
         {
             return WHPro.dbApp.ExecuteDataset(sql, parameters);
+        }
+
+        public static int ExecuteNonQuery(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteNonQuery(sql, parameters);
+        }
+
+        public static object ExecuteScalar(string sql, params object[] parameters)
+        {
+            return WHPro.dbApp.ExecuteScalar(sql, parameters);
         }
 
         public static string GetApplicationProperty(string name, string defaultValue)
@@ -194,6 +210,12 @@ namespace TelbebexUtilityCenter
             goods.Load(reload);
         }
 
+        /// <summary>Makes the goods' PriceOut the price of this location's price group.</summary>
+        public void SetDisplayPriceOut(ref CommonModule.TObject location)
+        {
+            goods.DisplayPriceGroup = location.PriceGroup;
+        }
+
         /// <summary>Loads the nomenclatures; false when one can't be read.</summary>
         public bool LoadNomenclatures(bool reload)
         {
@@ -249,6 +271,12 @@ namespace TelbebexUtilityCenter
         {
             string text;
             return TryLocalize(key, out text) ? text : key;
+        }
+
+        /// <summary>The caption with its {0}, {1} … filled in.</summary>
+        public string Localize(string key, string[] arguments)
+        {
+            return string.Format(Localize(key), arguments);
         }
     }
 
@@ -332,7 +360,7 @@ namespace TelbebexUtilityCenter
     /// <summary>One server's saved settings, by setting name.</summary>
     public class ServerSectionConfig
     {
-        public string Interface { get { return this["Interface"]; } set { this["Interface"] = value; } }
+        public Interfaces Interface { get { Interfaces value; Enum.TryParse(this["Interface"], out value); return value; } set { this["Interface"] = value.ToString(); } }
         public string IPAddress { get { return this["IPAddress"]; } set { this["IPAddress"] = value; } }
         public string IPPort { get { return this["IPPort"]; } set { this["IPPort"] = value; } }
         public string OptionList1 { get { return this["OptionList1"]; } set { this["OptionList1"] = value; } }

@@ -1,5 +1,6 @@
 using System;
 using System.Data;
+using System.Linq;
 using Telbebex.Data;
 using Telbebex.Setup;
 using static Telbebex.Common.CommonModule;
@@ -9,7 +10,7 @@ namespace Telbebex.Operations
     /// <summary>One line of an operation: a good, its quantity and prices.</summary>
     public class OperationData
     {
-        public string Location, Code, Barcode1, Catalog1, Name, Measure, Note;
+        public string Location, Code, Barcode1, Catalog1, Name, Measure, Note, Lot;
         public int GoodID, CurrencyID = 1;
         public double Quantity, Discount, PriceIn, PriceOut, VATValue, Ratio = 1, CurrencyRate = 1, StoreQuantity;
         public bool IsRecipe, IsFixedPrice;
@@ -95,6 +96,16 @@ namespace Telbebex.Operations
             }
         }
 
+        /// <summary>The lines' total: quantities at their delivery prices when the operation receives goods, else at their sale prices.</summary>
+        public double SumToPay
+        {
+            get
+            {
+                string price = StoreSign > 0 && OperType != TOperType.otReturn ? "PriceIn" : "PriceOut";
+                return MIRound(OperationTable.AsEnumerable().Sum(r => r.Field<double>("Quantity") * r.Field<double>(price)), 2);
+            }
+        }
+
         public void ClearOperation()
         {
             OperationTable.Rows.Clear();
@@ -149,9 +160,9 @@ namespace Telbebex.Operations
                 double priceIn = Convert.ToDouble(line["PriceIn"]), priceOut = Convert.ToDouble(line["PriceOut"]);
                 int goodID = Convert.ToInt32(line["GoodID"]);
                 dbApp.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, PartnerID, ObjectID, OperatorID, Qtty, Sign, PriceIn, PriceOut, VatIn, VatOut, " +
-                    "Discount, CurrencyID, CurrencyRate, Note, SrcDocID, Date, UserRealTime) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
+                    "Discount, CurrencyID, CurrencyRate, Note, SrcDocID, Date, UserRealTime, Lot) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
-                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note && note.Length > 0 ? note : DocNote, DocSourceNumber[0], DocDate, now);
+                    line["Discount"], line["CurrencyID"], line["CurrencyRate"], line["Note"] is string note && note.Length > 0 ? note : DocNote, DocSourceNumber[0], DocDate, now, line["Lot"] as string ?? "");
                 if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ?", StoreSign * qtty, ObjectID, goodID) == 0)
                     dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, 1, ?)", ObjectID, goodID, StoreSign * qtty);
             }

@@ -26,6 +26,7 @@ namespace Telbebex.Common {
 			MSDE = 1, SQLDE = 1,
 			MySql = 2, MySQL = 2,
 			MSSQL = 3, SQLServer = 3, OleDb = 3, Files = 3,
+			SQLite = 4,
 			None = 10, Administrator = 11, Supervisor = 12, User = 13, ReadOnly = 14,
 		}
 
@@ -97,7 +98,7 @@ namespace Telbebex.Common {
 			public int ID, GroupID, VATGroupID;
 			public GoodType Type;
 			public string Code, Name, DisplayName, Measure1, Measure2, BarCode1, BarCode2, BarCode3, Catalog1, Catalog2, Catalog3, Description;
-			/// <summary>The good's selling price: its price of the first price group (PriceOut1).</summary>
+			/// <summary>The good's selling price: its price of the price group that Goods.DisplayPriceGroup names.</summary>
 			public double PriceOut;
 			public double Ratio, PriceIn, PriceOut1, PriceOut2, PriceOut3, PriceOut4, PriceOut5, PriceOut6, PriceOut7, PriceOut8, PriceOut9, PriceOut10;
 			public double MinQtty, NominalQtty, VATValue, Qtty;
@@ -121,6 +122,8 @@ namespace Telbebex.Common {
 		/// <summary>A location (store, shop) of the warehouse.</summary>
 		public class TObject {
 			public int ID, GroupID;
+			/// <summary>The location's price group: group n sells at PriceOut(n + 1).</summary>
+			public int PriceGroup;
 			public string Code = "", Name = "";
 		}
 
@@ -137,16 +140,17 @@ namespace Telbebex.Common {
 		}
 
 		/// <summary>The kind of a partner (partners.Type).</summary>
-		public enum PartnerType { Client = 0, Customer = 0 }
+		public enum PartnerType { Client = 0, Customer = 0, ctRetailBuyer = 0 }
 
 		/// <summary>The kind of a good (goods.Type).</summary>
 		public enum GoodType { Normal = 0, Product = 0 }
 
 		/// <summary>A partner's price group (partners.PriceGroup): group n sells at PriceOut(n + 1).</summary>
-		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0 }
+		public enum GoodPriceGroup { PriceOut1 = 0, miPriceGroup1 = 0, pgLevel1 = 0 }
 
 		/// <summary>The payment types as paymenttypes numbers them.</summary>
-		public enum TPaymentType { Cash = 1 }
+		public enum TPaymentType { Cash = 1, ptCashSumUp = 1, ptBank = 2, ptBankSumUp = 2 }
+
 
 		/// <summary>How a price revaluation changes the target price (by an amount, a factor or a percent).</summary>
 		public enum TRevaluation { SubtractAtFixedAmount = 0, AddAtFixedAmount = 1, MulInReverse = 2, Mul = 3, IncIn = 4, DecIn = 5, MulPerc = 6 }

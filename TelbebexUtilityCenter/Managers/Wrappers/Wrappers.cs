@@ -12,6 +12,7 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
         void WindowsNotificationWithColorLog(MessageType type, string text, bool advancedOnly = false);
         void WindowsNotificationWithAdvancedLog(string text);
         void WriteHtmlArea(MessageType type, string text, bool advancedOnly = true);
+        void WriteHtmlArea(string text, bool advancedOnly = true);
         void WriteException(Exception exception, bool notify = false);
     }
 
@@ -20,7 +21,8 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
     {
         void AddTranslate(string key, string en, string bg, string ru, string ro = null, string de = null);
         void AddDataToGlobalTranslateManager(string key, string en, string bg, string ru = null, string ro = null, string de = null);
-        string GetTranslate(string key);
+        /// <summary>The key's caption, filled in with args where given.</summary>
+        string GetTranslate(string key, params object[] args);
     }
 
     /// <summary>Sets the state a server shows.</summary>
@@ -62,6 +64,11 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
             WriteMessageWithColor(type, text, advancedOnly);
         }
 
+        public void WriteHtmlArea(string text, bool advancedOnly = true)
+        {
+            WriteHtmlArea(MessageType.Info, text, advancedOnly);
+        }
+
         public void WriteException(Exception exception, bool notify = false)
         {
             if (notify) server.ServerMessage = MessageType.Error + ": " + exception.Message;
@@ -84,9 +91,10 @@ namespace TelbebexUtilityCenter.Managers.Wrappers
             AddTranslate(key, en, bg, ru, ro, de);
         }
 
-        public string GetTranslate(string key)
+        public string GetTranslate(string key, params object[] args)
         {
-            return GlobalData.GlobalTranslateManager[server.ToString()].Localize(key);
+            string text = GlobalData.GlobalTranslateManager[server.ToString()].Localize(key);
+            return args == null || args.Length == 0 ? text : string.Format(text, args);
         }
 
         public void ChangeActiveState(ServerActiveState state)
