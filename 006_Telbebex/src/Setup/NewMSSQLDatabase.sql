@@ -107,6 +107,11 @@ CREATE TABLE invoicekzdeclarationsinfo ([ID] INT IDENTITY(1,1) NOT NULL PRIMARY 
 CREATE TABLE invoicekzoperationsinfo ([ID] INT IDENTITY(1,1) NOT NULL PRIMARY KEY, AcctID INT DEFAULT 0,
   SrcAcctID INT DEFAULT 0, OperType INT DEFAULT 0, Date DATETIME);
 CREATE TABLE invoicekzmeasureunits (Code NVARCHAR(255) DEFAULT '', NameRu NVARCHAR(255) DEFAULT '');
+CREATE TABLE invoicekzdocumentsinfo ([ID] INT IDENTITY(1,1) NOT NULL PRIMARY KEY, OperType INT DEFAULT 0,
+  WhNumber INT DEFAULT 0, DocumentID NVARCHAR(255) DEFAULT '', RegistrationNumber NVARCHAR(255) DEFAULT '',
+  Number NVARCHAR(255) DEFAULT '', IsFixed INT DEFAULT 0, IsCorrective INT DEFAULT 0, IsOnPaper INT DEFAULT 0,
+  IsDeclaration INT DEFAULT 0, IsDeleted INT DEFAULT 0, Date DATETIME, Tin NVARCHAR(255) DEFAULT '',
+  IsOnSnt INT DEFAULT 0);
 CREATE INDEX ix_operations ON operations (OperType, Acct);
 CREATE INDEX ix_payments ON payments (OperType, Acct);
 CREATE INDEX ix_store ON store (GoodID, ObjectID);

@@ -106,6 +106,11 @@ CREATE TABLE invoicekzdeclarationsinfo (ID INT NOT NULL AUTO_INCREMENT PRIMARY K
 CREATE TABLE invoicekzoperationsinfo (ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, AcctID INT DEFAULT 0,
   SrcAcctID INT DEFAULT 0, OperType INT DEFAULT 0, Date DATETIME) ENGINE={10};
 CREATE TABLE invoicekzmeasureunits (Code VARCHAR(255) DEFAULT '', NameRu VARCHAR(255) DEFAULT '') ENGINE={10};
+CREATE TABLE invoicekzdocumentsinfo (ID INT NOT NULL AUTO_INCREMENT PRIMARY KEY, OperType INT DEFAULT 0,
+  WhNumber INT DEFAULT 0, DocumentID VARCHAR(255) DEFAULT '', RegistrationNumber VARCHAR(255) DEFAULT '',
+  Number VARCHAR(255) DEFAULT '', IsFixed INT DEFAULT 0, IsCorrective INT DEFAULT 0, IsOnPaper INT DEFAULT 0,
+  IsDeclaration INT DEFAULT 0, IsDeleted INT DEFAULT 0, Date DATETIME, Tin VARCHAR(255) DEFAULT '',
+  IsOnSnt INT DEFAULT 0) ENGINE={10};
 CREATE INDEX ix_operations ON operations (OperType, Acct);
 CREATE INDEX ix_payments ON payments (OperType, Acct);
 CREATE INDEX ix_store ON store (GoodID, ObjectID);
