@@ -621,7 +621,7 @@ namespace InvoiceKazakhstan.Facades
         /// Posts the inbound invoice as a delivery of the warehouse: its goods from its partner into
         /// its location on operDate, by the chosen operator, paid by the chosen payment type on payDate.
         /// </summary>
-        internal static bool AddDeliveryToDB(MyInvoiceInfo2 info, DateTime operDate, DateTime payDate)
+        internal static bool AddDeliveryToDB(MyInvoiceInfo2 info, DateTime? operDate, DateTime? payDate)
         {
             try
             {
@@ -630,7 +630,7 @@ namespace InvoiceKazakhstan.Facades
                 if (selectedOperator != null && selectedOperator.Id > 0)
                     operation.OperatorID = selectedOperator.Id;
                 delivery.Init(new CommonModule.TPartner { ID = info.Partner.Id }, new CommonModule.TObject { ID = info.Object.Id });
-                delivery.DocDate = operDate;
+                delivery.DocDate = operDate ?? DateTime.Today;
                 delivery.Note = info.registrationNumber;
                 foreach (WhProduct product in info.Invoice.productSet.whProducts.Where(p => p.IsContained && !p.IsIgnored && p.goodId > 0))
                     delivery.AddByID(product.goodId, product.quantity, product.quantity > 0 ? product.priceWithoutTax / product.quantity : 0);
@@ -645,7 +645,7 @@ namespace InvoiceKazakhstan.Facades
                     operation.InitPayment(true, acct);
                     operation.Payment.PaymentTable.Rows[0]["Qtty"] = operation.SumToPay;
                     operation.Payment.PaymentTable.Rows[0]["Type"] = selectedPaymentType != null && selectedPaymentType.Id > 0 ? selectedPaymentType.Id : (int)CommonModule.TPaymentType.Cash;
-                    operation.Payment.PaymentTable.Rows[0]["Date"] = payDate;
+                    operation.Payment.PaymentTable.Rows[0]["Date"] = payDate ?? DateTime.Today;
                 }
                 if (!operation.Save(true))
                     return false;
@@ -699,9 +699,9 @@ namespace InvoiceKazakhstan.Facades
             info.invoice.date = operation.Date.ToString("dd.MM.yyyy");
             info.invoice.productSet.totalPriceWithTax = operation.TotalAmount;
             if (operation.OperType == 1)
-                info.seller.name = operation.PartnerRow.Company;
+                info.seller = operation.PartnerRow.Company;
             else
-                info.customer.name = operation.PartnerRow.Company;
+                info.customer = operation.PartnerRow.Company;
             return info;
         }
 

@@ -3,8 +3,8 @@
 namespace InvoiceKazakhstan.InvoiceService {
     using System;
 
-    [System.ServiceModel.ServiceContractAttribute(Namespace="esf", ConfigurationName="InvoiceService.InvoiceService")]
-    public interface InvoiceService {
+    [System.ServiceModel.ServiceContractAttribute(Namespace="esf", Name="InvoiceService", ConfigurationName="InvoiceService.InvoiceService")]
+    public interface InvoiceServicePort {
         [System.ServiceModel.OperationContractAttribute(Action="", ReplyAction="*")]
         [System.ServiceModel.FaultContractAttribute(typeof(AccessDeniedFault), Action="", Name="accessDeniedException")]
         [System.ServiceModel.FaultContractAttribute(typeof(BusinessFault), Action="", Name="businessException")]
@@ -43,21 +43,21 @@ namespace InvoiceKazakhstan.InvoiceService {
         declineInvoiceByIdResponse declineInvoiceById(declineInvoiceById request);
     }
 
-    public partial class InvoiceServiceClient : System.ServiceModel.ClientBase<InvoiceService>, InvoiceService {
+    public partial class InvoiceServiceClient : System.ServiceModel.ClientBase<InvoiceServicePort>, InvoiceServicePort {
         public InvoiceServiceClient(System.ServiceModel.Channels.Binding binding, System.ServiceModel.EndpointAddress remoteAddress) : base(binding, remoteAddress) { }
 
-        queryInvoiceResponse InvoiceService.queryInvoice(queryInvoice request) { return base.Channel.queryInvoice(request); }
-        public QueryInvoiceResponse queryInvoice(QueryInvoiceRequest queryInvoiceRequest) { return ((InvoiceService)(this)).queryInvoice(new queryInvoice(queryInvoiceRequest)).queryInvoiceResponse1; }
-        queryInvoiceByIdResponse InvoiceService.queryInvoiceById(queryInvoiceById request) { return base.Channel.queryInvoiceById(request); }
-        public QueryInvoiceResponse queryInvoiceById(QueryInvoiceByIdRequest invoiceIdRequest) { return ((InvoiceService)(this)).queryInvoiceById(new queryInvoiceById(invoiceIdRequest)).queryInvoiceResponse; }
-        queryUpdatesResponse InvoiceService.queryUpdates(queryUpdates request) { return base.Channel.queryUpdates(request); }
-        public QueryInvoiceUpdateResponse queryUpdates(QueryInvoiceUpdateRequest queryUpdatesRequest) { return ((InvoiceService)(this)).queryUpdates(new queryUpdates(queryUpdatesRequest)).invoiceUpdateResponse; }
-        revokeInvoiceByIdResponse InvoiceService.revokeInvoiceById(revokeInvoiceById request) { return base.Channel.revokeInvoiceById(request); }
-        public InvoiceChangeStatusResponse revokeInvoiceById(InvoiceIdWithReasonListRequest revokeInvoiceByIdRequest) { return ((InvoiceService)(this)).revokeInvoiceById(new revokeInvoiceById(revokeInvoiceByIdRequest)).invoiceChangeStatusResponse; }
-        confirmInvoiceByIdResponse InvoiceService.confirmInvoiceById(confirmInvoiceById request) { return base.Channel.confirmInvoiceById(request); }
-        public InvoiceChangeStatusResponse confirmInvoiceById(QueryInvoiceByIdRequest confirmInvoiceByIdRequest) { return ((InvoiceService)(this)).confirmInvoiceById(new confirmInvoiceById(confirmInvoiceByIdRequest)).invoiceChangeStatusResponse; }
-        declineInvoiceByIdResponse InvoiceService.declineInvoiceById(declineInvoiceById request) { return base.Channel.declineInvoiceById(request); }
-        public InvoiceChangeStatusResponse declineInvoiceById(InvoiceIdWithReasonListRequest declineInvoiceByIdRequest) { return ((InvoiceService)(this)).declineInvoiceById(new declineInvoiceById(declineInvoiceByIdRequest)).invoiceChangeStatusResponse; }
+        queryInvoiceResponse InvoiceServicePort.queryInvoice(queryInvoice request) { return base.Channel.queryInvoice(request); }
+        public QueryInvoiceResponse queryInvoice(QueryInvoiceRequest queryInvoiceRequest) { return ((InvoiceServicePort)(this)).queryInvoice(new queryInvoice(queryInvoiceRequest)).queryInvoiceResponse1; }
+        queryInvoiceByIdResponse InvoiceServicePort.queryInvoiceById(queryInvoiceById request) { return base.Channel.queryInvoiceById(request); }
+        public QueryInvoiceResponse queryInvoiceById(QueryInvoiceByIdRequest invoiceIdRequest) { return ((InvoiceServicePort)(this)).queryInvoiceById(new queryInvoiceById(invoiceIdRequest)).queryInvoiceResponse; }
+        queryUpdatesResponse InvoiceServicePort.queryUpdates(queryUpdates request) { return base.Channel.queryUpdates(request); }
+        public QueryInvoiceUpdateResponse queryUpdates(QueryInvoiceUpdateRequest queryUpdatesRequest) { return ((InvoiceServicePort)(this)).queryUpdates(new queryUpdates(queryUpdatesRequest)).invoiceUpdateResponse; }
+        revokeInvoiceByIdResponse InvoiceServicePort.revokeInvoiceById(revokeInvoiceById request) { return base.Channel.revokeInvoiceById(request); }
+        public InvoiceChangeStatusResponse revokeInvoiceById(InvoiceIdWithReasonListRequest revokeInvoiceByIdRequest) { return ((InvoiceServicePort)(this)).revokeInvoiceById(new revokeInvoiceById(revokeInvoiceByIdRequest)).invoiceChangeStatusResponse; }
+        confirmInvoiceByIdResponse InvoiceServicePort.confirmInvoiceById(confirmInvoiceById request) { return base.Channel.confirmInvoiceById(request); }
+        public InvoiceChangeStatusResponse confirmInvoiceById(QueryInvoiceByIdRequest confirmInvoiceByIdRequest) { return ((InvoiceServicePort)(this)).confirmInvoiceById(new confirmInvoiceById(confirmInvoiceByIdRequest)).invoiceChangeStatusResponse; }
+        declineInvoiceByIdResponse InvoiceServicePort.declineInvoiceById(declineInvoiceById request) { return base.Channel.declineInvoiceById(request); }
+        public InvoiceChangeStatusResponse declineInvoiceById(InvoiceIdWithReasonListRequest declineInvoiceByIdRequest) { return ((InvoiceServicePort)(this)).declineInvoiceById(new declineInvoiceById(declineInvoiceByIdRequest)).invoiceChangeStatusResponse; }
     }
 
     [System.ServiceModel.MessageContractAttribute(IsWrapped=false)]

@@ -43,7 +43,10 @@ namespace InvoiceKazakhstan.Models
         private string _contractNum;
         public string contractNum { get { return _contractNum; } set { _contractNum = value; OnPropertyChanged("contractNum"); } }
         private string _contractDate;
-        public string contractDate { get { return _contractDate; } set { _contractDate = value; OnPropertyChanged("contractDate"); } }
+        public string contractDate { get { return _contractDate; } set { _contractDate = value; OnPropertyChanged("contractDate"); OnPropertyChanged("contractDateTime"); } }
+        /// <summary>The contract date as a date (the editor's date field); the document keeps it as dd.MM.yyyy text.</summary>
+        [System.Xml.Serialization.XmlIgnore]
+        public DateTime? contractDateTime { get { return ToDate(contractDate); } set { contractDate = value?.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture); } }
         private string _term;
         public string term { get { return _term; } set { _term = value; OnPropertyChanged("term"); } }
         private string _transportTypeCode;
@@ -51,11 +54,19 @@ namespace InvoiceKazakhstan.Models
         private string _warrant;
         public string warrant { get { return _warrant; } set { _warrant = value; OnPropertyChanged("warrant"); } }
         private string _warrantDate;
-        public string warrantDate { get { return _warrantDate; } set { _warrantDate = value; OnPropertyChanged("warrantDate"); } }
+        public string warrantDate { get { return _warrantDate; } set { _warrantDate = value; OnPropertyChanged("warrantDate"); OnPropertyChanged("warrantDateTime"); } }
+        /// <summary>The warrant date as a date (the editor's date field); the document keeps it as dd.MM.yyyy text.</summary>
+        [System.Xml.Serialization.XmlIgnore]
+        public DateTime? warrantDateTime { get { return ToDate(warrantDate); } set { warrantDate = value?.ToString("dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture); } }
         private string _destination;
         public string destination { get { return _destination; } set { _destination = value; OnPropertyChanged("destination"); } }
         private string _deliveryConditionCode;
         public string deliveryConditionCode { get { return _deliveryConditionCode; } set { _deliveryConditionCode = value; OnPropertyChanged("deliveryConditionCode"); } }
+        private static DateTime? ToDate(string text)
+        {
+            DateTime date;
+            return DateTime.TryParseExact(text, "dd.MM.yyyy", System.Globalization.CultureInfo.InvariantCulture, System.Globalization.DateTimeStyles.None, out date) ? date : (DateTime?)null;
+        }
     }
 
     public partial class RelatedInvoice : NotifyModel {
@@ -76,8 +87,8 @@ namespace InvoiceKazakhstan.Models
         public string unitNomenclature { get { return _unitNomenclature; } set { _unitNomenclature = value; OnPropertyChanged("unitNomenclature"); } }
         private string _quantity;
         public string quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
-        private double _unitPrice;
-        public double unitPrice { get { return _unitPrice; } set { _unitPrice = value; OnPropertyChanged("unitPrice"); } }
+        private double? _unitPrice;
+        public double? unitPrice { get { return _unitPrice; } set { _unitPrice = value; OnPropertyChanged("unitPrice"); } }
         private double _priceWithoutTax;
         public double priceWithoutTax { get { return _priceWithoutTax; } set { _priceWithoutTax = value; OnPropertyChanged("priceWithoutTax"); } }
         private double _exciseRate;
@@ -110,6 +121,10 @@ namespace InvoiceKazakhstan.Models
         public string additional { get { return _additional; } set { _additional = value; OnPropertyChanged("additional"); } }
         private int _GoodId;
         [System.Xml.Serialization.XmlIgnore]
+        private double _priceOut;
+        /// <summary>The selling price of the warehouse good the line is matched to.</summary>
+        [System.Xml.Serialization.XmlIgnore]
+        public double priceOut { get { return _priceOut; } set { _priceOut = value; OnPropertyChanged("priceOut"); } }
         public int GoodId { get { return _GoodId; } set { _GoodId = value; OnPropertyChanged("GoodId"); } }
         private double _ContainerCapacity;
         [System.Xml.Serialization.XmlIgnore]
@@ -141,11 +156,15 @@ namespace InvoiceKazakhstan.Models
         public double totalPriceWithTax { get { return _totalPriceWithTax; } set { _totalPriceWithTax = value; OnPropertyChanged("totalPriceWithTax"); } }
         private double _totalTurnoverSize;
         public double totalTurnoverSize { get { return _totalTurnoverSize; } set { _totalTurnoverSize = value; OnPropertyChanged("totalTurnoverSize"); } }
-        private List<ProductV2> _products = new List<ProductV2>();
-        public List<ProductV2> products { get { return _products; } set { _products = value; OnPropertyChanged("products"); } }
+        private ObservableCollection<ProductV2> _products = new ObservableCollection<ProductV2>();
+        public ObservableCollection<ProductV2> products { get { return _products; } set { _products = value; OnPropertyChanged("products"); } }
         private ObservableCollection<WhProduct> _whProducts = new ObservableCollection<WhProduct>();
         [System.Xml.Serialization.XmlIgnore]
         public ObservableCollection<WhProduct> whProducts { get { return _whProducts; } set { _whProducts = value; OnPropertyChanged("whProducts"); } }
+        private bool _IsUnitPriceVisible;
+        /// <summary>The editor shows the lines with their unit prices (fixed and additional invoices).</summary>
+        [System.Xml.Serialization.XmlIgnore]
+        public bool IsUnitPriceVisible { get { return _IsUnitPriceVisible; } set { _IsUnitPriceVisible = value; OnPropertyChanged("IsUnitPriceVisible"); } }
         /// <summary>The totals of the products sent, summed from the warehouse goods they come from.</summary>
         public void RecalcWhAmounts()
         {
@@ -219,7 +238,6 @@ namespace InvoiceKazakhstan.Models
         public uFormWriteOffType writeOffReason { get { return _writeOffReason; } set { _writeOffReason = value; OnPropertyChanged("writeOffReason"); } }
     }
 
-    public enum euFormType { BALANCE, BALANCE_CORRECTION, DETAILING, DT, ESF, FNO, IMPORT_DETAILING, KKM, MANUFACTURE, MOVEMENT, PHYSICAL_LABEL, REORGANIZATION, WRITE_OFF }
 
     public partial class WhProduct : NotifyModel {
         private SntProductCategory _Category;
@@ -332,4 +350,10 @@ namespace InvoiceKazakhstan.Models
                 prop.SetValue(this, prop.GetValue(p));
         }
     }
+}
+
+namespace InvoiceKazakhstan.ENUMs
+{
+    /// <summary>The kinds of universal forms of the virtual warehouse.</summary>
+    public enum euFormType { BALANCE, BALANCE_CORRECTION, DETAILING, DT, ESF, FNO, IMPORT_DETAILING, KKM, MANUFACTURE, MOVEMENT, PHYSICAL_LABEL, REORGANIZATION, WRITE_OFF }
 }

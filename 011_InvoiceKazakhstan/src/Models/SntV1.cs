@@ -161,6 +161,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _quantityInLiters;
+        public double quantityInLiters { get { return _quantityInLiters; } set { _quantityInLiters = value; OnPropertyChanged("quantityInLiters"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;
@@ -206,6 +208,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _quantityInLiters;
+        public double quantityInLiters { get { return _quantityInLiters; } set { _quantityInLiters = value; OnPropertyChanged("quantityInLiters"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;
@@ -249,6 +253,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _containerCount;
+        public double containerCount { get { return _containerCount; } set { _containerCount = value; OnPropertyChanged("containerCount"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;
@@ -296,6 +302,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _containerCount;
+        public double containerCount { get { return _containerCount; } set { _containerCount = value; OnPropertyChanged("containerCount"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;
@@ -429,6 +437,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _numberOfPacks;
+        public double numberOfPacks { get { return _numberOfPacks; } set { _numberOfPacks = value; OnPropertyChanged("numberOfPacks"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;
@@ -474,6 +484,8 @@ namespace InvoiceKazakhstan.Models
         public int truOriginCode { get { return _truOriginCode; } set { _truOriginCode = value; OnPropertyChanged("truOriginCode"); } }
         private double _quantity;
         public double quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
+        private double _packageQuantity;
+        public double packageQuantity { get { return _packageQuantity; } set { _packageQuantity = value; OnPropertyChanged("packageQuantity"); } }
         private double _price;
         public double price { get { return _price; } set { _price = value; OnPropertyChanged("price"); } }
         private double _priceWithoutTax;

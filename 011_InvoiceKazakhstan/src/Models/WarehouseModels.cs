@@ -122,7 +122,8 @@ namespace InvoiceKazakhstan.Models
         public SntStatus status { get { return _status; } set { _status = value; OnPropertyChanged("status"); } }
         public string cancelReason { get; set; }
         public SntDirection direction { get; set; }
-        public DateTime lastUpdateDate { get; set; }
+        /// <summary>The date of the last change at the service, as dd.MM.yyyy text.</summary>
+        public string lastUpdateDate { get; set; }
         public double totalSum { get { return _totalSum; } set { _totalSum = value; OnPropertyChanged("totalSum"); } }
         /// <summary>The warehouse document number (account) the SNT belongs to.</summary>
         public string whNumber { get { return _whNumber; } set { _whNumber = value; OnPropertyChanged("whNumber"); } }
@@ -130,11 +131,8 @@ namespace InvoiceKazakhstan.Models
         public Object Object { get; set; } = new Object();
         public bool IsDetalized { get; set; }
         public bool IsNewSnt { get; set; }
-        /// <summary>A fixed SNT can be made of an outbound SNT the service has registered and not cancelled.</summary>
-        public bool CanCreateFixedSnt
-        {
-            get { return direction == SntDirection.OUTBOUND && !string.IsNullOrEmpty(registrationNumber) && status != SntStatus.CANCELED && status != SntStatus.REVOKED && status != SntStatus.DRAFT; }
-        }
+        /// <summary>Whether a fixed SNT can be made of this one (set as the SNTs are loaded).</summary>
+        public bool CanCreateFixedSnt { get; set; }
     }
 
     /// <summary>The invoice of the older editor (MainWindow).</summary>
@@ -145,8 +143,9 @@ namespace InvoiceKazakhstan.Models
         public InvoiceStatus invoiceStatus { get; set; }
         public Object myObject { get; set; } = new Object();
         public Partner myPartner { get; set; } = new Partner();
-        public CustomerV2 customer { get; set; } = new CustomerV2();
-        public SellerV2 seller { get; set; } = new SellerV2();
+        /// <summary>The names of the customer and seller.</summary>
+        public string customer { get; set; }
+        public string seller { get; set; }
         public string turnoverNum { get; set; }
     }
 
