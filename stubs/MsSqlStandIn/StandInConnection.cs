@@ -3,7 +3,8 @@
 // lacks or reads differently: TOP n, two-argument ISNULL, LEN, CHARINDEX, ISNUMERIC, GETDATE(),
 // IDENTITY(1,1), the collation of CREATE DATABASE, CREATE TABLE as SQL Server scripts it ([int]
 // types, CLUSTERED keys and their WITH/ON [PRIMARY] options), the [dbo] schema, IF OBJECT_ID(…) IS
-// NULL CREATE TABLE, the tables of sys.objects, CAST/CONVERT to text and '+' between strings
+// NULL CREATE TABLE and IF NOT EXISTS(SELECT * FROM sysobjects …) CREATE TABLE, CHAR longer than
+// 255 in CREATE TABLE, the tables of sys.objects, CAST/CONVERT to text and '+' between strings
 // (TSqlRewriter).
 // Backslashes in strings are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
 // "MsSqlStandIn.StandInConnection, MsSqlStandIn".
@@ -65,6 +66,8 @@ namespace MsSqlStandIn {
 		private static readonly Regex SysObjects = new Regex(@"\bsys\.objects\b", RegexOptions.IgnoreCase);
 		private static readonly Regex CharIndex = new Regex(@"\bCHARINDEX\s*\(", RegexOptions.IgnoreCase);
 		private static readonly Regex CreateIfMissing = new Regex(@"^\s*IF\s+OBJECT_ID\s*\(\s*N?'\w+'\s*,\s*'U'\s*\)\s+IS\s+NULL\s+CREATE\s+TABLE\b", RegexOptions.IgnoreCase);
+		private static readonly Regex CreateIfNotExists = new Regex(@"^\s*IF\s+NOT\s+EXISTS\s*\(\s*SELECT\s*\*\s*FROM\s+sysobjects\s+WHERE\s+name\s*=\s*N?'\w+'\s+AND\s+xtype\s*=\s*'U'\s*\)\s*CREATE\s+TABLE\b", RegexOptions.IgnoreCase);
+		private static readonly Regex LongChar = new Regex(@"\bn?char\s*\(\s*(\d+)\s*\)", RegexOptions.IgnoreCase);
 		private static readonly Regex Schema = new Regex(@"\[dbo\]\.|\s+ON\s+\[PRIMARY\]", RegexOptions.IgnoreCase);
 		private static readonly Regex BracketedType = new Regex(@"(?<=\]\s*)\[(int|bigint|smallint|tinyint|bit|float|real|decimal|numeric|money|datetime|smalldatetime|date|nvarchar|varchar|nchar|char|ntext|text)\]", RegexOptions.IgnoreCase);
 		private static readonly Regex PrimaryKey = new Regex(@"^[^,]*PRIMARY\s+KEY", RegexOptions.IgnoreCase);
@@ -73,6 +76,7 @@ namespace MsSqlStandIn {
 		public static string Rewrite(string sql) {
 			sql = CreateDatabase.Replace(sql, "$1");
 			sql = CreateIfMissing.Replace(sql, "CREATE TABLE IF NOT EXISTS");
+			sql = CreateIfNotExists.Replace(sql, "CREATE TABLE IF NOT EXISTS");
 			sql = Schema.Replace(sql, "");
 			sql = BracketedType.Replace(sql, m => { string type = m.Groups[1].Value.ToLowerInvariant(); return type == "smalldatetime" ? "DATETIME" : type == "float" ? "DOUBLE" : type; });
 			// MariaDB's counter column must be a key: one that is not the primary key is made it.
@@ -81,8 +85,11 @@ namespace MsSqlStandIn {
 			sql = GetDate.Replace(sql, "NOW()");
 			sql = Len.Replace(sql, "CHAR_LENGTH(");
 			sql = RewriteIsNull(sql);
-			if (CreateTable.IsMatch(sql))
+			if (CreateTable.IsMatch(sql)) {
 				sql = UnseparatedConstraint.Replace(KeyOptions.Replace(sql, ""), ", $1");
+				// MariaDB's CHAR holds at most 255 characters; a longer one is a VARCHAR.
+				sql = LongChar.Replace(sql, m => int.Parse(m.Groups[1].Value) > 255 ? "VARCHAR(" + m.Groups[1].Value + ")" : m.Value);
+			}
 			sql = SysObjects.Replace(sql, "(SELECT 1 AS Object_ID, 'U' AS Type, TABLE_NAME AS Name FROM information_schema.TABLES WHERE TABLE_SCHEMA = DATABASE()) sys_objects");
 			return TSqlRewriter.Rewrite(sql);
 		}

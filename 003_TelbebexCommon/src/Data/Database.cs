@@ -12,7 +12,7 @@ namespace Telbebex.Data {
 	/// The warehouse database. Runs SQL with positional '?' parameters on MS SQL Server
 	/// (SqlClient), MySQL (MySqlConnector) or Access (OleDb). The product writes its SQL in the
 	/// T-SQL/Access dialect; on MySQL, [brackets] and TOP n are turned into MySQL's forms.
-	/// A statement that starts with "Direct " is run as written, without that keyword.
+	/// A statement that starts with "Direct" and a space or line break is run as written, without that keyword.
 	/// </summary>
 	public class Database : IDisposable {
 		public enum DatabaseTypes {
@@ -78,7 +78,7 @@ namespace Telbebex.Data {
 		}
 
 		public DbCommand CreateCommand(string sql, object[] parameters) {
-			bool direct = sql.StartsWith("Direct ", StringComparison.OrdinalIgnoreCase);
+			bool direct = sql.Length > 6 && sql.StartsWith("Direct", StringComparison.OrdinalIgnoreCase) && char.IsWhiteSpace(sql[6]);
 			if (direct) sql = sql.Substring(7);
 			else if (DatabaseType == DatabaseTypes.MYSQL) sql = ToMySql(sql);
 			var command = Connection.CreateCommand();
