@@ -23,6 +23,15 @@ using TelbebexUtilityCenter.Managers;
 
 namespace InvoiceKazakhstan.Facades
 {
+    /// <summary>An SNT kept as a draft, with the warehouse document and parties it was made for.</summary>
+    public class SntDraft
+    {
+        public string whNumber;
+        public int partnerId;
+        public int objectId;
+        public SntV1 snt;
+    }
+
     /// <summary>
     /// The state of the module's session: the settings it logs in with, the documents the user has
     /// picked, what is to be signed and sent, the virtual-warehouse stores, and the warehouse
@@ -33,7 +42,9 @@ namespace InvoiceKazakhstan.Facades
         /// <summary>The running server (last one created); its settings and log.</summary>
         internal static Invoice_Kazakhstan server;
         /// <summary>The open manager window, null while the module is not started.</summary>
-        internal static UserControls.InvoiceKZManagerWindow test;
+        internal static UserControls.InvoiceKZManagerWindow test { get { return (UserControls.InvoiceKZManagerWindow)managerWindow; } set { managerWindow = value; } }
+        // Held as object so that the facade loads where WPF is absent (Mono); only the window's code needs it.
+        private static object managerWindow;
         /// <summary>Set when an editor has sent its document, so the lists are loaded again.</summary>
         internal static bool DocumentHasBeenSent;
         /// <summary>Unit of measure code → Russian name (InvoiceKZMeasureUnits).</summary>
@@ -758,15 +769,6 @@ namespace InvoiceKazakhstan.Facades
         #endregion
 
         #region SNT drafts
-
-        /// <summary>An SNT kept as a draft, with the warehouse document and parties it was made for.</summary>
-        public class SntDraft
-        {
-            public string whNumber;
-            public int partnerId;
-            public int objectId;
-            public SntV1 snt;
-        }
 
         private static string DraftsFolder
         {
