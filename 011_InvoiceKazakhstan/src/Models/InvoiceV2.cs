@@ -89,6 +89,7 @@ namespace InvoiceKazakhstan.Models
         public string quantity { get { return _quantity; } set { _quantity = value; OnPropertyChanged("quantity"); } }
         private double? _unitPrice;
         public double? unitPrice { get { return _unitPrice; } set { _unitPrice = value; OnPropertyChanged("unitPrice"); } }
+        public bool ShouldSerializeunitPrice() { return unitPrice.HasValue; }
         private double _priceWithoutTax;
         public double priceWithoutTax { get { return _priceWithoutTax; } set { _priceWithoutTax = value; OnPropertyChanged("priceWithoutTax"); } }
         private double _exciseRate;
