@@ -46,14 +46,14 @@ namespace InvoiceKazakhstan.Models
         }
 
         /// <summary>
-        /// Номера документов данного типа операции (2 - продажа, 1 - поставка), чьи даты лежат в
-        /// периоде, включая оба дня
+        /// Номера документов данного типа операции (2 - продажа, 1 - поставка), проведённых в
+        /// период (по времени записи UserRealTime, включая обе границы)
         /// </summary>
         public static List<int> GetAcctsByDates(DateTime _from, DateTime _to, int _operType)
         {
             var accts = new List<int>();
-            var table = GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select DISTINCT Acct From Operations Where OperType = ? AND Date >= ? AND Date < ? Order By Acct",
-                new object[] { _operType, _from.Date, _to.Date.AddDays(1) }).Tables[0];
+            var table = GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select DISTINCT Acct From Operations Where OperType = ? AND UserRealTime >= ? AND UserRealTime <= ? Order By Acct",
+                new object[] { _operType, _from, _to }).Tables[0];
             foreach (DataRow dr in table.Rows)
                 accts.Add(Convert.ToInt32(dr["Acct"]));
             return accts;
