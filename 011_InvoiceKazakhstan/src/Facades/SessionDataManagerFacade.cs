@@ -610,16 +610,18 @@ namespace InvoiceKazakhstan.Facades
             return partners.Add() ? partners.Partner.ID : 0;
         }
 
-        /// <summary>The invoice's line becomes a good of the warehouse, which it is then linked to.</summary>
+        /// <summary>The invoice's line becomes a good of the warehouse (in the VAT group of its rate), which it is then linked to.</summary>
         internal static bool AddProductToDB(WhProduct product)
         {
             Telbebex.Nomenclatures.Goods goods = GlobalData.WHPro.goods;
             string measure;
             measureCodes.TryGetValue(product.measureCode ?? "", out measure);
+            object vatGroup = GlobalData.WHPro.dbApp.ExecuteScalar("Direct Select ID From VATGroups Where VATValue = ?", new object[] { product.ndsRate });
             goods.Good = new CommonModule.TGood
             {
                 Code = (goods.GetMaxCode() + 1).ToString(), Name = product.productName, DisplayName = product.productName, Measure1 = measure ?? "",
-                PriceIn = product.quantity > 0 ? product.priceWithoutTax / product.quantity : 0, PriceOut1 = product.priceOut, GroupID = 1, VATGroupID = 1,
+                PriceIn = product.quantity > 0 ? product.priceWithoutTax / product.quantity : 0, PriceOut1 = product.priceOut, GroupID = 1,
+                VATGroupID = vatGroup == null || vatGroup == DBNull.Value ? 1 : Convert.ToInt32(vatGroup),
             };
             if (!goods.Add())
                 return false;
