@@ -10,6 +10,7 @@ using InvoiceKazakhstan.Converters;
 using InvoiceKazakhstan.Facades;
 using TelbebexUtilityCenter.Managers;
 using InvoiceKazakhstan.SntWebService;
+using InvoiceKazakhstan.TaxpayerStoreWebService;
 using InvoiceKazakhstan.ENUMs;
 using System.Collections.ObjectModel;
 

@@ -449,7 +449,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                     SessionDataManagerFacade.RefreshObjects();
 
                                     MyInvoiceInfo info = new MyInvoiceInfo();
-                                    info.direction = InvoiceService.InvoiceDirection.OUTBOUND;
+                                    info.direction = InvoiceDirection.OUTBOUND;
                                     info.turnoverNum = selectedSnt.Snt.number;
                                     info.myObject = selectedSnt.Object;
                                     info.myPartner = selectedSnt.Partner;
@@ -542,7 +542,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
                                     // The invoice window opens on the same date range as this one,
                                     // always for outbound invoices.
-                                    InvoiceService.Criteria invoiceCriteria = new InvoiceService.Criteria();
+                                    InvoiceKazakhstan.InvoiceService.Criteria invoiceCriteria = new InvoiceKazakhstan.InvoiceService.Criteria();
                                     invoiceCriteria.dateFrom = this.criteria.dateFrom;
                                     invoiceCriteria.dateTo = this.criteria.dateTo;
                                     invoiceCriteria.direction = InvoiceDirection.OUTBOUND;
