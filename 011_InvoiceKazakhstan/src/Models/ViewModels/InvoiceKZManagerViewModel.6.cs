@@ -1,5 +1,6 @@
 using System;
 using System.ComponentModel;
+using System.Linq;
 using System.Threading;
 using System.Threading.Tasks;
 using System.Windows;
@@ -32,12 +33,18 @@ namespace InvoiceKazakhstan.Models.ViewModels
                           SessionDataManagerFacade.setSelectedMySntInfo(null);
                           if(window.ShowDialog() == true)
                           {
+                              // The (merged) sale chosen in the operator's tab, else its first one.
+                              var content = (window.DataContext as SelectSalesByDateTimeRangeViewModel)?.SelectedTab?.Content;
                               cancelTokenSource = new CancellationTokenSource();
                               token = cancelTokenSource.Token;
                               Task t = Task.Factory.StartNew(() =>
                               {
                                   Thread.CurrentThread.CurrentCulture = SessionDataManagerFacade.SetUICulture("bg-BG");
+                                  SelectedSale = content?.selectedItems.FirstOrDefault() ?? content?.filtredItems.FirstOrDefault();
                                   IsLoading = false;
+                                  // The summary SNT is built from that sale as an SNT on a sale.
+                                  if (SelectedSale != null)
+                                      dispatcher.Invoke(() => CreateSntOnSaleCommand.Execute(null));
                               }, token);
                           }
                           else
