@@ -134,16 +134,17 @@ namespace InvoiceKazakhstan.Models.ViewModels
             Task.Factory.StartNew(() =>
             {
                 Thread.CurrentThread.CurrentCulture = SessionDataManagerFacade.SetUICulture("bg-BG");
-                try
+                // A table that fails to sync leaves its UpdateComplete flag false; the others go on.
+                foreach (Action sync in new Action[] { CreateBalanceUpdatesTable, CreateSntUpdatesTable, CreateEsfUpdatesTable, CreateUFormUpdatesTable })
                 {
-                    CreateBalanceUpdatesTable();
-                    CreateSntUpdatesTable();
-                    CreateEsfUpdatesTable();
-                    CreateUFormUpdatesTable();
-                }
-                catch (Exception ex)
-                {
-                    SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                    try
+                    {
+                        sync();
+                    }
+                    catch (Exception ex)
+                    {
+                        SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                    }
                 }
             }, token);
         }
