@@ -131,12 +131,21 @@ namespace InvoiceKazakhstan.Models.ViewModels
                 SelectedSnt.registrationNumber = response.acceptedList[0].registrationNumber;
                 SelectedSnt.IsNewSnt = false;
                 OnPropertyChanged(nameof(IsSendable));
+                SessionDataManagerFacade.DocumentHasBeenSent = true;
 
-                if (!string.IsNullOrEmpty(SelectedSnt.whNumber))
-                    AddSaleInfoToInvoiceKZdbTable(SelectedSnt);
+                // The SNT is registered; a failure of the local record is logged and shown.
+                try
+                {
+                    if (!string.IsNullOrEmpty(SelectedSnt.whNumber))
+                        AddSaleInfoToInvoiceKZdbTable(SelectedSnt);
+                }
+                catch (Exception ex)
+                {
+                    SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                    SessionDataManagerFacade.ShowMessage(ex.Message);
+                }
 
                 SessionDataManagerFacade.ShowMessage("СНТ отправлена");
-                SessionDataManagerFacade.DocumentHasBeenSent = true;
             }
             else if (response.declinedList != null)
             {
