@@ -113,6 +113,7 @@ namespace TelbebexUtilityCenter
             _TimeToGetData, _TimeToSendData;
         public bool _FTPServerAddress, _FTPServerPort, _HTTPAddress, _KIDField, _PartnerIDField, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
             _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00;
+        public bool _HTTPPort, _MailFrom, _MailTo, _Password0, _Password1, _Password2, _Password3;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;
@@ -182,6 +183,9 @@ namespace TelbebexUtilityCenter
         public string IDString { get; set; } = "";
         public string UserLogin { get; set; } = "";
         public string UserPassword { get; set; } = "";
+        public string Password0 { get; set; } = "";
+        public string Password1 { get; set; } = "";
+        public string Password2 { get; set; } = "";
         /// <summary>The partner groups a server works with, as IDs between commas: ",1,2,".</summary>
         public string PartnersGroupsIDList { get; set; } = "";
         public string FTPServerAddress { get; set; } = "";

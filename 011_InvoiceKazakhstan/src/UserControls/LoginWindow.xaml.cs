@@ -3,8 +3,6 @@ using System.Windows.Controls;
 using System.ComponentModel;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.Models.ViewModels;
-using InvoiceKazakhstan.Operations;
-using Common;
 using System.Windows.Interop;
 using System.Windows.Input;
 
@@ -55,6 +53,7 @@ namespace InvoiceKazakhstan.UserControls
         private void pin_PasswordChanged(object sender, RoutedEventArgs e)
         {
             var passbox = sender as PasswordBox;
+            SessionDataManagerFacade.setAuthCertPin(passbox.Password);
         }
 
         /// <summary>

@@ -1,10 +1,7 @@
-using InvoiceKazakhstan.Entities;
 using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.InvoiceService;
-using InvoiceKazakhstan.Models.WrapperModels;
 using TelbebexUtilityCenter.Managers;
-using TelbebexUtilityCenter.Models.ViewModels;
 using Operations;
 using System;
 using System.ComponentModel;
@@ -658,7 +655,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                         // On success the loading flag is not cleared in this
                                         // method. The view model created here and its Notify
                                         // handler take over from this point.
-                                        CreatSntVievModel(mSnt, isTransit: false).Notify += CreateSntVievModelComplete_Notify;
+                                        CreatSntVievModel(mSnt, isDraft: false).Notify += CreateSntVievModelComplete_Notify;
 
                                         Logger.RegisterMessage(SessionDataManagerFacade.server, "final stage complete");
 
