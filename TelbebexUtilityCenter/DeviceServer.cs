@@ -112,7 +112,7 @@ namespace TelbebexUtilityCenter
             _StringOption5, _StringOption6, _StringOption7, _StringOption8, _StringOption9, _SupportedInterfaces,
             _TimeToGetData, _TimeToSendData;
         public bool _FTPServerAddress, _FTPServerPort, _HTTPAddress, _KIDField, _PartnerIDField, _ImageFolder, _MIPrice, _ObjectsGroupsList, _Option1, _Option2, _Option3, _PartnersGroupsList, _Prefix,
-            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00;
+            _UsePricesWithVAT, _UserLogin, _UserPassword, _Usability, _DriverID, _IDString, _MultiDevice, _StringOption00, _HTTPPort, _MailTo, _MailFrom;
 
         /// <summary>SUPTO (sales under Regulation N-18) mode and its printer module, as the server reads them from its settings.</summary>
         public bool IsSUPTOModeEnabled;

@@ -23,6 +23,9 @@ namespace TelbebexUtilityCenter
     {
         public static WarehousePro WHPro { get; set; }
 
+        /// <summary>The program's version, as the servers name it to the services they call.</summary>
+        public static string Version { get; } = typeof(GlobalData).Assembly.GetName().Version.ToString();
+
         /// <summary>The program's settings file: one section per server and the program's properties.</summary>
         public static UtilityCenterConfig Config { get; set; } = new UtilityCenterConfig(Path.Combine(CommonModule.GetApplicationDataPath(), "UtilityCenter.config"));
 

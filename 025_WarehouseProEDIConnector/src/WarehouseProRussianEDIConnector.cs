@@ -14,6 +14,8 @@ using WarehouseProEDIConnector.Forms;
 using WarehouseProEDIConnector.Helpers;
 using WarehouseProRussianEDIConnector.Client;
 using Properties = WarehouseProRussianEDIConnector.Properties;
+using PropertyAttributes = TelbebexUtilityCenter.PropertyGridExt.PropertyAttributes;
+using MainForm = WarehouseProEDIConnector.Forms.MainForm;
 
 namespace WarehouseProEDIConnector
 {
@@ -842,7 +844,7 @@ namespace WarehouseProEDIConnector
         {
             var client = new PlatformaClient();
             var res = client.LogIn();
-            if (res != ResultCode.OK)
+            if (res != Enums.LoginState.Success)
             {
                 ServerMessage = client.LastError;
                 Logger.RegisterMessage(this, JsonHelper.ToString(client.LastError));

@@ -5,24 +5,14 @@ using System.Net;
 using System.Security.Cryptography.X509Certificates;
 using System.Text;
 using System.Windows.Forms;
-using Log4NetWare;
 using TelbebexUtilityCenter.Managers;
 using WarehouseProEDIConnector.Enums;
 using WarehouseProEDIConnector.Helpers;
 using WarehouseProEDIConnector.Models;
 using WarehouseProEDIConnector.Models.CRPT.Request;
 using WarehouseProEDIConnector.Models.CRPT.Response;
-using WarehouseProEDIConnector.Models.CRPT.Response.Documents;
 using WarehouseProEDIConnector.Models.Data;
 using WarehouseProEDIConnector.Models.Data.General;
-using WarehouseProEDIConnector.Models.Data.Response;
-using WarehouseProEDIConnector.Models.Enums;
-using WarehouseProEDIConnector.Models.ProEDI.DocumentBody;
-using WarehouseProEDIConnector.Models.ProEDI.ExtExchange;
-using WarehouseProEDIConnector.Models.ProEDI.KmDraftDescription;
-using WarehouseProEDIConnector.Models.ProEDI.UPD;
-using Nomenclatures;
-using WarehouseProEDIConnector.Models.CRPT.Response.Lists;
 namespace WarehouseProEDIConnector.Client
 {
     public class CRPTClient : EDIClientBase

@@ -113,16 +113,16 @@ namespace WarehouseProEDIConnector.Client
         //--------------------------------------------------------------------------
         // ANCHORS
         //--------------------------------------------------------------------------
-        public virtual void OpenConnection(string Endpoint, string Method, IDictionary<string, string> pars = null)
+        public virtual void OpenConnection(string Endpoint, string method, IDictionary<string, string> parameters = null)
         {
-            // Runs first because it may replace a null pars with an empty dictionary.
-            var query = PrepareParameters(ref pars);
+            // Runs first because it may replace a null parameters with an empty dictionary.
+            var query = PrepareParameters(ref parameters);
 
             RequestUri = new Uri(BaseAddress, Endpoint);
             // "?" is always appended, so with no parameters the URL ends with a bare "?".
             Request = (HttpWebRequest)HttpWebRequest.Create(RequestUri?.ToString() + "?" + query);
-            // A null Method throws here.
-            Request.Method = Method.ToUpper();
+            // A null method throws here.
+            Request.Method = method.ToUpper();
             Request.UserAgent = "Telbebex Utility Center/" + TelbebexUtilityCenter.GlobalData.Version;
         }
 

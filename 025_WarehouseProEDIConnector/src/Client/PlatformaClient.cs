@@ -14,12 +14,11 @@ using WarehouseProEDIConnector.Models.Data.General;
 using System.Windows.Forms;
 using Telbebex.Data;
 using TelbebexUtilityCenter;
-using Telbebex.Common.CommonModule;
+using static Telbebex.Common.CommonModule;
 using TelbebexUtilityCenter.Managers;
-using TelbebexUtilityCenter.Json;
+using Newtonsoft.Json;
 using WarehouseProRussianEDIConnector.Forms;
 using WarehouseProEDIConnector.Forms;
-using WarehouseProEDIConnector.Models.Data.Document.Invoice;
 using WarehouseProRussianEDIConnector;
 
 namespace WarehouseProEDIConnector.Client

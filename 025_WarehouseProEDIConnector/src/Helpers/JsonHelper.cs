@@ -2,8 +2,8 @@ namespace WarehouseProEDIConnector.Helpers
 {
     using System.Collections.Generic;
     using System.Diagnostics;
-    using TelbebexUtilityCenter.Json;
-    using TelbebexUtilityCenter.Json.Linq;
+    using Newtonsoft.Json;
+    using Newtonsoft.Json.Linq;
     using System;
 
     /// <summary>

@@ -1,10 +1,6 @@
 using System.ComponentModel;
 using System.Xml.Serialization;
 using WarehouseProEDIConnector.Models.Data.General;
-using WarehouseProEDIConnector.Models.Interfaces;
-using WarehouseProEDIConnector.Models.Taxcom.Common;
-using WarehouseProEDIConnector.Models.Taxcom.Request.Invoice;
-using WarehouseProEDIConnector.Models.Taxcom.Response.Invoice;
 
 namespace WarehouseProEDIConnector.Models.Taxcom.Response
 {
