@@ -64,6 +64,7 @@ namespace WarehouseProEDIConnector
             _OptionList3 = true;
             _BoolOption0 = true;
             _DocumentType = true;
+            _StringOption2 = true;
 
             GlobalData.WHProInit(true);
             Translate();
@@ -287,6 +288,12 @@ namespace WarehouseProEDIConnector
         public override void StartWorking()
         {
             base.StartWorking();
+            Started = true;
+            InitializeSendTimer();
+            InitializeGetTimer();
+            ThreadTimer = new Timer { Interval = 1000 };
+            ThreadTimer.Tick += ThreadTimerTick;
+            ThreadTimer.Start();
             ServerActiveState = ServerActiveState.Connecting;
 
             // Re-initialises the shared warehouse data before Prepare queries users, VAT groups,
@@ -662,6 +669,9 @@ namespace WarehouseProEDIConnector
             Common.SelectedOperType = DocumentType;
             Common.UpdateExisitingItemNames = BoolOption0;
             Common.ExtendedLog = true;
+            Common.PlatformaAddress = HTTPAddress;
+            Common.CRPTAddress = StringOption2;
+            X509.ThumbPrint = UserLogin;
 
             return true;
         }

@@ -1,5 +1,6 @@
 #!/usr/bin/python3
-"""Stand-in for the CRPT marking API ("Честный знак") that 021_WarehouseProCRPTConnector calls.
+"""Stand-in for the CRPT marking API ("Честный знак") that 021_WarehouseProCRPTConnector and
+025_WarehouseProEDIConnector call.
 
 Serves on 127.0.0.1 (port from the command line, 8096 by default) from the participants, CDN hosts
 and codes of codes.json:
@@ -7,7 +8,10 @@ and codes of codes.json:
   GET  /<host>/api/v4/true-api/cdn/health/check  the host's avgTimeMs, 503 for a host that is "down"
   POST /<host>/api/v4/true-api/codes/check       {codes: [...]}: each code's check from the codes held
   GET  /api/v3/true-api/auth/key                 {uuid, data} to sign
-  POST /api/v3/true-api/auth/simpleSignIn        {uuid, data: detached CMS signature of data} -> {token}
+  POST /api/v3/true-api/auth/simpleSignIn        {uuid, data: CMS signature of data, detached or holding it}
+                                                 -> {token}
+  POST /api/v3/true-api/cises/info               ["<cis>"] (Bearer token): [{cisInfo}] of the code held
+                                                 (packageType, child codes of a pack), 404 when not held
   POST /api/v3/true-api/lk/documents/create      CONNECT_TAP (Bearer token): the signed document's codes
                                                  get their connectDate and expirationDate
 The X-API-KEY must be an ECR token of codes.json (its participant is the codes' owner or not). CRPT's
@@ -24,16 +28,19 @@ keys, tokens = {}, set()
 
 
 def signed(signature_b64, content):
-    """True when the base64 detached CMS signature is a valid signature of content."""
+    """True when the base64 CMS signature, detached or holding its content, is a valid signature of content."""
     with tempfile.TemporaryDirectory() as folder:
-        sig, data = os.path.join(folder, "sig"), os.path.join(folder, "data")
+        sig, data, out = os.path.join(folder, "sig"), os.path.join(folder, "data"), os.path.join(folder, "out")
         try:
             open(sig, "wb").write(base64.b64decode(signature_b64, validate=True))
         except ValueError:
             return False
         open(data, "wb").write(content)
+        if subprocess.run(["openssl", "cms", "-verify", "-binary", "-noverify", "-inform", "DER", "-in", sig,
+                           "-content", data, "-out", os.devnull], capture_output=True).returncode == 0:
+            return True
         return subprocess.run(["openssl", "cms", "-verify", "-binary", "-noverify", "-inform", "DER", "-in", sig,
-                               "-content", data, "-out", os.devnull], capture_output=True).returncode == 0
+                               "-out", out], capture_output=True).returncode == 0 and open(out, "rb").read() == content
 
 
 def check(code, inn):
@@ -109,6 +116,17 @@ class Handler(BaseHTTPRequestHandler):
             token = uuid.uuid4().hex
             tokens.add(token)
             return self.answer(200, {"token": token})
+        elif path == "/api/v3/true-api/cises/info" and method == "POST":
+            if self.headers.get("Authorization", "")[7:] not in tokens:
+                return self.error(401, "Требуется авторизация")
+            cises = self.body() or []
+            held = [CODES.get(cis) for cis in cises]
+            if None in held:
+                return self.answer(404, [{"cisInfo": {"requestedCis": cis, "cis": cis}, "errorMessage": "Код не найден",
+                                          "errorCode": "404"} for cis, code in zip(cises, held) if code is None])
+            return self.answer(200, [{"cisInfo": {"requestedCis": cis, "cis": cis, "gtin": cis[2:16], "packageType": code["packageType"],
+                                                  "status": code["status"], "ownerInn": code["ownerInn"], "producerInn": code["producerInn"],
+                                                  "child": code.get("child", [])}} for cis, code in zip(cises, held)])
         elif path == "/api/v3/true-api/lk/documents/create" and method == "POST":
             if self.headers.get("Authorization", "")[7:] not in tokens:
                 return self.error(401, "Требуется авторизация")

@@ -37,7 +37,7 @@ namespace WarehouseProEDIConnector.Client
         }
         public CRPTClient() : base()
         {
-            BaseAddress = new Uri("https://ismotp.crptech.ru");
+            BaseAddress = new Uri(Common.CRPTAddress.Length > 0 ? Common.CRPTAddress : "https://ismotp.crptech.ru");
         }
 
         /// <summary>

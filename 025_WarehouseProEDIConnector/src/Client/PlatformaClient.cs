@@ -1638,7 +1638,7 @@ namespace WarehouseProEDIConnector.Client
 		}
 		public PlatformaClient() : base()
 		{
-			BaseAddress = new Uri("https://edo.platformaofd.ru");
+			BaseAddress = new Uri(Common.PlatformaAddress.Length > 0 ? Common.PlatformaAddress : "https://edo.platformaofd.ru");
 		}
 
 		/// <summary>

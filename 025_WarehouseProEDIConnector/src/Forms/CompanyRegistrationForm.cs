@@ -3,6 +3,7 @@ using System.Data;
 using System.Diagnostics;
 using System.Windows.Forms;
 using WarehouseProEDIConnector.Helpers;
+using WarehouseProEDIConnector.Models.Data.General;
 using WarehouseProEDIConnector.Models.Data.XMLSerializer;
 
 namespace WarehouseProEDIConnector.Forms
@@ -72,7 +73,7 @@ namespace WarehouseProEDIConnector.Forms
             tbINNIndividual.Text = Common.MyCompany.INN;
             // The stored name holds doubled quotes. They are collapsed for display, e.g. ""Acme""
             // becomes "Acme".
-            tbCompanyName.Text = Common.MyCompany.CompanyName.Replace("\"\"", "\"");
+            tbCompanyName.Text = (Common.MyCompany.CompanyName ?? string.Empty).Replace("\"\"", "\"");
             tbFullNameIndividual.Text = $"{Common.MyCompany.FullName.Last} {Common.MyCompany.FullName.First} {Common.MyCompany.FullName.Middle}";
             tbKPPCompany.Text = Common.MyCompany.KPP ?? string.Empty;
             tbEmailCompany.Text = Common.MyCompany.Email ?? string.Empty;
@@ -80,7 +81,7 @@ namespace WarehouseProEDIConnector.Forms
             // The mask already shows the +7 prefix, so it is stripped before filling the box, e.g.
             // "+79161234567" gives "9161234567".
             tbPhoneCompany.Text = Common.MyCompany.Phone == null ? string.Empty : Common.MyCompany.Phone.TrimStart('+').TrimStart('7');
-            tbPhoneIndividual.Text = Common.MyCompany.Phone;
+            tbPhoneIndividual.Text = Common.MyCompany.Phone ?? string.Empty;
             tbOGRNCompany.Text = Common.MyCompany.OGRN ?? string.Empty;
             tbOGRNIndividual.Text = Common.MyCompany.OGRN ?? string.Empty;
             tbTaxBranchCompany.Text = Common.MyCompany.TaxBranch ?? string.Empty;
@@ -156,6 +157,7 @@ namespace WarehouseProEDIConnector.Forms
                     Common.MyCompany.OGRN = tbOGRNCompany.Text;
                     Common.MyCompany.TaxBranch = tbTaxBranchCompany.Text;
                     Common.MyCompany.Phone = Validator.GetDigitsOnly(tbPhoneCompany.Text);
+                    Common.MyCompany.RegistrationType = ERegistrationType.LE;
                     #endregion
                     break;
                 case 1:
@@ -229,6 +231,7 @@ namespace WarehouseProEDIConnector.Forms
                     Common.MyCompany.OGRN = tbOGRNIndividual.Text;
                     Common.MyCompany.TaxBranch = tbTaxBranchIndividual.Text;
                     Common.MyCompany.Phone = Validator.GetDigitsOnly(tbPhoneIndividual.Text);
+                    Common.MyCompany.RegistrationType = ERegistrationType.SP;
                     #endregion
                     break;
             }
@@ -289,6 +292,13 @@ namespace WarehouseProEDIConnector.Forms
             }
 
             Common.MyCompany.Address.City = tbCity.Text;
+            Common.MyCompany.Address.ZIP = tbZIPCode.Text;
+            Common.MyCompany.Address.District = tbDistrict.Text;
+            Common.MyCompany.Address.Settlement = tbSettlement.Text;
+            Common.MyCompany.Address.Street = tbStreet.Text;
+            Common.MyCompany.Address.House = tbHouse.Text;
+            Common.MyCompany.Address.Building = tbBuilding.Text;
+            Common.MyCompany.Address.Apartment = tbApartment.Text;
             Common.MyCompany.Address.State = int.Parse(cbState.SelectedValue.ToString());
             // The slots have a fixed order and empty fields keep their slot. With no postcode, the
             // string starts "643||" followed by the region value.

@@ -152,8 +152,10 @@ namespace WarehouseProEDIConnector.Forms
             operation.DocDate = doc.Created;
             operation.Note = "ЭДО " + doc.Acct;
             List<InvoiceItem> items = Common.CurrentXML.Document.InvoiceTable?.Items ?? Common.CurrentXML.Document.PackingList?.Details?.Items ?? new List<InvoiceItem>();
-            foreach (InvoiceItem item in items)
-                operation.AddByID(GoodID(item), item.Quantity, item.Price);
+            List<int> goods = items.ConvertAll(GoodID);
+            GlobalData.WHPro.goods.Load(true);
+            for (int i = 0; i < items.Count; i++)
+                operation.AddByID(goods[i], items[i].Quantity, items[i].Price);
             if (!operation.Save())
                 return Report(new MethodResult { Error = operation.InvalidData?.Message ?? "Документ не сохранён" }, null);
             return Report(new MethodResult { Success = true }, "Документ " + doc.Acct + " загружен: № " + operation.DocNumber);

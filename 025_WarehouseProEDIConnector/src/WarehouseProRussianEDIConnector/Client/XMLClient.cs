@@ -88,17 +88,18 @@ namespace WarehouseProRussianEDIConnector.Client
                         // The file is renamed to its FileID only when FileID holds no characters
                         // that are invalid in a file name. A null FileID passes IsPlainFileName,
                         // so the rename line still runs with it.
-                        if (doc.FileID != FSInfo.FullName && IsPlainFileName(doc.FileID))
-                            File.Move(FSInfo.FullName, FSInfo.FullName.Replace(Path.GetFileName(FSInfo.FullName), doc.FileID + ".xml"));
+                        string fullName = FSInfo.FullName;
+                        if (doc.FileID != Path.GetFileNameWithoutExtension(FSInfo.FullName) && IsPlainFileName(doc.FileID))
+                            File.Move(FSInfo.FullName, fullName = FSInfo.FullName.Replace(Path.GetFileName(FSInfo.FullName), doc.FileID + ".xml"));
 
                         // A file that deserializes but carries buyer information is logged and
                         // marked like an unreadable file.
                         if (doc.BuyerInformation != null )
                         {
                             Logger.RegisterMessage(this, "Возникла ошибка при чтении схемы УПД: " + FSInfo?.ToString());
-                            if (!Path.GetFileName(FSInfo.FullName).ToLower().Contains("corrupted"))
+                            if (!Path.GetFileName(fullName).ToLower().Contains("corrupted"))
                             {
-                                File.Move(FSInfo.FullName, FSInfo.FullName.Replace(Path.GetFileName(FSInfo.FullName), "Corrupted" + Path.GetFileName(FSInfo.FullName) + ".xml"));
+                                File.Move(fullName, fullName.Replace(Path.GetFileName(fullName), "Corrupted" + Path.GetFileName(fullName)));
                             }
                         }
                         else
