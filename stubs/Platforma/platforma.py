@@ -176,7 +176,7 @@ class Handler(BaseHTTPRequestHandler):
             found = sorted((d for d in documents() if d.get("parent") is None and d.get("recipient_id") == query.get("recipient_id")
                             and query.get("status") in (None, d["status"]) and (not types or d.get("title", "SELLER_TITLE") in types)
                             and query.get("created_from", "")[:10] <= d["created"][:10] <= query.get("created_till", "9999")[:10]),
-                           key=lambda d: d["created"])
+                           key=lambda d: (d["created"], int(d["id"])))
             size, page = int(query.get("page_size", 20)), int(query.get("page", 0))
             return self.answer(200, found[page * size:(page + 1) * size])
         if p == "/document/public/api/v3/document-flows" and method == "GET":
