@@ -77,6 +77,7 @@ namespace InvoiceKazakhstan.Models
     }
 
     /// <summary>The date range and direction a list of documents is filtered by.</summary>
+    [System.Xml.Serialization.XmlType("CriteriaBase")]
     public class Criteria : NotifyModel
     {
         private DateTime _dateFrom = DateTime.Today, _dateTo = DateTime.Now;
