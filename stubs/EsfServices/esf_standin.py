@@ -14,7 +14,8 @@ its HTTPAddress setting (https://127.0.0.1:PORT):
 A session belongs to the TIN it was created for. The documents it is sent are kept, with their
 status, in DATA_FOLDER/esf.json, and the queries are answered from them: a document is OUTBOUND for
 the TIN of its seller and INBOUND for the TIN of its customer. An uploaded SNT moves its goods in
-the virtual warehouse: out of the seller's store (OUTCOME) and into the customer's (INCOME).
+the virtual warehouse: out of the seller's store (OUTCOME, where it holds them) and into the
+customer's (INCOME).
 The certificate of the HTTPS server is DATA_FOLDER/cert.pem (made with openssl when missing).
 Usage: esf_standin.py PORT DATA_FOLDER
 """
@@ -88,14 +89,15 @@ def party_tin(document, *path):
     return text(element, "tin") if element is not None else ""
 
 
-def element(name, value):
+def element(name, value, namespace=None):
+    tag = '%s xmlns="%s"' % (name, namespace) if namespace is not None else name
     if isinstance(value, list):
-        return "".join(element(name, v) for v in value)
+        return "".join(element(name, v, namespace) for v in value)
     if isinstance(value, dict):
-        return "<%s>%s</%s>" % (name, "".join(element(k, v) for k, v in value.items()), name)
+        return "<%s>%s</%s>" % (tag, "".join(element(k, v, value.get("xmlns")) for k, v in value.items() if k != "xmlns"), name)
     if isinstance(value, bool):
         value = "true" if value else "false"
-    return "<%s>%s</%s>" % (name, escape(str(value)), name)
+    return "<%s>%s</%s>" % (tag, escape(str(value)), name)
 
 
 def session_tin(request):
@@ -148,6 +150,8 @@ def move_goods(snt, document):
                 continue
             store = store_of(tin)
             balance = next((b for b in state["balances"] if b["taxpayerStoreId"] == store["id"] and b["name"] == name), None)
+            if balance is None and sign < 0:
+                continue
             if balance is None:
                 balance = {"balanceId": new_id(), "tin": tin, "taxpayerStoreId": store["id"], "name": name,
                            "tnvedCode": text(product, "tnvedCode"), "gtinCode": text(product, "gtinCode"), "productId": new_id(),
@@ -188,8 +192,11 @@ def handle(service, operation, request):
         return "closeSessionResponse", {"status": "CLOSED"}
     tin = session_tin(request)
     if operation == "syncInvoiceRequest":
-        accepted = []
+        accepted, declined = [], []
         for index, info in enumerate(children(request, "invoiceUploadInfoList")):
+            if not text(info, "signature") or not text(request, "x509Certificate"):
+                declined.append({"index": index, "errors": {"errorCode": "SIGNATURE_NOT_VALID", "property": "signature", "text": "The invoice is not signed"}})
+                continue
             document = body(text(info, "invoiceBody"))
             invoice = {"id": new_id(), "seller": party_tin(document, "sellers", "SellerV2"), "customer": party_tin(document, "customers", "CustomerV2"),
                        "date": text(document, "date"), "status": "CREATED", "cancelReason": "", "inputDate": now(),
@@ -198,7 +205,7 @@ def handle(service, operation, request):
             invoice["registrationNumber"] = "ESF-%s-%s-%d" % (tin, invoice["inputDate"][:4], invoice["id"])
             state["invoices"].append(invoice)
             accepted.append({"id": invoice["id"], "index": index})
-        return "syncInvoiceResponse1", {"acceptedSet": accepted}
+        return "syncInvoiceResponse1", {"acceptedSet": accepted, "declinedSet": declined}
     if operation == "queryInvoiceRequest":
         criteria = child(request, "criteria")
         first, last = event_date(text(criteria, "dateFrom"))[:10], event_date(text(criteria, "dateTo"))[:10]
@@ -223,8 +230,11 @@ def handle(service, operation, request):
         status, side = ("DECLINED", "customer") if operation.startswith("decline") else ("REVOKED", "seller")
         return change_invoices(reasons[0] if reasons else request, [int(text(r, "id")) for r in reasons], status, tin, side)
     if operation == "sntUploadRequest":
-        accepted = []
+        accepted, declined = [], []
         for index, info in enumerate(children(request, "sntInfoList")):
+            if not text(info, "signature") or not text(request, "x509Certificate"):
+                declined.append({"index": index, "errorList": {"errorCode": "SIGNATURE_NOT_VALID", "property": "signature", "text": "The SNT is not signed"}})
+                continue
             document = body(text(info, "sntBody"))
             snt = {"id": new_id(), "seller": party_tin(document, "seller"), "customer": party_tin(document, "customer"), "status": "DELIVERED",
                    "cancelReason": "", "inputDate": now(), "body": text(info, "sntBody"), "signature": text(info, "signature")}
@@ -233,7 +243,7 @@ def handle(service, operation, request):
             state["snts"].append(snt)
             move_goods(snt, document)
             accepted.append({"id": snt["id"], "registrationNumber": snt["registrationNumber"], "index": index})
-        return "sntUploadResponse", {"acceptedList": accepted}
+        return "sntUploadResponse", {"acceptedList": accepted, "declinedList": declined}
     if operation == "sntQueryByIdRequest":
         ids = [int(c.text) for c in children(request, "idList")]
         return "sntQueryByIdResponse", {"sntInfoList": [snt_info(s) for s in state["snts"] if s["id"] in ids and tin in (s["seller"], s["customer"])]}
@@ -249,7 +259,7 @@ def handle(service, operation, request):
             uform["lastUpdateDate"], uform["registrationNumber"] = uform["inputDate"], "KZ-UFORM-%010d" % uform["id"]
             state["uforms"].append(uform)
             accepted.append({"id": uform["id"], "registrationNumber": uform["registrationNumber"], "index": index})
-        return "uploadUFormResponse", {"acceptedList": accepted}
+        return "uploadUFormResponse", {"acceptedList": accepted, "declinedList": []}
     if operation == "queryUpdatesRequest" and service == "UFormService":
         found, last = updates_after([u for u in state["uforms"] if u["tin"] == tin], request, "lastUFormId")
         end = found[-1] if found else {"lastUpdateDate": event_date(text(request, "lastEventDate")), "id": int(text(request, "lastUFormId") or 0)}
@@ -263,7 +273,8 @@ def handle(service, operation, request):
     if operation == "balanceQueryCurrentStatusRequest":
         limit = int(text(request, "limit") or 0) or 1000
         found = [b for b in state["balances"] if b["tin"] == tin and b["balanceId"] > int(text(request, "lastBalanceId") or 0)]
-        return "balanceQueryCurrentStatusResponse", {"balances": found[:limit], "lastBlock": len(found) <= limit}
+        # The proxy reads a balance's fields in the service's namespace (its type names none of its own).
+        return "balanceQueryCurrentStatusResponse", {"balances": [dict(b, xmlns="namespace.vstore") for b in found[:limit]], "lastBlock": len(found) <= limit}
     if operation == "balanceQueryUpdatesRequest":
         found, last = updates_after([u for u in state["updates"] if u["tin"] == tin and u["direction"] == text(request, "direction")],
                                     request, "lastBalanceId", "updateDate")

@@ -20,7 +20,7 @@ namespace InvoiceKazakhstan.Services.Tests {
 	/// taxpayers of their own on the stand-in: a seller and its customer.
 	/// </summary>
 	public static class Esf {
-		public const string Address = "https://127.0.0.1:8191";
+		public const string Address = "https://127.0.0.1:8111";
 		public static readonly string Server = Environment.GetEnvironmentVariable("TELBEBEX_TEST_SERVER") ?? "127.0.0.1,3307";
 		public static readonly string Folder = Path.Combine(Path.GetTempPath(), "whpro-esf-" + Guid.NewGuid().ToString("N"));
 		public static readonly string Name = "esfwh_" + Guid.NewGuid().ToString("N").Substring(0, 8);

@@ -1,9 +1,15 @@
 using System;
+using System.Collections.ObjectModel;
 using System.Linq;
+using System.Reflection;
 using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.InvoiceService;
 using InvoiceKazakhstan.Models;
+using InvoiceKazakhstan.SntWebService;
+using InvoiceKazakhstan.TaxpayerStoreWebService;
+using InvoiceKazakhstan.UFormWebService;
+using InvoiceKazakhstan.VstoreBalanceWebService;
 using Xunit;
 
 namespace InvoiceKazakhstan.Services.Tests {
@@ -99,6 +105,83 @@ namespace InvoiceKazakhstan.Services.Tests {
 			SessionDataManagerFacade.setInvoiceSignatureIdWithReason(Esf.Sign(ParsingManager.GenerateSignedData(SessionDataManagerFacade.getInvoiceIdWithReasonsList_LocalService())));
 			Assert.True(InvoiceServiceOperationsFacade.RevokeInvoiceById());
 			Assert.Equal(InvoiceStatus.REVOKED, Query(id).invoiceStatus);
+		}
+	
+		/// <summary>The seller's SNT of a good to the customer, signed and sent as the SNT editor sends it.</summary>
+		private static UploadSntResponse SendSnt(string number, string good, double quantity) {
+			var snt = new SntV1 { number = number, date = DateTime.Today.ToString("dd.MM.yyyy"), sntType = SntType.PRIMARY_SNT };
+			snt.seller.tin = Esf.Seller;
+			snt.customer.tin = Esf.Customer;
+			snt.productSet.products.Add(new SntProductV1 { productName = good, tnvedCode = "1101001000", measureUnitCode = "166", quantity = quantity, priceWithTax = 112 * quantity });
+			Esf.LogIn(Esf.Seller);
+			SessionDataManagerFacade.setSelectedMySntInfo(new MySntInfo(snt));
+			SessionDataManagerFacade.setSntSignature(Esf.Sign(SessionDataManagerFacade.getSntBodyString()));
+			UploadSntResponse response;
+			Assert.True(SntWebServiceOperationFacade.UploadSnt(out response));
+			return response;
+		}
+
+		/// <summary>A sent SNT is registered, read back by its id, and loaded by the customer as inbound.</summary>
+		[Fact]
+		public void SignAndSendSntThenLoadIt() {
+			SntUploadAccepted accepted = SendSnt("000000000110", "Сахар", 3).acceptedList.Single();
+			QuerySntResponse byId;
+			Assert.True(SntWebServiceOperationFacade.QuerySntById(out byId, new[] { accepted.id }));
+			Assert.Equal(accepted.registrationNumber, byId.sntInfoList.Single().registrationNumber);
+			Esf.LogIn(Esf.Customer);
+			SntQueryUpdatesResponse updates;
+			Assert.True(SntWebServiceOperationFacade.queryUpdate(out updates, DateTime.Today, Direction.INBOUND));
+			SntInfo info = updates.sntInfoList.Single(s => s.sntId == accepted.id);
+			Assert.Equal("000000000110", ParsingManager.getSntFromBodyString(info.documentInfo.sntBody).number);
+			Assert.True(SntWebServiceOperationFacade.queryUpdate(out updates, DateTime.Today, Direction.OUTBOUND));
+			Assert.DoesNotContain(updates.sntInfoList ?? new SntInfo[0], s => s.sntId == accepted.id);
+		}
+
+		/// <summary>An unsigned SNT is not accepted.</summary>
+		[Fact]
+		public void UnsignedSntIsDeclined() {
+			var snt = new SntV1 { number = "000000000210", sntType = SntType.PRIMARY_SNT };
+			Esf.LogIn(Esf.Seller);
+			SessionDataManagerFacade.setSelectedMySntInfo(new MySntInfo(snt));
+			SessionDataManagerFacade.setSntSignature("");
+			UploadSntResponse response;
+			Assert.True(SntWebServiceOperationFacade.UploadSnt(out response));
+			Assert.Empty(response.acceptedList ?? new SntUploadAccepted[0]);
+			Assert.NotEmpty(response.declinedList);
+		}
+
+		/// <summary>The journal of universal forms holds the form the taxpayer sent, with its body.</summary>
+		[Fact]
+		public void LoadUForms() {
+			Esf.LogIn(Esf.Seller);
+			var uform = new UFormV1 { number = "UF-1", date = DateTime.Today.ToString("dd.MM.yyyy"), type = euFormType.WRITE_OFF, senderTin = Esf.Seller };
+			// Sent by the module's UForm client (no job of the module sends one).
+			var client = (UFormWebServiceClient)typeof(UFormWebServiceOperationsFacade).GetMethod("getServiceClient", BindingFlags.NonPublic | BindingFlags.Static).Invoke(null, null);
+			UploadUFormResponse uploaded = client.uploadUForm(new UploadUFormRequest { sessionId = SessionDataManagerFacade.getSessionId(), x509Certificate = SessionDataManagerFacade.getX509SignCertificate(),
+				uFormInfoList = new[] { new UFormUploadInfo { uFormBody = ParsingManager.ToXml(uform), signature = Esf.Sign(ParsingManager.ToXml(uform)) } } });
+			UFormQueryUpdatesResponse response;
+			Assert.True(UFormWebServiceOperationsFacade.queryUpdates(out response, DateTime.Today, 0, 1000));
+			UFormInfo info = response.uFormInfoList.Single(u => u.uFormId == uploaded.acceptedList.Single().id);
+			Assert.Equal("UF-1", ParsingManager.getUFormFromBodyString(info.uFormBody).number);
+		}
+
+		/// <summary>
+		/// The virtual warehouse: the taxpayer's store holds the goods that came in by SNT, with
+		/// their balance, and the income is among the balance updates.
+		/// </summary>
+		[Fact]
+		public void VirtualWarehouseStoresBalancesAndUpdates() {
+			string good = "Рис " + Guid.NewGuid().ToString("N").Substring(0, 6);
+			string registrationNumber = SendSnt("000000000310", good, 5).acceptedList.Single().registrationNumber;
+			Esf.LogIn(Esf.Customer);
+			SessionDataManagerFacade.refreshStores();
+			TaxpayerStore[] stores = SessionDataManagerFacade.getStores();
+			var collection = new ObservableCollection<TaxpayerStore>();
+			SessionDataManagerFacade.getAllStores(stores, collection);
+			Assert.Equal(5, collection.Single().products.Single(p => p.name == good).quantity);
+			BalanceQueryUpdatesResponse updates;
+			Assert.True(VstoreBalanceWebServiceOperationFacade.QueryUpdates(out updates, 0, 100, DateTime.Today, BalanceUpdatesDirection.INCOME));
+			Assert.Equal(registrationNumber, updates.updates.Single(u => u.name == good).movementDoc);
 		}
 	}
 }

@@ -112,7 +112,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
         /// <summary>
         /// Builds the products the service reads from the warehouse lines, hands the SNT to the
-        /// session (whose upload list carries its body and signature) and uploads it. On
+        /// session (whose upload list carries its body and signature), signs it and uploads it. On
         /// acceptance the SNT gets its id and registration number, the sale it was built from is
         /// recorded in the local tables, and the manager reloads its lists.
         /// </summary>
@@ -120,6 +120,13 @@ namespace InvoiceKazakhstan.Models.ViewModels
         {
             FillProducts(SelectedSnt.Snt);
             SessionDataManagerFacade.setSelectedMySntInfo(SelectedSnt);
+
+            var signed = "";
+            var kalc = (KalkanCryptCOMLib.KalkanCryptCOM)Activator.CreateInstance(typeof(KalkanCryptCOMLib.KalkanCryptCOM));
+            kalc.Init();
+            kalc.LoadKeyStore(1, SessionDataManagerFacade.getSignCertificatePin(), SessionDataManagerFacade.getSignCertificatePath(), "");
+            kalc.SignData("", 2049, SessionDataManagerFacade.getSntBodyString(), ref signed);
+            SessionDataManagerFacade.setSntSignature(signed);
 
             UploadSntResponse response;
             if (!SntWebServiceOperationFacade.UploadSnt(out response))
