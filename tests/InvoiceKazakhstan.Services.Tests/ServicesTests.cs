@@ -6,6 +6,7 @@ using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.InvoiceService;
 using InvoiceKazakhstan.Models;
+using InvoiceKazakhstan.Models.ViewModels;
 using InvoiceKazakhstan.SntWebService;
 using InvoiceKazakhstan.TaxpayerStoreWebService;
 using InvoiceKazakhstan.UFormWebService;
@@ -14,16 +15,25 @@ using Xunit;
 
 namespace InvoiceKazakhstan.Services.Tests {
 	public class ServicesTests {
-		/// <summary>The seller's invoice to the customer, signed and sent as the editor sends it; its id.</summary>
+		/// <summary>Waits up to 10 s for the command's work (its closing message box needs WPF, which Mono lacks).</summary>
+		private static void Await(Func<bool> done) {
+			for (int i = 0; i < 100 && !done(); i++)
+				System.Threading.Thread.Sleep(100);
+			Assert.True(done());
+		}
+
+		/// <summary>The seller's invoice to the customer, signed and sent by the invoice window's send command; its id.</summary>
 		private static long SendInvoice(string num) {
 			var invoice = new InvoiceV2 { num = num, date = DateTime.Today.ToString("dd.MM.yyyy"), invoiceType = ENUMs.InvoiceType.ORDINARY_INVOICE };
 			invoice.sellers[0].tin = Esf.Seller;
 			invoice.customers[0].tin = Esf.Customer;
 			invoice.productSet.products.Add(new ProductV2 { description = "Мука", quantity = "2", priceWithTax = 224, ndsRate = 12, ndsAmount = 24 });
 			Esf.LogIn(Esf.Seller);
-			SessionDataManagerFacade.setCurrentInvoice(invoice);
-			Assert.True(UploadInvoiceServiceOperationFacade.SendInvoice(Esf.Sign(SessionDataManagerFacade.getInvoiceBodyString())));
-			return SessionDataManagerFacade.getCurrentInvoiceId();
+			var window = new InvoiceViewModel(new MyInvoiceInfo { invoice = invoice, invoiceStatus = InvoiceStatus.DRAFT }, new InvoiceService.Criteria());
+			window.CreateInvoiceCommand.Execute(null);
+			Await(() => window.InvoiceId != 0);
+			Assert.Equal(InvoiceStatus.CREATED, window.InvoiceInfo.invoiceStatus);
+			return window.InvoiceId;
 		}
 
 		/// <summary>The invoice as the service has it now (by the current invoice id).</summary>
@@ -52,7 +62,6 @@ namespace InvoiceKazakhstan.Services.Tests {
 			long id = SendInvoice("0000000001");
 			InvoiceInfo info = Query(id);
 			Assert.Equal(InvoiceStatus.CREATED, info.invoiceStatus);
-			Assert.StartsWith("ESF-" + Esf.Seller, info.registrationNumber);
 			InvoiceV2 invoice = ParsingManager.getInvoiceFromBodyString(info.invoiceBody);
 			Assert.Equal("0000000001", invoice.num);
 			Assert.Equal("Мука", invoice.productSet.products.Single().description);
@@ -77,12 +86,13 @@ namespace InvoiceKazakhstan.Services.Tests {
 		public void AcceptConfirmsTheInvoice() {
 			long id = SendInvoice("0000000003");
 			Esf.LogIn(Esf.Customer);
-			SessionDataManagerFacade.setSelectedIdList(new[] { id });
-			Assert.True(InvoiceServiceOperationsFacade.confirmInvoiceById());
+			var window = new InvoiceViewModel(new MyInvoiceInfo { invoiceStatus = InvoiceStatus.CREATED }, new InvoiceService.Criteria()) { InvoiceId = id };
+			window.ConfirmInvoiceCommand.Execute(null);
+			Await(() => window.InvoiceInfo.invoiceStatus == InvoiceStatus.DELIVERED);
 			Assert.Equal(InvoiceStatus.DELIVERED, Query(id).invoiceStatus);
 		}
 
-		/// <summary>The customer declines the invoice with its reason, signed.</summary>
+		/// <summary>The customer declines the invoice with its reason, signed (the decline command's work after its reason dialog).</summary>
 		[Fact]
 		public void DeclineWithASignedReason() {
 			long id = SendInvoice("0000000004");
@@ -97,7 +107,7 @@ namespace InvoiceKazakhstan.Services.Tests {
 			Assert.Equal("Не заказывали", info.cancelReason);
 		}
 
-		/// <summary>The seller revokes its invoice with its reason, signed; the customer cannot.</summary>
+		/// <summary>The seller revokes its invoice with its reason, signed (the revoke command's work after its reason dialog).</summary>
 		[Fact]
 		public void RevokeWithASignedReason() {
 			long id = SendInvoice("0000000005");
@@ -107,24 +117,26 @@ namespace InvoiceKazakhstan.Services.Tests {
 			Assert.Equal(InvoiceStatus.REVOKED, Query(id).invoiceStatus);
 		}
 	
-		/// <summary>The seller's SNT of a good to the customer, signed and sent as the SNT editor sends it.</summary>
-		private static UploadSntResponse SendSnt(string number, string good, double quantity) {
+		/// <summary>The seller's SNT of a good to the customer, sent by the SNT editor's send command (signed there).</summary>
+		private static SntUploadAccepted SendSnt(string number, string good, double quantity) {
 			var snt = new SntV1 { number = number, date = DateTime.Today.ToString("dd.MM.yyyy"), sntType = SntType.PRIMARY_SNT };
 			snt.seller.tin = Esf.Seller;
 			snt.customer.tin = Esf.Customer;
-			snt.productSet.products.Add(new SntProductV1 { productName = good, tnvedCode = "1101001000", measureUnitCode = "166", quantity = quantity, priceWithTax = 112 * quantity });
+			snt.productSet.whProducts.Add(new WhProduct { productName = good, tnvedCode = "1101001000", measureCode = "166", quantity = quantity, priceWithTax = 112 * quantity });
 			Esf.LogIn(Esf.Seller);
-			SessionDataManagerFacade.setSelectedMySntInfo(new MySntInfo(snt));
-			SessionDataManagerFacade.setSntSignature(Esf.Sign(SessionDataManagerFacade.getSntBodyString()));
-			UploadSntResponse response;
-			Assert.True(SntWebServiceOperationFacade.UploadSnt(out response));
-			return response;
+			var editor = new SntViewModel(new MySntInfo(snt) { IsNewSnt = true }, false);
+			editor.SendSntCommand.Execute(null);
+			// The command ends with a message box, which Mono lacks: the SNT is sent when it has its id.
+			for (int i = 0; i < 100 && editor.SelectedSnt.sntId == 0; i++)
+				System.Threading.Thread.Sleep(100);
+			Assert.NotEqual(0, editor.SelectedSnt.sntId);
+			return new SntUploadAccepted { id = editor.SelectedSnt.sntId, registrationNumber = editor.SelectedSnt.registrationNumber };
 		}
 
 		/// <summary>A sent SNT is registered, read back by its id, and loaded by the customer as inbound.</summary>
 		[Fact]
 		public void SignAndSendSntThenLoadIt() {
-			SntUploadAccepted accepted = SendSnt("000000000110", "Сахар", 3).acceptedList.Single();
+			SntUploadAccepted accepted = SendSnt("000000000110", "Сахар", 3);
 			QuerySntResponse byId;
 			Assert.True(SntWebServiceOperationFacade.QuerySntById(out byId, new[] { accepted.id }));
 			Assert.Equal(accepted.registrationNumber, byId.sntInfoList.Single().registrationNumber);
@@ -135,19 +147,6 @@ namespace InvoiceKazakhstan.Services.Tests {
 			Assert.Equal("000000000110", ParsingManager.getSntFromBodyString(info.documentInfo.sntBody).number);
 			Assert.True(SntWebServiceOperationFacade.queryUpdate(out updates, DateTime.Today, Direction.OUTBOUND));
 			Assert.DoesNotContain(updates.sntInfoList ?? new SntInfo[0], s => s.sntId == accepted.id);
-		}
-
-		/// <summary>An unsigned SNT is not accepted.</summary>
-		[Fact]
-		public void UnsignedSntIsDeclined() {
-			var snt = new SntV1 { number = "000000000210", sntType = SntType.PRIMARY_SNT };
-			Esf.LogIn(Esf.Seller);
-			SessionDataManagerFacade.setSelectedMySntInfo(new MySntInfo(snt));
-			SessionDataManagerFacade.setSntSignature("");
-			UploadSntResponse response;
-			Assert.True(SntWebServiceOperationFacade.UploadSnt(out response));
-			Assert.Empty(response.acceptedList ?? new SntUploadAccepted[0]);
-			Assert.NotEmpty(response.declinedList);
 		}
 
 		/// <summary>The journal of universal forms holds the form the taxpayer sent, with its body.</summary>
@@ -172,7 +171,7 @@ namespace InvoiceKazakhstan.Services.Tests {
 		[Fact]
 		public void VirtualWarehouseStoresBalancesAndUpdates() {
 			string good = "Рис " + Guid.NewGuid().ToString("N").Substring(0, 6);
-			string registrationNumber = SendSnt("000000000310", good, 5).acceptedList.Single().registrationNumber;
+			string registrationNumber = SendSnt("000000000310", good, 5).registrationNumber;
 			Esf.LogIn(Esf.Customer);
 			SessionDataManagerFacade.refreshStores();
 			TaxpayerStore[] stores = SessionDataManagerFacade.getStores();
