@@ -53,7 +53,13 @@ namespace InvoiceKazakhstan.Models.ViewModels
         private bool isVisibleUForm;
         private bool isVisibleDraftSnt;
 
-        private Visibility cancelBtnVisibility = Visibility.Hidden;
+        // Held as object so that the class loads where WPF is absent (Mono); null is Hidden.
+        private object cancelBtnVisibilityValue;
+        private Visibility cancelBtnVisibility
+        {
+            get { return cancelBtnVisibilityValue == null ? Visibility.Hidden : (Visibility)cancelBtnVisibilityValue; }
+            set { cancelBtnVisibilityValue = value; }
+        }
 
         private RelayCommand addDeclarationInfoCommand;
         private RelayCommand createAdditionalInvoiceCommand;
