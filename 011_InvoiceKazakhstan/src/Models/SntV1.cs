@@ -578,7 +578,7 @@ namespace InvoiceKazakhstan.Models
         public string currencyCode { get { return _currencyCode; } set { _currencyCode = value; OnPropertyChanged("currencyCode"); } }
         private double _currencyRate;
         public double currencyRate { get { return _currencyRate; } set { _currencyRate = value; OnPropertyChanged("currencyRate"); } }
-        private SntType _sntType;
+        private SntType _sntType = SntType.PRIMARY_SNT;
         public SntType sntType { get { return _sntType; } set { _sntType = value; OnPropertyChanged("sntType"); } }
         private string _relatedRegistrationNumber;
         public string relatedRegistrationNumber { get { return _relatedRegistrationNumber; } set { _relatedRegistrationNumber = value; OnPropertyChanged("relatedRegistrationNumber"); } }
