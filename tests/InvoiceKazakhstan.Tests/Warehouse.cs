@@ -7,7 +7,8 @@ using System.Threading;
 using System.Windows.Threading;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.Models.ViewModels;
-using InvoiceKazakhstan.TaxpayerStoreWebService;
+using InvoiceKazakhstan.Models;
+using InvoiceKazakhstan.SntWebService;
 using Telbebex.Data;
 using Telbebex.Setup;
 using TelbebexUtilityCenter;
@@ -105,9 +106,16 @@ namespace InvoiceKazakhstan.Tests {
 		public static T Field<T>(object target, string field) =>
 			(T)target.GetType().GetField(field, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(target);
 
-		/// <summary>The virtual-warehouse stores as the service last listed them.</summary>
-		public static void Stores(params long[] ids) =>
-			typeof(SessionDataManagerFacade).GetField("stores", BindingFlags.Static | BindingFlags.NonPublic).SetValue(null, ids.Select(id => new TaxpayerStore { id = id }).ToArray());
+		/// <summary>An SNT as the manager holds it, between these parties, of these general goods (name, quantity, price with tax).</summary>
+		public static MySntInfo Snt(string number, SntDirection direction, string sellerTin, string customerTin, params (string name, double qtty, double price)[] lines) {
+			var snt = new SntV1 { number = number, date = "01.12.2026", shippingDate = "01.12.2026" };
+			snt.seller.tin = sellerTin; snt.seller.name = "Seller " + sellerTin;
+			snt.customer.tin = customerTin; snt.customer.name = "Customer " + customerTin;
+			snt.consignor.tin = sellerTin; snt.consignee.tin = customerTin;
+			foreach (var line in lines)
+				snt.productSet.products.Add(new SntProductV1 { productName = line.name, quantity = line.qtty, price = line.price, priceWithTax = line.qtty * line.price });
+			return new MySntInfo(snt) { direction = direction, registrationNumber = Unique("SNT").Replace(" ", "-"), sntId = 77, status = SntStatus.DELIVERED };
+		}
 
 		/// <summary>Runs this thread's dispatcher (the window's) until the condition holds, 30 s at most.</summary>
 		public static bool Pump(Func<bool> done) {
