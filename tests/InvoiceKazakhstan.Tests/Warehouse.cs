@@ -65,11 +65,11 @@ namespace InvoiceKazakhstan.Tests {
 		public static string Unique(string name) => name + " " + Guid.NewGuid().ToString("N").Substring(0, 8);
 
 		/// <summary>A new good at this VAT rate (its own VAT group).</summary>
-		public static int Good(string name, double vat, string measure = "шт") {
+		public static int Good(string name, double vat, string measure = "шт", int group = 1) {
 			using (Database db = Open()) {
 				db.ExecuteNonQuery("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", name, name, vat);
-				int group = db.Identity("vatgroups");
-				db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2, Measure1, TaxGroup, GroupID) VALUES (?, ?, ?, ?, ?, 1)", name, name, name, measure, group);
+				int vatGroup = db.Identity("vatgroups");
+				db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2, Measure1, TaxGroup, GroupID) VALUES (?, ?, ?, ?, ?, ?)", name, name, name, measure, vatGroup, group);
 				return db.Identity("goods");
 			}
 		}
