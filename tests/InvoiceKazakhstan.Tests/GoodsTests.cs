@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.Linq;
 using InvoiceKazakhstan.Models;
+using InvoiceKazakhstan.Models.ViewModels;
 using Xunit;
 
 namespace InvoiceKazakhstan.Tests {
@@ -28,6 +29,24 @@ namespace InvoiceKazakhstan.Tests {
 			Assert.Equal(new[] { water, juice, appleJuice }, ((List<GoodRow>)args[1]).Select(g => g.Id));
 			// What the search box runs (the page shown is set on the window's dispatcher).
 			Assert.Equal(appleJuice, Assert.Single(GoodRow.LoadGoodRowsByString(apple.Substring(6))).Id);
+		}
+
+		[Fact]
+		public void TheProductCardKeepsItsBarcodesAndProfilesWithTheChosenDefault() {
+			string name = Warehouse.Unique("Cola");
+			int id = Warehouse.Good(name, 12);
+			var card = new GoodRowDetailsViewModel(Assert.Single(GoodRow.LoadGoodRowsByString(name)));
+			Assert.Equal((name, 1), (Assert.Single(card.Profiles).Name, card.Profiles[0].IsDefault));
+			card.AddNewProfileCommand.Execute(null);
+			card.SelectedProfile = card.Profiles[1];
+			card.SetAsDefaultCommand.Execute(null);
+			foreach (string code in new[] { "A1", "B2", "C3", "D4" }) {
+				card.AddBarcodeCommand.Execute(null);
+				card.Barcodes.Last().Code = code;
+			}
+			Warehouse.Call(card, "SaveChanges");
+			Assert.Equal("A1 B2 C3,D4", Warehouse.Rows("SELECT BarCode1, BarCode2, BarCode3 FROM goods WHERE ID = ?", id));
+			Assert.Equal($"{name} 0; {name}(1) 1", Warehouse.Rows("SELECT Name, IsDefault FROM invoicekzgoodsinfo WHERE GoodID = ? AND IsDeleted = 0 ORDER BY ID", id));
 		}
 	}
 }
