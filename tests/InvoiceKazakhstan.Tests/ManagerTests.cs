@@ -134,7 +134,7 @@ namespace InvoiceKazakhstan.Tests {
 		}
 
 		[Fact]
-		public void AnSntIsLinkedToTheSaleItsNumberNamesAndUnlinked() {
+		public void AnSntOrEsfIsLinkedToTheSaleItsNumberNamesAndUnlinked() {
 			int good = Warehouse.Good(Warehouse.Unique("Oil"), 12), partner = Warehouse.Partner(Warehouse.Unique("Cafe"), "990000000008");
 			int acct = Warehouse.Sale(partner, (good, 1, 10));
 			string number = "123456" + acct.ToString("D10") + "10";
@@ -149,6 +149,15 @@ namespace InvoiceKazakhstan.Tests {
 				manager.UnlinkSntFromSaleCommand.Execute(null);
 				Assert.Equal(("", $"2 {acct} 77 {number} 1", ""), (snt.whNumber, Row(), new MyOperationInfo(acct, 2).SntNumber));
 			}
+			// An ESF numbered on the portal: its leading digits name the sale.
+			MyInvoiceInfo2 invoice = manager.SelectedInvoice = Invoice(acct + "-K", "", false);
+			invoice.invoiceId = 88;
+			invoice.Invoice.invoiceType = InvoiceType.ADDITIONAL_INVOICE;
+			Make(manager, manager.LinkEsfToSaleCommand, () => !manager.IsLoading);
+			string esf() => Warehouse.Rows("SELECT OperType, WhNumber, DocumentID, IsCorrective, IsDeleted FROM invoicekzdocumentsinfo WHERE RegistrationNumber = ?", invoice.registrationNumber);
+			Assert.Equal((acct.ToString(), $"2 {acct} 88 1 0"), (invoice.whNumber, esf()));
+			manager.UnlinkEsfFromSaleCommand.Execute(null);
+			Assert.Equal(("", $"2 {acct} 88 1 1"), (invoice.whNumber, esf()));
 		}
 
 		[Fact]
