@@ -1,5 +1,6 @@
 using System;
 using System.Collections.Generic;
+using System.Collections.ObjectModel;
 using System.Linq;
 using System.Reflection;
 using InvoiceKazakhstan.ENUMs;
@@ -20,14 +21,18 @@ namespace InvoiceKazakhstan.Tests {
 	/// Invoke(Action), Visibility, windows) are run as the command runs them.
 	/// </summary>
 	public class ManagerTests {
+		/// <summary>Two sales of a partner merged in the summary window (the other sales of the day taken out of its tab) load as one entry.</summary>
 		[Fact]
 		public void TheSalesOfTheDayLoadWithMergedSalesAsOneEntry() {
 			int good = Warehouse.Good(Warehouse.Unique("Tea"), 12), partner = Warehouse.Partner(Warehouse.Unique("Shop"), "990000000001");
 			int single = Warehouse.Sale(partner, (good, 2, 50));
 			int first = Warehouse.Sale(partner, (good, 1, 50)), second = Warehouse.Sale(partner, (good, 3, 50));
-			using (var db = Warehouse.Open())
-				foreach (int src in new[] { first, second })
-					db.ExecuteNonQuery("INSERT INTO invoicekzoperationsinfo (AcctID, SrcAcctID, OperType, Date) VALUES (?, ?, 2, ?)", second, src, DateTime.Now);
+			var range = new SelectSalesByDateTimeRangeViewModel { DateFrom = DateTime.Today, DateTo = DateTime.Today, HoursFrom = 0, HoursTo = 23, MinutesTo = 59 };
+			range.SearchCommand.Execute(null);
+			var tab = range.Tabs.Single(t => t.Content.source.Any(s => s.Acct == first)).Content;
+			tab.selectedItems = new ObservableCollection<MyOperationInfo>(tab.filtredItems.Where(s => s.Acct != first && s.Acct != second));
+			tab.RemoveSaleCommand.Execute(null);
+			Warehouse.EndsInMessage(() => tab.MergeCommand.Execute(null));
 			InvoiceKZManagerViewModel manager = Warehouse.Manager();
 			Warehouse.Call(manager, "LoadSaleList");
 			Warehouse.Call(manager, "LoadMergedSales");

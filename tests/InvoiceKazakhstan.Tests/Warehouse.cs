@@ -102,6 +102,9 @@ namespace InvoiceKazakhstan.Tests {
 		public static object Call(object target, string method, params object[] args) =>
 			target.GetType().GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic | BindingFlags.Public).Invoke(target, args);
 
+		/// <summary>Runs a command that ends by showing a message box (WPF's, not to be had here): it gets that far.</summary>
+		public static void EndsInMessage(Action command) => Assert.Contains("PresentationFramework", Assert.Throws<FileNotFoundException>(command).Message);
+
 		/// <summary>A private field of the view model (a list its grids are filled from on the window's dispatcher).</summary>
 		public static T Field<T>(object target, string field) =>
 			(T)target.GetType().GetField(field, BindingFlags.Instance | BindingFlags.NonPublic).GetValue(target);
