@@ -93,7 +93,7 @@ namespace InvoiceKazakhstan.Tests {
 			manager.IsLoading = false;
 			Assert.True(command.CanExecute(null));
 			command.Execute(null);
-			Assert.True(Warehouse.Pump(made));
+			Assert.True(Warehouse.Await(made));
 		}
 
 		[Fact]

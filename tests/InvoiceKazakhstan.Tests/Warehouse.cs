@@ -4,7 +4,6 @@ using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading;
-using System.Windows.Threading;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.Models.ViewModels;
 using InvoiceKazakhstan.Models;
@@ -43,9 +42,9 @@ namespace InvoiceKazakhstan.Tests {
 		}
 
 		/// <summary>
-		/// The manager's view model, built as its window builds it (on this thread, whose dispatcher
-		/// it keeps), once its mirror-table sync is over (the warehouse has one connection): with no
-		/// tax service the SNT, ESF and UForm syncs each log their failure, the balance sync none.
+		/// The manager's view model, built as its window builds it, once its mirror-table sync is over
+		/// (the warehouse has one connection): with no tax service the SNT, ESF and UForm syncs each
+		/// log their failure, the balance sync none.
 		/// </summary>
 		public static InvoiceKZManagerViewModel Manager() {
 			int failures = 0;
@@ -53,7 +52,7 @@ namespace InvoiceKazakhstan.Tests {
 			Logger.MessageRegistered += count;
 			try {
 				var manager = new InvoiceKZManagerViewModel();
-				Assert.True(Pump(() => failures >= 3));
+				Assert.True(Await(() => failures >= 3));
 				return manager;
 			} finally {
 				Logger.MessageRegistered -= count;
@@ -120,16 +119,10 @@ namespace InvoiceKazakhstan.Tests {
 			return new MySntInfo(snt) { direction = direction, registrationNumber = Unique("SNT").Replace(" ", "-"), sntId = 77, status = SntStatus.DELIVERED };
 		}
 
-		/// <summary>Runs this thread's dispatcher (the window's) until the condition holds, 30 s at most.</summary>
-		public static bool Pump(Func<bool> done) {
-			for (int i = 0; i < 1500; i++) {
-				var frame = new DispatcherFrame();
-				Dispatcher.CurrentDispatcher.BeginInvoke(DispatcherPriority.Background, new Action(() => frame.Continue = false));
-				Dispatcher.PushFrame(frame);
-				if (done()) return true;
-				Thread.Sleep(20);
-			}
-			return false;
+		/// <summary>Waits for what a command does on its own thread, 30 s at most.</summary>
+		public static bool Await(Func<bool> done) {
+			for (int i = 0; i < 1500 && !done(); i++) Thread.Sleep(20);
+			return done();
 		}
 
 		public static string Rows(string sql, params object[] parameters) {
