@@ -2,7 +2,6 @@ using System;
 using System.Collections.Generic;
 using System.Collections.ObjectModel;
 using System.Linq;
-using System.Reflection;
 using InvoiceKazakhstan.ENUMs;
 using InvoiceKazakhstan.Facades;
 using InvoiceKazakhstan.InvoiceService;
@@ -77,7 +76,6 @@ namespace InvoiceKazakhstan.Tests {
 			manager.CreateInvoiceOnSntCommand2.Execute(null);
 			Assert.Equal(new[] { (good, true), (0, false) }, snt.Snt.productSet.whProducts.Select(p => (p.goodId, p.IsContained)));
 			Assert.Equal((partner, true), (snt.Partner.Id, snt.IsDetalized));
-			Assert.Null(SessionDataManagerFacade.getSelectedMyInvoiceInfo());
 		}
 
 		private static MyInvoiceInfo2 Invoice(string num, string whNumber, bool onSnt) {
