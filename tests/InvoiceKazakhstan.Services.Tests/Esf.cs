@@ -4,10 +4,12 @@ using System.IO;
 using System.Net;
 using System.Security.Cryptography.X509Certificates;
 using InvoiceKazakhstan.Facades;
+using InvoiceKazakhstan.Models.ViewModels;
 using KalkanCryptCOMLib;
 using Telbebex.Data;
 using Telbebex.Setup;
 using TelbebexUtilityCenter;
+using TelbebexUtilityCenter.Managers;
 using Xunit;
 using static Telbebex.Common.CommonModule;
 
@@ -65,6 +67,26 @@ namespace InvoiceKazakhstan.Services.Tests {
 			SessionDataManagerFacade.clearServices();
 			SessionDataManagerFacade.setUserTin(tin);
 			Assert.True(SessionServiceOperationsFacade.StartSession());
+		}
+
+		/// <summary>
+		/// The manager's view model of the taxpayer, built as its window builds it, once its mirror
+		/// tables are synchronised (the last one, UForms, done or its failure logged).
+		/// </summary>
+		public static InvoiceKZManagerViewModel Manager(string tin) {
+			LogIn(tin);
+			bool failed = false;
+			Action<string> last = m => failed |= m.Contains("CreateUFormUpdatesTable");
+			Logger.MessageRegistered += last;
+			try {
+				var manager = new InvoiceKZManagerViewModel();
+				for (int i = 0; i < 300 && !failed && !manager.UFormSourceInfoTable_UpdateComplete; i++)
+					System.Threading.Thread.Sleep(100);
+				Assert.True(failed || manager.UFormSourceInfoTable_UpdateComplete);
+				return manager;
+			} finally {
+				Logger.MessageRegistered -= last;
+			}
 		}
 
 		/// <summary>Signs the text with the signing key as the editors do (KalkanCrypt).</summary>

@@ -1,5 +1,7 @@
 using System;
+using System.Collections.Generic;
 using System.Collections.ObjectModel;
+using System.Data;
 using System.Linq;
 using System.Reflection;
 using InvoiceKazakhstan.ENUMs;
@@ -11,6 +13,8 @@ using InvoiceKazakhstan.SntWebService;
 using InvoiceKazakhstan.TaxpayerStoreWebService;
 using InvoiceKazakhstan.UFormWebService;
 using InvoiceKazakhstan.VstoreBalanceWebService;
+using Telbebex.Data;
+using TelbebexUtilityCenter;
 using Xunit;
 
 namespace InvoiceKazakhstan.Services.Tests {
@@ -23,11 +27,11 @@ namespace InvoiceKazakhstan.Services.Tests {
 		}
 
 		/// <summary>The seller's invoice to the customer, signed and sent by the invoice window's send command; its id.</summary>
-		private static long SendInvoice(string num) {
-			var invoice = new InvoiceV2 { num = num, date = DateTime.Today.ToString("dd.MM.yyyy"), invoiceType = ENUMs.InvoiceType.ORDINARY_INVOICE };
+		private static long SendInvoice(string num, ProductV2 product = null, string deliveryDocNum = null) {
+			var invoice = new InvoiceV2 { num = num, date = DateTime.Today.ToString("dd.MM.yyyy"), invoiceType = ENUMs.InvoiceType.ORDINARY_INVOICE, deliveryDocNum = deliveryDocNum };
 			invoice.sellers[0].tin = Esf.Seller;
 			invoice.customers[0].tin = Esf.Customer;
-			invoice.productSet.products.Add(new ProductV2 { description = "Мука", quantity = "2", priceWithTax = 224, ndsRate = 12, ndsAmount = 24 });
+			invoice.productSet.products.Add(product ?? new ProductV2 { description = "Мука", quantity = "2", priceWithTax = 224, ndsRate = 12, ndsAmount = 24 });
 			Esf.LogIn(Esf.Seller);
 			var window = new InvoiceViewModel(new MyInvoiceInfo { invoice = invoice, invoiceStatus = InvoiceStatus.DRAFT }, new InvoiceService.Criteria());
 			window.CreateInvoiceCommand.Execute(null);
@@ -181,6 +185,62 @@ namespace InvoiceKazakhstan.Services.Tests {
 			BalanceQueryUpdatesResponse updates;
 			Assert.True(VstoreBalanceWebServiceOperationFacade.QueryUpdates(out updates, 0, 100, DateTime.Today, BalanceUpdatesDirection.INCOME));
 			Assert.Equal(registrationNumber, updates.updates.Single(u => u.name == good).movementDoc);
+		}
+
+		/// <summary>The documents the manager loads for its period and direction (LoadInvoices, LoadSnts).</summary>
+		private static List<T> Load<T>(InvoiceKZManagerViewModel manager, string method) =>
+			(List<T>)typeof(InvoiceKZManagerViewModel).GetMethod(method, BindingFlags.Instance | BindingFlags.NonPublic).Invoke(manager, null);
+
+		/// <summary>
+		/// The declaration balances: the declared lines of an ESF come in (a new balance, then
+		/// added to), and an ESF of a sale without SNT ("NON SNT") writes them off; another ESF does not.
+		/// </summary>
+		[Fact]
+		public void DeclarationBalancesComeInByEsfAndAreWrittenOffByAnEsfWithoutSnt() {
+			string good = "Кофе " + Guid.NewGuid().ToString("N").Substring(0, 6), declaration = Guid.NewGuid().ToString("N").Substring(0, 12);
+			ProductV2 Line(string quantity) => new ProductV2 { description = good, quantity = quantity, priceWithTax = 100, productDeclaration = declaration, productNumberInDeclaration = "1" };
+			long bought = SendInvoice("0000000006", Line("10.5")), sold = SendInvoice("0000000007", Line("4"), "NON SNT");
+			GlobalData.WHPro.dbApp.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2) VALUES (?, ?, ?)", good, good, good);
+			GlobalData.WHPro.goods.Load(true);
+			string balance = SessionDataManagerFacade.getGoodIdByName(good) + " ";
+			string Balance() {
+				using (var db = new Database(Esf.Server, "root", "telbebex", Esf.Name, Database.DatabaseTypes.MSSQL))
+					return string.Join("; ", db.ExecuteDataset("SELECT GoodID, Qtty FROM invoicekzdeclarationsinfo WHERE DeclarationNumberForSnt = ?", declaration).Tables[0].Rows.Cast<DataRow>().Select(r => r[0] + " " + r[1]));
+			}
+			InvoiceKZManagerViewModel manager = Esf.Manager(Esf.Customer);
+			manager.Direction = ENUMs.Direction.INBOUND;
+			// Each command ends in a message box (WPF's, not to be had here), which leaves it loading.
+			void Run(long id, RelayCommand command) {
+				manager.IsLoading = false;
+				manager.SelectedInvoice = Load<MyInvoiceInfo2>(manager, "LoadInvoices").Single(i => i.invoiceId == id);
+				manager.SelectedInvoice.whNumber = "1"; // linked to its delivery or sale
+				Assert.True(command.CanExecute(null));
+				command.Execute(null);
+			}
+			Run(bought, manager.AddDeclarationInfoCommand);
+			Await(() => Balance() == balance + "10.5");
+			Run(bought, manager.AddDeclarationInfoCommand);
+			Await(() => Balance() == balance + "21");
+			Run(bought, manager.WriteOffDeclarationInfoCommand);
+			Assert.False(manager.IsLoading);
+			Esf.LogIn(Esf.Seller);
+			manager.Direction = ENUMs.Direction.OUTBOUND;
+			Run(sold, manager.WriteOffDeclarationInfoCommand);
+			Await(() => Balance() == balance + "17");
+		}
+
+		/// <summary>The ESF of an SNT the seller sent: the SNT queried by its id, the invoice built from it, numbered after it.</summary>
+		[Fact]
+		public void AnEsfIsBuiltFromTheSntTheSellerSent() {
+			SntUploadAccepted sent = SendSnt("000000000510", "Гречка", 4);
+			InvoiceKZManagerViewModel manager = Esf.Manager(Esf.Seller);
+			manager.SelectedSnt = Load<MySntInfo>(manager, "LoadSnts").Single(s => s.sntId == sent.id);
+			manager.CreateInvoiceOnSntCommand2.Execute(null);
+			Await(() => SessionDataManagerFacade.getSelectedMyInvoiceInfo() != null);
+			InvoiceV2 esf = SessionDataManagerFacade.getSelectedMyInvoiceInfo().Invoice;
+			Assert.Equal(("00000000051011", sent.registrationNumber, Esf.Seller, Esf.Customer), (esf.num, esf.deliveryDocNum, esf.sellers[0].tin, esf.customers[0].tin));
+			WhProduct line = esf.productSet.whProducts.Single();
+			Assert.Equal(("Гречка", 4.0, 448.0), (line.productName, line.quantity, line.priceWithTax));
 		}
 	}
 }

@@ -843,7 +843,8 @@ namespace InvoiceKazakhstan.Facades
             }
         }
 
-        internal static CultureInfo SetUICulture(string name) { return new CultureInfo(name); }
+        /// <summary>The workers' culture: the named one with the decimal point of the services' documents (an ESF line's quantity is text).</summary>
+        internal static CultureInfo SetUICulture(string name) { CultureInfo culture = new CultureInfo(name); culture.NumberFormat.NumberDecimalSeparator = "."; return culture; }
 
         /// <summary>A window that has loaded comes to the front.</summary>
         internal static void OnWindowLoaded(object sender, RoutedEventArgs e)
