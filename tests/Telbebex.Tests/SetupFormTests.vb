@@ -81,7 +81,7 @@ Public Class SetupFormTests
     Public Sub TheSettingsProgramStartsOnItsWarehouse()
         Dim data As String = Directory.CreateDirectory(Path.Combine(Folder, Guid.NewGuid().ToString("N"))).FullName
         NewConfiguration(Path.Combine(data, "App.config"))
-        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "Telbebex.exe") & """") With {
+        Dim start As New ProcessStartInfo("mono", """" & Path.Combine(Path.GetDirectoryName(GetType(SetupFormTests).Assembly.Location), "Telbebex.exe") & """") With {
             .UseShellExecute = False, .RedirectStandardError = True}
         start.EnvironmentVariables("TELBEBEX_DATA") = data
         Using program As Process = Process.Start(start)
