@@ -165,8 +165,12 @@ namespace Telbebex.Operations
                     "Discount, CurrencyID, CurrencyRate, LotID, Note, SrcDocID, Date, UserRealTime, Lot) VALUES (?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?, ?)",
                     (int)OperType, acct, goodID, PartnerID, ObjectID, OperatorID, qtty, StoreSign, priceIn, priceOut, VatOf(priceIn, vat), VatOf(priceOut, vat),
                     line["Discount"], line["CurrencyID"], line["CurrencyRate"], lotID, line["Note"] is string note && note.Length > 0 ? note : DocNote, DocSourceNumber[0], DocDate, now, line["Lot"] as string ?? "");
-                if (updateStore && StoreSign != 0 && dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ObjectID = ? AND GoodID = ? AND (? = 0 OR LotID = ?)", StoreSign * qtty, ObjectID, goodID, lotID, lotID) == 0)
+                if (!updateStore || StoreSign == 0) continue;
+                int storeID = Convert.ToInt32(dbApp.ExecuteScalar("SELECT COALESCE(MIN(ID), 0) FROM store WHERE ObjectID = ? AND GoodID = ? AND (? = 0 OR LotID = ?)", ObjectID, goodID, lotID, lotID));
+                if (storeID == 0)
                     dbApp.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (?, ?, ?, ?)", ObjectID, goodID, lotID > 0 ? lotID : 1, StoreSign * qtty);
+                else
+                    dbApp.ExecuteNonQuery("UPDATE store SET Qtty = Qtty + ? WHERE ID = ?", StoreSign * qtty, storeID);
             }
             if (Options.HasPayment)
                 foreach (DataRow payment in Payment.PaymentTable.Rows)

@@ -59,7 +59,9 @@ namespace TelbebexUtilityCenter.Operations
                 Quantity = quantity, VATValue = good.VATValue, StoreQuantity = good.Qtty,
                 PriceIn = receives && !double.IsNaN(price) ? price : good.PriceIn,
                 PriceOut = !receives && !double.IsNaN(price) ? price : good.PriceOut1,
-                Lot = option1, Note = string.Join(" ", new[] { option2, option3 }.Where(o => !string.IsNullOrEmpty(o))),
+                Lot = option1, LotID = string.IsNullOrEmpty(option1) ? 0 : Convert.ToInt32(whPro.dbApp.ExecuteScalar(
+                    "SELECT COALESCE(MIN(lots.ID), 0) FROM lots, store WHERE store.LotID = lots.ID AND store.GoodID = ? AND lots.Lot = ?", good.ID, option1)),
+                Note = string.Join(" ", new[] { option2, option3 }.Where(o => !string.IsNullOrEmpty(o))),
             });
             return true;
         }

@@ -41,6 +41,33 @@ namespace EldaZo.Tests {
 			}
 		}
 
+		/// <summary>A new good held in two lots, L1 = 4 and L2 = 6, at location 1; sells one line of it with that lot and gives the two lots' stock.</summary>
+		private static double[] SellFromTwoLots(string lot) {
+			WarehousePro wh = NewGood("Lamp " + Guid.NewGuid().ToString("N").Substring(0, 8), 1, 2);
+			int good = wh.goods.Good.ID;
+			using (Database db = Warehouse.Open()) {
+				foreach (var (name, qtty) in new[] { ("L1", 4), ("L2", 6) }) {
+					db.ExecuteNonQuery("INSERT INTO lots (Lot) VALUES (?)", name);
+					db.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (1, ?, (SELECT MAX(ID) FROM lots), ?)", good, qtty);
+				}
+				var sale = new SaleOperation(wh);
+				sale.Init(wh.partners.Partner, wh.objects.Object);
+				Assert.True(sale.AddByID(good, 2, 2, lot));
+				Assert.True(sale.Save());
+				return db.ExecuteDataset("SELECT Qtty FROM store WHERE GoodID = ? ORDER BY ID", good).Tables[0].Rows.Cast<System.Data.DataRow>().Select(r => Convert.ToDouble(r[0])).ToArray();
+			}
+		}
+
+		[Fact]
+		public void ALineOfANamedLotTakesOnlyThatLotsStock() {
+			Assert.Equal(new[] { 4.0, 4.0 }, SellFromTwoLots("L2"));
+		}
+
+		[Fact]
+		public void ALineOfNoLotTakesOneStoreRowOfTheGood() {
+			Assert.Equal(new[] { 2.0, 6.0 }, SellFromTwoLots(""));
+		}
+
 		[Fact]
 		public void NewPartnersAndGoodsAreAddedEditedAndFound() {
 			WarehousePro wh = NewGood("Cocoa " + Guid.NewGuid().ToString("N").Substring(0, 8), 1, 2);
