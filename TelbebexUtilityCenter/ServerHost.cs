@@ -44,6 +44,8 @@ namespace TelbebexUtilityCenter
                 }
                 ServerTypes.AddRange(types.Where(t => t.IsSubclassOf(typeof(DeviceServer)) && !t.IsAbstract && CanCreate(t) && !ServerTypes.Contains(t)));
             }
+            // A server type that others derive from is their base, not a server of its own.
+            ServerTypes.RemoveAll(t => ServerTypes.Any(other => other.IsSubclassOf(t)));
         }
 
         /// <summary>

@@ -2,6 +2,7 @@ using System;
 using System.Collections.Generic;
 using System.ComponentModel;
 using System.Drawing.Design;
+using System.Globalization;
 using System.Linq;
 using System.Reflection;
 using System.Windows.Forms;
@@ -29,8 +30,11 @@ namespace TelbebexUtilityCenter.PropertyGridExt
             foreach (PropertyDescriptor property in TypeDescriptor.GetProperties(server, attributes))
             {
                 PropertyAttributes entry = server.AttributesList.LastOrDefault(a => a.PropertyName == property.Name);
-                // The flag of a list of group IDs (PartnersGroupsIDList) is named without "ID".
-                FieldInfo flag = typeof(DeviceServer).GetField("_" + property.Name) ?? typeof(DeviceServer).GetField("_" + property.Name.Replace("IDList", "List"));
+                // The flag of a list of group IDs is named without "ID": _PartnersGroupsList shows
+                // PartnersGroupsIDList, and _GoodsGroupList GoodsGroupsIDList (a server that reads
+                // GoodsGroupList shows it through its AttributesList).
+                string flagName = property.Name == "GoodsGroupsIDList" ? "GoodsGroupList" : property.Name == "GoodsGroupList" ? "" : property.Name;
+                FieldInfo flag = typeof(DeviceServer).GetField("_" + flagName) ?? typeof(DeviceServer).GetField("_" + flagName.Replace("IDList", "List"));
                 if (entry != null ? entry.IsBrowsable : flag != null && (bool)flag.GetValue(server))
                     shown.Add(new SettingDescriptor(property, server, entry));
             }
@@ -81,12 +85,35 @@ namespace TelbebexUtilityCenter.PropertyGridExt
             public override object GetValue(object component) => inner.GetValue(server);
             public override void SetValue(object component, object value) => inner.SetValue(server, value);
 
+            public override TypeConverter Converter => Name == "DriverID" && server.DriversList != null ? new DriverConverter(server.DriversList) : base.Converter;
+
             public override object GetEditor(Type editorBaseType)
             {
                 if (editorBaseType == typeof(UITypeEditor) && Name.StartsWith("OptionList"))
                     return new OptionListEditor((ListView)typeof(GlobalData).GetProperty(Name.Replace("OptionList", "ListViewOption")).GetValue(null));
                 return base.GetEditor(editorBaseType);
             }
+        }
+
+        /// <summary>DriverID chosen among the server's DriversList: the drivers' names shown, their IDs saved.</summary>
+        private class DriverConverter : Int32Converter
+        {
+            private readonly Dictionary<int, string> drivers;
+
+            public DriverConverter(Dictionary<int, string> drivers)
+            {
+                this.drivers = drivers;
+            }
+
+            public override bool GetStandardValuesSupported(ITypeDescriptorContext context) => true;
+            public override bool GetStandardValuesExclusive(ITypeDescriptorContext context) => true;
+            public override StandardValuesCollection GetStandardValues(ITypeDescriptorContext context) => new StandardValuesCollection(drivers.Keys.ToArray());
+
+            public override object ConvertTo(ITypeDescriptorContext context, CultureInfo culture, object value, Type destinationType) =>
+                destinationType == typeof(string) && value is int id && drivers.TryGetValue(id, out string name) ? name : base.ConvertTo(context, culture, value, destinationType);
+
+            public override object ConvertFrom(ITypeDescriptorContext context, CultureInfo culture, object value) =>
+                value is string name && drivers.ContainsValue(name) ? drivers.First(d => d.Value == name).Key : base.ConvertFrom(context, culture, value);
         }
 
         /// <summary>

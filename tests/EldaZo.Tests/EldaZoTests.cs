@@ -72,6 +72,7 @@ namespace EldaZo.Tests {
 		public void BothEdiEcodServersStartWithTheProgram() {
 			Warehouse.Start("ImportExportEDIECODECU.ImportExportEDIECODECU");
 			Assert.Contains(ServerHost.ServerTypes, t => t.FullName == "ImportExportEDIECODRomania.ImportExportEDIECODRomania");
+			Assert.DoesNotContain(ServerHost.ServerTypes, t => t.FullName == "ImportExportEDIECODE.ImportExportEDIECODE");
 			Assert.True(ServerHost.Servers.Single().Started);
 			ServerHost.Stop(ServerHost.Servers.Single());
 		}

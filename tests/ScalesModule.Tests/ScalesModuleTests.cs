@@ -1,10 +1,12 @@
 using System;
+using System.ComponentModel;
 using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Reflection;
 using System.Threading;
 using TelbebexUtilityCenter;
+using TelbebexUtilityCenter.PropertyGridExt;
 using Xunit;
 
 namespace ScalesModule.Tests {
@@ -34,6 +36,21 @@ namespace ScalesModule.Tests {
 			Assert.Equal(Interfaces.ComPort, GlobalData.Config.GetSection("1").Interface);
 			Assert.Equal(new[] { "ScaleItemPrograming|101|Apples|0|235|2100101|Fresh", "ScaleItemPrograming|Send|Send|0|0|Send|Send" }, File.ReadAllLines(record));
 			Assert.Equal("101;Apples;0;235;2100101;Fresh;\r\n", File.ReadAllText(Path.Combine(ToolFolder, name + ".csv")));
+		}
+
+		[Fact]
+		public void TheGridOffersTheGoodsGroupsItReadsAndTheScaleDriversByName() {
+			Warehouse.Start(Type, ("StartTypeSendData", "Manual"), ("StartTypeGetData", "Manual"));
+			DeviceServer server = ServerHost.Servers.Single();
+			PropertyDescriptorCollection shown = new ServerSettingsView(server).GetProperties();
+			Assert.Null(shown["GoodsGroupList"]);
+			shown["GoodsGroupsIDList"].SetValue(server, "10");
+			TypeConverter drivers = shown["DriverID"].Converter;
+			Assert.Equal(new[] { "ScaleStandIn RS-232", "ScaleStandIn TCP/IP" }, drivers.GetStandardValues().Cast<int>().Select(id => drivers.ConvertToString(id)));
+			shown["DriverID"].SetValue(server, drivers.ConvertFromString("ScaleStandIn TCP/IP"));
+			ServerHost.Save(server);
+			var saved = new UtilityCenterConfig(GlobalData.Config.FileName).GetSection("1").Values;
+			Assert.Equal(("10", "3"), (saved["GoodsGroupsIDList"], saved["DriverID"]));
 		}
 
 		[Theory]
