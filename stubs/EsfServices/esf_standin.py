@@ -13,7 +13,8 @@ its HTTPAddress setting (https://127.0.0.1:PORT):
   /esf-web/vstore-ws/api1/VstoreBalanceService queryCurrentStatus, queryUpdates
 A session belongs to the TIN it was created for. The documents it is sent are kept, with their
 status, in DATA_FOLDER/esf.json, and the queries are answered from them: a document is OUTBOUND for
-the TIN of its seller and INBOUND for the TIN of its customer. An uploaded SNT moves its goods in
+the TIN of its seller and INBOUND for the TIN of its customer; a query answers its list element of
+them, empty when none matches. An uploaded SNT moves its goods in
 the virtual warehouse: out of the seller's store (OUTCOME, where it holds them) and into the
 customer's (INCOME).
 The certificate of the HTTPS server is DATA_FOLDER/cert.pem (made with openssl when missing).
@@ -211,15 +212,15 @@ def handle(service, operation, request):
         first, last = event_date(text(criteria, "dateFrom"))[:10], event_date(text(criteria, "dateTo"))[:10]
         found = [i for i in state["invoices"] if direction_of(i, tin, text(criteria, "direction"))
                  and re.fullmatch(r"\d\d\.\d\d\.\d{4}", i["date"]) and first <= "-".join(reversed(i["date"].split("."))) <= last]
-        return "queryInvoiceResponse1", {"invoiceInfoList": [invoice_info(i) for i in found]}
+        return "queryInvoiceResponse1", {"invoiceInfoList": {"invoiceInfo": [invoice_info(i) for i in found]}}
     if operation == "invoiceIdRequest":
         ids = [int(c.text) for c in children(request, "idList")]
         found = [i for i in state["invoices"] if i["id"] in ids and tin in (i["seller"], i["customer"])]
-        return "queryInvoiceResponse", {"invoiceInfoList": [invoice_info(i) for i in found]}
+        return "queryInvoiceResponse", {"invoiceInfoList": {"invoiceInfo": [invoice_info(i) for i in found]}}
     if operation == "queryUpdatesRequest" and service == "InvoiceService":
         found, last = updates_after([i for i in state["invoices"] if direction_of(i, tin, text(request, "direction"))], request, "lastInvoiceId")
         end = found[-1] if found else {"lastUpdateDate": event_date(text(request, "lastEventDate")), "id": int(text(request, "lastInvoiceId") or 0)}
-        return "invoiceUpdateResponse", {"invoiceInfoList": [invoice_info(i) for i in found], "lastBlock": last,
+        return "invoiceUpdateResponse", {"invoiceInfoList": {"invoiceInfo": [invoice_info(i) for i in found]}, "lastBlock": last,
                                          "lastEventDate": end["lastUpdateDate"], "lastInvoiceId": end["id"]}
     if operation == "confirmInvoiceByIdRequest":
         return change_invoices(request, [int(c.text) for c in children(request, "idList")], "DELIVERED", tin, "customer")
@@ -246,11 +247,11 @@ def handle(service, operation, request):
         return "sntUploadResponse", {"acceptedList": accepted, "declinedList": declined}
     if operation == "sntQueryByIdRequest":
         ids = [int(c.text) for c in children(request, "idList")]
-        return "sntQueryByIdResponse", {"sntInfoList": [snt_info(s) for s in state["snts"] if s["id"] in ids and tin in (s["seller"], s["customer"])]}
+        return "sntQueryByIdResponse", {"sntInfoList": {"sntInfo": [snt_info(s) for s in state["snts"] if s["id"] in ids and tin in (s["seller"], s["customer"])]}}
     if operation == "sntQueryUpdatesRequest":
         found, last = updates_after([s for s in state["snts"] if direction_of(s, tin, text(request, "direction"))], request, "lastSntId")
         end = found[-1] if found else {"lastUpdateDate": event_date(text(request, "lastEventDate")), "id": int(text(request, "lastSntId") or 0)}
-        return "sntQueryUpdatesResponse", {"sntInfoList": [snt_info(s) for s in found], "lastBlock": last,
+        return "sntQueryUpdatesResponse", {"sntInfoList": {"sntInfo": [snt_info(s) for s in found]}, "lastBlock": last,
                                            "lastEventDate": end["lastUpdateDate"], "lastSntId": end["id"]}
     if operation == "uploadUFormRequest":
         accepted = []
@@ -263,9 +264,9 @@ def handle(service, operation, request):
     if operation == "queryUpdatesRequest" and service == "UFormService":
         found, last = updates_after([u for u in state["uforms"] if u["tin"] == tin], request, "lastUFormId")
         end = found[-1] if found else {"lastUpdateDate": event_date(text(request, "lastEventDate")), "id": int(text(request, "lastUFormId") or 0)}
-        return "uFormQueryUpdatesResponse", {"uFormInfoList": [{"uFormId": u["id"], "registrationNumber": u["registrationNumber"], "status": u["status"],
+        return "uFormQueryUpdatesResponse", {"uFormInfoList": {"uFormInfo": [{"uFormId": u["id"], "registrationNumber": u["registrationNumber"], "status": u["status"],
                                                                 "creatorLogin": tin, "inputDate": u["inputDate"], "lastUpdateDate": u["lastUpdateDate"],
-                                                                "uFormBody": u["body"]} for u in found],
+                                                                "uFormBody": u["body"]} for u in found]},
                                              "lastBlock": last, "lastEventDate": end["lastUpdateDate"], "lastUFormId": end["id"]}
     if operation == "taxpayerStoreListRequest":
         store_of(tin)

@@ -242,5 +242,44 @@ namespace InvoiceKazakhstan.Services.Tests {
 			WhProduct line = esf.productSet.whProducts.Single();
 			Assert.Equal(("Гречка", 4.0, 448.0), (line.productName, line.quantity, line.priceWithTax));
 		}
+
+		/// <summary>The seller's invoice as the seller's manager loads it back, with the manager.</summary>
+		private static (InvoiceKZManagerViewModel, MyInvoiceInfo2) Loaded(string num) {
+			long id = SendInvoice(num);
+			InvoiceKZManagerViewModel manager = Esf.Manager(Esf.Seller);
+			manager.Direction = ENUMs.Direction.OUTBOUND;
+			return (manager, Load<MyInvoiceInfo2>(manager, "LoadInvoices").Single(i => i.invoiceId == id));
+		}
+
+		/// <summary>A loaded ESF holds the one seller and customer it was sent with, and its customer's warehouse partner is found by TIN.</summary>
+		[Fact]
+		public void ALoadedEsfHoldsItsPartiesAndFindsItsPartnerByTin() {
+			MyInvoiceInfo2 esf = Loaded("0000000008").Item2;
+			GlobalData.WHPro.dbApp.ExecuteNonQuery("INSERT INTO partners (Company, Company2, Bulstat, Address, GroupID, UserID, UserRealTime) VALUES ('Покупатель', 'Покупатель', ?, '', 1, 1, ?)", Esf.Customer, DateTime.Now);
+			SessionDataManagerFacade.FillPartner(esf);
+			Assert.Equal((Esf.Seller, Esf.Customer, true), (esf.Invoice.sellers.Single().tin, esf.Invoice.customers.Single().tin, esf.Partner.Id > 0));
+		}
+
+		/// <summary>The fixed ESF of a loaded one, sent by its editor's send command, is registered for its seller and gets its status.</summary>
+		[Fact]
+		public void AFixedEsfOfALoadedOneIsRegisteredForItsSeller() {
+			var (manager, esf) = Loaded("0000000009");
+			manager.SelectedInvoice = esf;
+			esf.whNumber = "1"; // linked to its sale
+			manager.IsLoading = false;
+			manager.CreateFixedInvoiceCommand.Execute(null);
+			// The editor is made as the manager makes it on its dispatcher (not reached under Mono).
+			Await(() => esf.registrationNumber == "");
+			new InvoiceViewModel2(esf).SendInvoiceCommand.Execute(null);
+			Await(() => esf.invoiceStatus == InvoiceStatus.CREATED && !esf.IsNewInvoice);
+			Assert.Equal(Esf.Seller, ParsingManager.getInvoiceFromBodyString(Query(esf.invoiceId).invoiceBody).sellers.Single().tin);
+		}
+
+		/// <summary>The mirror tables are synchronised at login for a taxpayer that has sent nothing (no outbound documents).</summary>
+		[Fact]
+		public void TheMirrorSyncCompletesWithAnEmptyDirection() {
+			InvoiceKZManagerViewModel manager = Esf.Manager(Esf.Customer);
+			Assert.True(manager.SntSourceInfoTable_UpdateComplete && manager.EsfSourceInfoTable_UpdateComplete && manager.UFormSourceInfoTable_UpdateComplete);
+		}
 	}
 }

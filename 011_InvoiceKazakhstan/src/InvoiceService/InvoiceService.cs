@@ -214,13 +214,15 @@ namespace InvoiceKazakhstan.InvoiceService {
 
     [System.Xml.Serialization.XmlTypeAttribute(Namespace="esf")]
     public partial class QueryInvoiceResponse {
-        [System.Xml.Serialization.XmlElementAttribute("invoiceInfoList", Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayItemAttribute("invoiceInfo", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
         public InvoiceInfo[] invoiceInfoList { get; set; }
     }
 
     [System.Xml.Serialization.XmlTypeAttribute(Namespace="esf")]
     public partial class QueryInvoiceUpdateResponse {
-        [System.Xml.Serialization.XmlElementAttribute("invoiceInfoList", Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayItemAttribute("invoiceInfo", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
         public InvoiceInfo[] invoiceInfoList { get; set; }
         [System.Xml.Serialization.XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
         public bool lastBlock { get; set; }

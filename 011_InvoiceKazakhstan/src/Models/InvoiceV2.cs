@@ -20,8 +20,8 @@ namespace InvoiceKazakhstan.Models
         public string certificateNum { get { return _certificateNum; } set { _certificateNum = value; OnPropertyChanged("certificateNum"); } }
         private string _certificateSeries;
         public string certificateSeries { get { return _certificateSeries; } set { _certificateSeries = value; OnPropertyChanged("certificateSeries"); } }
-        private List<PartyStatus> _statuses = PartyStatus.NewList(9);
-        public List<PartyStatus> statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
+        private PartyStatus[] _statuses = PartyStatus.NewList(9);
+        public PartyStatus[] statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
     }
 
     public partial class CustomerV2 : NotifyModel {
@@ -33,8 +33,8 @@ namespace InvoiceKazakhstan.Models
         public string address { get { return _address; } set { _address = value; OnPropertyChanged("address"); } }
         private string _countryCode;
         public string countryCode { get { return _countryCode; } set { _countryCode = value; OnPropertyChanged("countryCode"); } }
-        private List<PartyStatus> _statuses = PartyStatus.NewList(10);
-        public List<PartyStatus> statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
+        private PartyStatus[] _statuses = PartyStatus.NewList(10);
+        public PartyStatus[] statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
     }
 
     public partial class DeliveryTermV2 : NotifyModel {
@@ -190,10 +190,10 @@ namespace InvoiceKazakhstan.Models
         public InvoiceType invoiceType { get { return _invoiceType; } set { _invoiceType = value; OnPropertyChanged("invoiceType"); } }
         private RelatedInvoice _relatedInvoice;
         public RelatedInvoice relatedInvoice { get { return _relatedInvoice; } set { _relatedInvoice = value; OnPropertyChanged("relatedInvoice"); } }
-        private List<SellerV2> _sellers = new List<SellerV2> { new SellerV2() };
-        public List<SellerV2> sellers { get { return _sellers; } set { _sellers = value; OnPropertyChanged("sellers"); } }
-        private List<CustomerV2> _customers = new List<CustomerV2> { new CustomerV2() };
-        public List<CustomerV2> customers { get { return _customers; } set { _customers = value; OnPropertyChanged("customers"); } }
+        private SellerV2[] _sellers = { new SellerV2() };
+        public SellerV2[] sellers { get { return _sellers; } set { _sellers = value; OnPropertyChanged("sellers"); } }
+        private CustomerV2[] _customers = { new CustomerV2() };
+        public CustomerV2[] customers { get { return _customers; } set { _customers = value; OnPropertyChanged("customers"); } }
         private ConsigneeV2 _consignee = new ConsigneeV2();
         public ConsigneeV2 consignee { get { return _consignee; } set { _consignee = value; OnPropertyChanged("consignee"); } }
         private Consignor _consignor = new Consignor();

@@ -26,9 +26,9 @@ namespace InvoiceKazakhstan.Models
         public bool isChecked { get { return _isChecked; } set { _isChecked = value; OnPropertyChanged("isChecked"); } }
         public PartyStatus Clone() { return new PartyStatus { type = type, isChecked = isChecked }; }
         /// <summary>One flag per value 0..count-1.</summary>
-        public static List<PartyStatus> NewList(int count)
+        public static PartyStatus[] NewList(int count)
         {
-            return Enumerable.Range(0, count).Select(i => new PartyStatus { type = i }).ToList();
+            return Enumerable.Range(0, count).Select(i => new PartyStatus { type = i }).ToArray();
         }
     }
 
@@ -47,14 +47,14 @@ namespace InvoiceKazakhstan.Models
         public string registerCountryCode { get { return _registerCountryCode; } set { _registerCountryCode = value; OnPropertyChanged("registerCountryCode"); } }
         private string _branchTin;
         public string branchTin { get { return _branchTin; } set { _branchTin = value; OnPropertyChanged("branchTin"); } }
-        private List<PartyStatus> _statuses;
-        public List<PartyStatus> statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
+        private PartyStatus[] _statuses;
+        public PartyStatus[] statuses { get { return _statuses; } set { _statuses = value; OnPropertyChanged("statuses"); } }
     }
 
     public partial class SntSellerV1 : SntPartyV1 {
         public SntSellerV1() { statuses = PartyStatus.NewList(16); }
         public SntSellerV1(bool isInternalToSet) : this() { if (isInternalToSet) countryCode = registerCountryCode = "KZ"; }
-        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToList(); return p; }
+        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToArray(); return p; }
         public SntSellerV1 Clone() { return CopyTo(new SntSellerV1()); }
         public SntCustomerV1 ToCustomer() { return CopyTo(new SntCustomerV1()); }
     }
@@ -62,7 +62,7 @@ namespace InvoiceKazakhstan.Models
     public partial class SntCustomerV1 : SntPartyV1 {
         public SntCustomerV1() { statuses = PartyStatus.NewList(16); }
         public SntCustomerV1(bool isInternalToSet) : this() { if (isInternalToSet) countryCode = registerCountryCode = "KZ"; }
-        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToList(); return p; }
+        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToArray(); return p; }
         public SntCustomerV1 Clone() { return CopyTo(new SntCustomerV1()); }
         public SntSellerV1 ToSeller() { return CopyTo(new SntSellerV1()); }
     }
@@ -70,7 +70,7 @@ namespace InvoiceKazakhstan.Models
     public partial class SntConsignorV1 : SntPartyV1 {
         public SntConsignorV1() { statuses = PartyStatus.NewList(16); }
         public SntConsignorV1(bool isInternalToSet) : this() { if (isInternalToSet) countryCode = registerCountryCode = "KZ"; }
-        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToList(); return p; }
+        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToArray(); return p; }
         public SntConsignorV1 Clone() { return CopyTo(new SntConsignorV1()); }
         public SntConsigneeV1 ToConsignee() { return CopyTo(new SntConsigneeV1()); }
     }
@@ -78,7 +78,7 @@ namespace InvoiceKazakhstan.Models
     public partial class SntConsigneeV1 : SntPartyV1 {
         public SntConsigneeV1() { statuses = PartyStatus.NewList(16); }
         public SntConsigneeV1(bool isInternalToSet) : this() { if (isInternalToSet) countryCode = registerCountryCode = "KZ"; }
-        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToList(); return p; }
+        public T CopyTo<T>(T p) where T : SntPartyV1 { p.tin = tin; p.name = name; p.actualAddress = actualAddress; p.countryCode = countryCode; p.registerCountryCode = registerCountryCode; p.branchTin = branchTin; p.statuses = statuses.Select(s => s.Clone()).ToArray(); return p; }
         public SntConsigneeV1 Clone() { return CopyTo(new SntConsigneeV1()); }
         public SntConsignorV1 ToConsignor() { return CopyTo(new SntConsignorV1()); }
     }

@@ -303,7 +303,8 @@ namespace InvoiceKazakhstan.SntWebService {
 
     [System.Xml.Serialization.XmlTypeAttribute(Namespace="v1.snt")]
     public partial class SntQueryUpdatesResponse {
-        [System.Xml.Serialization.XmlElementAttribute("sntInfoList", Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayItemAttribute("sntInfo", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
         public SntInfo[] sntInfoList { get; set; }
         [System.Xml.Serialization.XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
         public bool lastBlock { get; set; }
@@ -315,7 +316,8 @@ namespace InvoiceKazakhstan.SntWebService {
 
     [System.Xml.Serialization.XmlTypeAttribute(Namespace="v1.snt")]
     public partial class QuerySntResponse {
-        [System.Xml.Serialization.XmlElementAttribute("sntInfoList", Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayItemAttribute("sntInfo", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
         public SntInfo[] sntInfoList { get; set; }
     }
 

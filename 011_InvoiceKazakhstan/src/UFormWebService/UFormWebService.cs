@@ -281,7 +281,8 @@ namespace InvoiceKazakhstan.UFormWebService {
 
     [System.Xml.Serialization.XmlTypeAttribute(Namespace="namespace.vstore")]
     public partial class UFormQueryUpdatesResponse {
-        [System.Xml.Serialization.XmlElementAttribute("uFormInfoList", Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
+        [System.Xml.Serialization.XmlArrayItemAttribute("uFormInfo", Form=System.Xml.Schema.XmlSchemaForm.Unqualified, IsNullable=false)]
         public UFormInfo[] uFormInfoList { get; set; }
         [System.Xml.Serialization.XmlElementAttribute(Form=System.Xml.Schema.XmlSchemaForm.Unqualified)]
         public bool lastBlock { get; set; }
