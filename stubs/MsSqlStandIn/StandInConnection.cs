@@ -6,7 +6,7 @@
 // NULL CREATE TABLE and IF NOT EXISTS(SELECT * FROM sysobjects …) CREATE TABLE, CHAR longer than
 // 255 in CREATE TABLE, the tables of sys.objects, CAST/CONVERT to text and '+' between strings
 // (TSqlRewriter).
-// Backslashes in strings are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
+// Backslashes in strings and parameter values are plain characters, as in T-SQL. Telbebex.Data.Database uses it when TELBEBEX_MSSQL_STANDIN names
 // "MsSqlStandIn.StandInConnection, MsSqlStandIn".
 using System;
 using System.Data;
@@ -28,7 +28,7 @@ namespace MsSqlStandIn {
 			if (comma > 0) { port = uint.Parse(host.Substring(comma + 1)); host = host.Substring(0, comma); }
 			var my = new MySqlConnectionStringBuilder {
 				Server = host, Port = port, UserID = sql.UserID, Password = sql.Password,
-				CharacterSet = "utf8mb4", AllowUserVariables = true,
+				CharacterSet = "utf8mb4", AllowUserVariables = true, NoBackslashEscapes = true,
 			};
 			if (!string.IsNullOrEmpty(sql.InitialCatalog)) my.Database = sql.InitialCatalog;
 			inner = new MySqlConnection(my.ConnectionString);

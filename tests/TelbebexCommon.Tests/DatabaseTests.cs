@@ -59,6 +59,14 @@ namespace TelbebexCommon.Tests {
 		}
 
 		[Fact]
+		public void ABackslashInAParameterIsStoredAsGivenOnMsSql() {
+			using (var db = ScratchDatabase.Open(scratch.Name, Database.DatabaseTypes.MSSQL)) {
+				db.ExecuteNonQuery("INSERT INTO goods (Name, Note) VALUES (?, ?)", "backslash", @"a\b");
+				Assert.Equal(@"a\b", db.ExecuteScalar("SELECT Note FROM goods WHERE Name = 'backslash'"));
+			}
+		}
+
+		[Fact]
 		public void DirectStatementsRunAsWritten() {
 			using (var db = ScratchDatabase.Open(scratch.Name, Database.DatabaseTypes.MYSQL)) {
 				db.ExecuteNonQuery("INSERT INTO goods (Name) VALUES (?)", "direct");
