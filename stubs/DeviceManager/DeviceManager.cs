@@ -3,7 +3,8 @@
 // everything it is sent in memory (Sent), so that callers and tests can see what a device got.
 // A device is set up as a section of the Device Test Tool's settings file (SaveSettings, read back
 // by LoadSettings); a device set up or opened so also writes what it is sent to "<section>.txt" in
-// ParentAppPath. The library's drivers (AvailableDevices) are a fiscal printer, a display and two
+// ParentAppPath, and its scale answers the weight written in "<section>.weight" there (0 when
+// there is none). The library's drivers (AvailableDevices) are a fiscal printer, a display and two
 // scales. FPResManager takes the ProgId "DeviceManager.FPResManager".
 using System;
 using System.Collections.Generic;
@@ -50,8 +51,6 @@ namespace DeviceManager {
 	public class FPMainClass {
 		/// <summary>Every call the device got, as "Command|arg|arg…".</summary>
 		public readonly List<string> Sent = new List<string>();
-		/// <summary>Quantity the scale answers with.</summary>
-		public double ScaleWeight;
 		private int receiptCounter;
 
 		private static readonly FPDeviceItem[] Drivers = {
@@ -181,9 +180,11 @@ namespace DeviceManager {
 		public void ScaleItemPrograming(string code, string name, int quantity, int price, string barcode, string description) =>
 			Record("ScaleItemPrograming", code, name, quantity, price, barcode, description);
 
+		/// <summary>The weight placed on the scale: the number in "&lt;section&gt;.weight" beside its record, 0 when there is none.</summary>
 		public double ScaleGetQuantity(double price, string description) {
 			Record("ScaleGetQuantity", price, description);
-			return ScaleWeight;
+			string weight = Path.ChangeExtension(recordFile, ".weight");
+			return File.Exists(weight) ? double.Parse(File.ReadAllText(weight), CultureInfo.InvariantCulture) : 0;
 		}
 	}
 }

@@ -1,4 +1,3 @@
-Imports System.Reflection
 Imports Telbebex.Common.CommonModule
 Imports Telbebex.Data
 Imports Telbebex.Setup
@@ -124,8 +123,9 @@ Public Class HardwareWrapperTests
             Assert.Equal("DisplaySetText|Bread" & Space(15) & vbCrLf & "     3    x 2.25" & nl & "DisplaySetText|" & Resources.Dictionary.GetResource("strTotalSum") & ": 6.75" & nl & "DisplayClearText" & nl,
                          File.ReadAllText(Path.Combine(folder, display & ".txt")))
         Next
-        GetType(HardwareWrapper).GetField("Scale_Driver", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(wrapper).ScaleWeight = 1.25
+        File.WriteAllText(Path.Combine(folder, "Scale_00.weight"), "1.25")
         Assert.Equal(1.25, wrapper.GetQuantity(2.5, "Bread", "1"))
+        File.Delete(Path.Combine(folder, "Scale_00.weight"))
     End Sub
 
 End Class
