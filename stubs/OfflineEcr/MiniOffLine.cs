@@ -1,8 +1,16 @@
 // Stand-in for the Drarovo Mini ECR and its offline driver (COM Mini_OffOLE.OffLine, interface
 // IOffLine). There is no COM or register here: this managed class takes the ProgId
 // "Mini_OffOLE.OffLine" and keeps, for each serial port, the register's PLU table with what has
-// been sold and refunded of each PLU (Sell, Refund) since it was programmed.
+// been sold and refunded of each PLU since it was programmed, in the file "mini-<port>.txt" of
+// the registers' folder (T400.FileOf): read when a session opens, written when it closes. A line
+// per PLU: article;code;price;quantity;department;tax group;sale1;sold quantity;sold sum;refunded
+// quantity;refunded sum;name, numbers with a '.'. A sale or refund is rung up by adding to its
+// PLU's quantity and sum.
+using System;
 using System.Collections.Generic;
+using System.Globalization;
+using System.IO;
+using System.Linq;
 using System.Runtime.InteropServices;
 
 namespace Mini_OffOLE {
@@ -14,23 +22,32 @@ namespace Mini_OffOLE {
 			public int Dep, TaxGroup, Sale1;
 		}
 
-		/// <summary>The registers by serial port: their PLUs by article number.</summary>
-		public static readonly Dictionary<int, SortedDictionary<int, Plu>> Registers = new Dictionary<int, SortedDictionary<int, Plu>>();
-
 		private SortedDictionary<int, Plu> register;
 		private int port;
+		private string file;
 
 		public int LastErr { get; private set; }
 
+		/// <summary>Opens the register on the port: its PLUs are read from its file.</summary>
 		public bool OpenSes_(int ncom, int rate, string EcrModel, string EcrVers) {
-			lock (Registers)
-				if (!Registers.TryGetValue(ncom, out register))
-					Registers[ncom] = register = new SortedDictionary<int, Plu>();
 			port = ncom;
+			file = OfflineEcr.T400.FileOf("mini", ncom);
+			register = new SortedDictionary<int, Plu>();
+			foreach (string[] f in File.Exists(file) ? File.ReadAllLines(file).Select(l => l.Split(new[] { ';' }, 12)) : new string[0][])
+				register[int.Parse(f[0])] = new Plu { GoodsCode = f[1], Price = Number(f[2]), Quantity = Number(f[3]), Dep = int.Parse(f[4]), TaxGroup = int.Parse(f[5]),
+					Sale1 = int.Parse(f[6]), SoldQuantity = Number(f[7]), SoldSum = Number(f[8]), RefundedQuantity = Number(f[9]), RefundedSum = Number(f[10]), Name = f[11] };
 			return true;
 		}
 
-		public bool CloseSes_(string EcrModel, string EcrVers) => true;
+		private static double Number(string text) => double.Parse(text, CultureInfo.InvariantCulture);
+
+		/// <summary>Closes the session: the PLUs are written back to the register's file.</summary>
+		public bool CloseSes_(string EcrModel, string EcrVers) {
+			Directory.CreateDirectory(Path.GetDirectoryName(file));
+			File.WriteAllLines(file, register.Select(p => FormattableString.Invariant(
+				$"{p.Key};{p.Value.GoodsCode};{p.Value.Price};{p.Value.Quantity};{p.Value.Dep};{p.Value.TaxGroup};{p.Value.Sale1};{p.Value.SoldQuantity};{p.Value.SoldSum};{p.Value.RefundedQuantity};{p.Value.RefundedSum};{p.Value.Name}")));
+			return true;
+		}
 
 		public bool DelAllGds_() {
 			register.Clear();
@@ -56,18 +73,5 @@ namespace Mini_OffOLE {
 
 		/// <summary>The register's number, from its port.</summary>
 		public string GetEcrNumber_() => "DM" + port.ToString("D6");
-
-		/// <summary>A sale of a PLU on the register of a port.</summary>
-		public static void Sell(int port, int artic, double quantity) {
-			Plu plu = Registers[port][artic];
-			plu.SoldQuantity += quantity;
-			plu.SoldSum += quantity * plu.Price;
-		}
-
-		public static void Refund(int port, int artic, double quantity) {
-			Plu plu = Registers[port][artic];
-			plu.RefundedQuantity += quantity;
-			plu.RefundedSum += quantity * plu.Price;
-		}
 	}
 }

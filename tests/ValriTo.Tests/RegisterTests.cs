@@ -1,10 +1,9 @@
 using System;
 using System.Data;
 using System.Globalization;
+using System.IO;
 using System.Linq;
 using System.Reflection;
-using Mini_OffOLE;
-using OfflineEcr;
 using TelbebexUtilityCenter;
 using Xunit;
 
@@ -23,6 +22,9 @@ namespace ValriTo.Tests {
 			DeviceServer server = Warehouse.Start(Server(type, shop, send ? first : never, send ? never : first)).Single();
 			Assert.True(Warehouse.Await(() => !server.Started));
 		}
+
+		/// <summary>The file of the register on a port, where it keeps its PLUs and what they sold.</summary>
+		private static string Register(string type, int port) => Path.Combine(Warehouse.Registers, (type == Mini ? "mini-" : "t400-") + port + ".txt");
 
 		private static string[] Operations(int objectID) {
 			using (var db = Warehouse.Open())
@@ -45,11 +47,10 @@ namespace ValriTo.Tests {
 			var shop = Warehouse.NewShop(1);
 			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
 			Run(Mini, shop, true);
-			OffLine.Plu plu = OffLine.Registers[shop.objectID][7];
-			Assert.Equal(("Apples", 2.5, 1), (plu.Name, plu.Price, plu.TaxGroup));
+			Assert.Equal(new[] { "7;;2.5;0;1;1;0;0;0;0;0;Apples" }, File.ReadAllLines(Register(Mini, shop.objectID)));
 
-			OffLine.Sell(shop.objectID, 7, 3);
-			OffLine.Refund(shop.objectID, 7, 1);
+			// 3 sold for 7.50, 1 refunded for 2.50.
+			File.WriteAllText(Register(Mini, shop.objectID), "7;;2.5;0;1;1;0;3;7.5;1;2.5;Apples");
 			Run(Mini, shop, false);
 			string register = "DM" + shop.objectID.ToString("D6");
 			Assert.Equal(new[] { "2 3 2.5 " + register, "34 1 2.5 " + register }, Operations(shop.objectID));
@@ -59,8 +60,8 @@ namespace ValriTo.Tests {
 		public void TheMiniGetsItsGroupsNumberedGoodsWithoutTheirWeightTemplateAndNamesCut() {
 			var shop = ShopWithGoods();
 			Run(Mini, shop, true);
-			Assert.Equal(new[] { "8 2100008 Golden Delicious App 2.25 1 1", "9 3800009 Pears 2.25 1 1" },
-				OffLine.Registers[shop.objectID].Select(p => $"{p.Key} {p.Value.GoodsCode} {p.Value.Name} {p.Value.Price} {p.Value.Dep} {p.Value.TaxGroup}"));
+			Assert.Equal(new[] { "8;2100008;2.25;0;1;1;0;0;0;0;0;Golden Delicious App", "9;3800009;2.25;0;1;1;0;0;0;0;0;Pears" },
+				File.ReadAllLines(Register(Mini, shop.objectID)));
 		}
 
 		[Fact]
@@ -68,9 +69,10 @@ namespace ValriTo.Tests {
 			var shop = Warehouse.NewShop(1);
 			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
 			Run(T400, shop, true);
-			Assert.Equal("7;1;0;0;0;0;1;2.5;;Apples;1000000", OfflineEcr.T400.Registers[shop.objectID][7]);
+			Assert.Equal(new[] { "7;1;0;0;0;0;1;2.5;;Apples;1000000" }, File.ReadAllLines(Register(T400, shop.objectID)));
 
-			OfflineEcr.T400.Sell(shop.objectID, 7, 12);
+			// 12 sold: the PLU's count goes down by 12.
+			File.WriteAllText(Register(T400, shop.objectID), "7;1;0;0;0;0;1;2.5;;Apples;999988");
 			Run(T400, shop, false);
 			Assert.Equal(new[] { "2 12 2.5" }, Operations(shop.objectID));
 		}
@@ -86,7 +88,7 @@ namespace ValriTo.Tests {
 				CultureInfo.CurrentCulture = culture;
 			}
 			Assert.Equal(new[] { "8;1;1;0;0;0;1;2.25;2100008;Golden Delicious App;1000000", "9;1;0;0;0;0;1;2.25;3800009;Pears;1000000" },
-				OfflineEcr.T400.Registers[shop.objectID].Values);
+				File.ReadAllLines(Register(T400, shop.objectID)));
 		}
 
 		[Fact]
@@ -101,7 +103,8 @@ namespace ValriTo.Tests {
 			foreach (DeviceServer server in servers)
 				((System.Windows.Forms.Timer)server.GetType().GetField("SendDataTimer", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(server)).Interval = 200;
 			Assert.True(Warehouse.Await(() => servers.All(s => !s.Started)));
-			Assert.True(OffLine.Registers[mini.objectID].ContainsKey(7) && OfflineEcr.T400.Registers[t400.objectID].ContainsKey(7));
+			Assert.StartsWith("7;", File.ReadAllText(Register(Mini, mini.objectID)));
+			Assert.StartsWith("7;", File.ReadAllText(Register(T400, t400.objectID)));
 		}
 	}
 }

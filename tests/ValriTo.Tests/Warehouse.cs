@@ -20,9 +20,12 @@ namespace ValriTo.Tests {
 		public static readonly string Server = Environment.GetEnvironmentVariable("TELBEBEX_TEST_SERVER") ?? "127.0.0.1,3307";
 		public static readonly string Folder = Path.Combine(Path.GetTempPath(), "whpro-ecr-" + Guid.NewGuid().ToString("N"));
 		public static readonly string Name = "ecrwh_" + Guid.NewGuid().ToString("N").Substring(0, 8);
+		/// <summary>The register stand-ins' folder: a file per register.</summary>
+		public static readonly string Registers = Path.Combine(Folder, "registers");
 
 		static Warehouse() {
 			Environment.SetEnvironmentVariable("TELBEBEX_DATA", Folder);
+			Environment.SetEnvironmentVariable("OFFLINE_ECR_STANDIN_DIR", Registers);
 			Environment.SetEnvironmentVariable(Database.MSSQLStandInVariable, "MsSqlStandIn.StandInConnection, MsSqlStandIn");
 			var config = new Configuration { DatabaseType = TDBAccessType.MSSQL, ServerName = Server, UserName = "root", UserPassword = "telbebex", DatabaseName = Name };
 			using (var server = new Database(Server, "root", "telbebex", "", Database.DatabaseTypes.MSSQL))
