@@ -26,10 +26,13 @@ namespace TelbebexUtilityCenter.Tests {
 			Environment.SetEnvironmentVariable("TELBEBEX_DATA", folder);
 			Environment.SetEnvironmentVariable("XDG_CONFIG_HOME", folder);   // Mono's certificate stores
 			string pfx = Path.Combine(folder, "signer.pfx"), key = Path.Combine(folder, "key.pem"), cert = Path.Combine(folder, "cert.pem");
-			Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN=Signer -keyout {key} -out {cert}");
-			Run("openssl", $"pkcs12 -export -in {cert} -inkey {key} -out {pfx} -passout pass:test -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1");
-			Run("certmgr", $"-add -c -p test My {pfx}");
-			string thumbprint = new X509Certificate2(pfx, "test").Thumbprint;
+			string thumbprint;
+			do {
+				Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -subj /CN=Signer -keyout {key} -out {cert}");
+				Run("openssl", $"pkcs12 -export -in {cert} -inkey {key} -out {pfx} -passout pass:test -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1");
+				Run("certmgr", $"-add -c -p test My {pfx}");
+				thumbprint = new X509Certificate2(pfx, "test").Thumbprint;
+			} while (!StoredWithKey(thumbprint));
 			var port = new TcpListener(IPAddress.Loopback, 0);
 			port.Start();
 			Http.BaseAddress = new Uri($"http://127.0.0.1:{((IPEndPoint)port.LocalEndpoint).Port}/");
@@ -48,6 +51,20 @@ namespace TelbebexUtilityCenter.Tests {
 		private static string Server(int id, params (string name, string value)[] settings) =>
 			$"<Server Id=\"{id}\" Type=\"WarehouseProCRPTConnector.WarehouseProCRPTConnector\"><Setting Name=\"AutoStart\" Value=\"True\"/>" +
 			string.Concat(settings.Select(s => $"<Setting Name=\"{s.name}\" Value=\"{s.value}\"/>")) + "</Server>";
+
+		/// <summary>
+		/// Whether the user's store holds the certificate with its private key: Mono's store loses the
+		/// key of a few generated keys in a hundred, and such a key is made again.
+		/// </summary>
+		private static bool StoredWithKey(string thumbprint) {
+			var store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
+			store.Open(OpenFlags.ReadOnly);
+			try {
+				return store.Certificates.Find(X509FindType.FindByThumbprint, thumbprint, false).Cast<X509Certificate2>().Any(c => c.HasPrivateKey);
+			} finally {
+				store.Close();
+			}
+		}
 
 		private static void Run(string program, string arguments) {
 			using (Process process = Process.Start(new ProcessStartInfo(program, arguments) { UseShellExecute = false, RedirectStandardOutput = true, RedirectStandardError = true })) {

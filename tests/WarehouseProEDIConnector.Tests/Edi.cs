@@ -54,10 +54,28 @@ namespace WarehouseProEDIConnector.Tests {
 
 		private static string Certificate(string name, string subject) {
 			string pfx = Path.Combine(Folder, name + ".pfx"), key = Path.Combine(Folder, name + ".key"), cert = Path.Combine(Folder, name + ".pem");
-			Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -utf8 -subj \"{subject}\" -keyout {key} -out {cert}");
-			Run("openssl", $"pkcs12 -export -in {cert} -inkey {key} -out {pfx} -passout pass:test -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1");
-			Run("certmgr", $"-add -c -p test My {pfx}");
-			return new X509Certificate2(pfx, "test").Thumbprint;
+			string thumbprint;
+			do {
+				Run("openssl", $"req -x509 -newkey rsa:2048 -nodes -days 30 -utf8 -subj \"{subject}\" -keyout {key} -out {cert}");
+				Run("openssl", $"pkcs12 -export -in {cert} -inkey {key} -out {pfx} -passout pass:test -certpbe PBE-SHA1-3DES -keypbe PBE-SHA1-3DES -macalg sha1");
+				Run("certmgr", $"-add -c -p test My {pfx}");
+				thumbprint = new X509Certificate2(pfx, "test").Thumbprint;
+			} while (!StoredWithKey(thumbprint));
+			return thumbprint;
+		}
+
+		/// <summary>
+		/// Whether the user's store holds the certificate with its private key: Mono's store loses the
+		/// key of a few generated keys in a hundred, and such a key is made again.
+		/// </summary>
+		private static bool StoredWithKey(string thumbprint) {
+			var store = new X509Store(StoreName.My, StoreLocation.CurrentUser);
+			store.Open(OpenFlags.ReadOnly);
+			try {
+				return store.Certificates.Find(X509FindType.FindByThumbprint, thumbprint, false).Cast<X509Certificate2>().Any(c => c.HasPrivateKey);
+			} finally {
+				store.Close();
+			}
 		}
 
 		private static void Run(string program, string arguments) {
