@@ -726,8 +726,8 @@ namespace ImportExportCloudCart
                                       new DatabaseRepository(HTTPAddress));
                 ExportParameters parameters = new ExportParameters
                 {
-                    GoodsGroupList = GoodsGroupList.TrimEnd(';').Replace(";", "'" + ",'"),
-                    ObjectsGroupsList = ObjectsGroupsList.TrimEnd(';').Replace(";", "'" + ",'"),
+                    GoodsGroupList = GoodsGroupList.Replace("'", "''").TrimEnd(';').Replace(";", "'" + ",'"),
+                    ObjectsGroupsList = ObjectsGroupsList.Replace("'", "''").TrimEnd(';').Replace(";", "'" + ",'"),
                     Object = ServerObject,
                     Price = MIPrice1,
                     PriceWithDiscount = MIPrice,

@@ -32,7 +32,7 @@ namespace ImportExportCloudCart.Tests {
 			using (Database db = Warehouse.Open()) {
 				Warehouse.Insert(db, "goodsgroups", "Code, Name", "Q01", "Drinks " + id);
 				int juices = Warehouse.Insert(db, "goodsgroups", "Code, Name", "Q01Q01", "Juice " + id);
-				int teas = Warehouse.Insert(db, "goodsgroups", "Code, Name", "Q02", "Tea " + id);
+				int teas = Warehouse.Insert(db, "goodsgroups", "Code, Name", "Q02", "Children's tea " + id);
 				int other = Warehouse.Insert(db, "goodsgroups", "Code, Name", "Q03", "Other " + id);
 				juice = Warehouse.Insert(db, "goods", "Code, Name2, GroupID, PriceOut1", "J" + id, "Apple juice", juices, 10);
 				tea = Warehouse.Insert(db, "goods", "Code, Name2, GroupID, PriceOut1", "T" + id, "Green tea", teas, 5);
@@ -40,9 +40,9 @@ namespace ImportExportCloudCart.Tests {
 				db.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, Qtty) VALUES (1, ?, 4), (1, ?, 2.5)", juice, tea);
 			}
 			Run(Warehouse.Shop("goods" + id, new { products = new object[0] })
-				.Concat(new[] { ("StartTypeSendData", "OnStart"), NoImport, ("BoolOption1", "True"), ("GoodsGroupList", $"Juice {id};Tea {id};") }).ToArray());
+				.Concat(new[] { ("StartTypeSendData", "OnStart"), NoImport, ("BoolOption1", "True"), ("GoodsGroupList", $"Juice {id};Children's tea {id};") }).ToArray());
 			// Prices are sent with VAT (the warehouse's are without it).
-			Assert.Equal(new[] { $"{juice} Apple juice 12 4 Drinks {id}/Juice {id}", $"{tea} Green tea 6 2.5 Tea {id}" },
+			Assert.Equal(new[] { $"{juice} Apple juice 12 4 Drinks {id}/Juice {id}", $"{tea} Green tea 6 2.5 Children's tea {id}" },
 				Warehouse.Products("goods" + id).Select(p => string.Join(" ", p["ID"], p["Name"], p["PriceOut1"], p["Qtty"], p["GoodGroupPath"])));
 		}
 
