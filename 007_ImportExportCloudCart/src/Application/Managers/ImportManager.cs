@@ -82,8 +82,8 @@ namespace ImportExportCloudCart.Application.Managers
 
         /// <summary>
         /// Matches each product by barcode or SKU. Known goods only record their ID pair; unknown
-        /// goods are created and their IDs recorded too. Any exception stops the whole page and is
-        /// only logged.
+        /// goods are created and their IDs recorded too. An exception skips only that product and
+        /// is logged.
         /// </summary>
         private void ImportGoods(Goods goodsArr, ImportParameters importParameters)
         {
@@ -96,91 +96,98 @@ namespace ImportExportCloudCart.Application.Managers
                 CompareBy compareGoodsBy = goodsArr.CompareBy;
                 foreach (Good cLGood in goodsArr.GoodsArr)
                 {
-                    // The match column depends on CompareBy: Barcode1 for barcode, Barcode2 for
-                    // anything else.
-                    filterExpr = compareGoodsBy == CompareBy.Barcode ? "Barcode1 = '" + EscapeFilterValue(cLGood.BarCode1) + "'" :
-                        "Barcode2 = '" + EscapeFilterValue(cLGood.BarCode2) + "'";
-                    DataRow[] dataRowArray = GlobalData.WHPro.goods.NomenclatureDataSet.Tables[0].Select(filterExpr);
-                    // A match counts only when the value compared is non-empty, so goods with an
-                    // empty code are always created as new.
-                    if (((compareGoodsBy != CompareBy.Barcode) ? (compareGoodsBy == CompareBy.SKU && (!string.IsNullOrEmpty(cLGood.BarCode2) && 0 < dataRowArray.Length)) : (!string.IsNullOrEmpty(cLGood.BarCode1) && 0 < dataRowArray.Length)))
+                    try
                     {
-                        telbebexID =(int) dataRowArray[0].ItemArray[0];
-                        cloudCartID = Convert.ToInt32(cLGood.CloudCartID);
-                        // Duplicates are skipped; the first shop ID seen for a local good wins.
-                        if (!ids.ContainsKey(telbebexID)) ids.Add(telbebexID, cloudCartID);
+                        // The match column depends on CompareBy: Barcode1 for barcode, Barcode2 for
+                        // anything else.
+                        filterExpr = compareGoodsBy == CompareBy.Barcode ? "Barcode1 = '" + EscapeFilterValue(cLGood.BarCode1) + "'" :
+                            "Barcode2 = '" + EscapeFilterValue(cLGood.BarCode2) + "'";
+                        DataRow[] dataRowArray = GlobalData.WHPro.goods.NomenclatureDataSet.Tables[0].Select(filterExpr);
+                        // A match counts only when the value compared is non-empty, so goods with an
+                        // empty code are always created as new.
+                        if (((compareGoodsBy != CompareBy.Barcode) ? (compareGoodsBy == CompareBy.SKU && (!string.IsNullOrEmpty(cLGood.BarCode2) && 0 < dataRowArray.Length)) : (!string.IsNullOrEmpty(cLGood.BarCode1) && 0 < dataRowArray.Length)))
+                        {
+                            telbebexID =(int) dataRowArray[0].ItemArray[0];
+                            cloudCartID = Convert.ToInt32(cLGood.CloudCartID);
+                            // Duplicates are skipped; the first shop ID seen for a local good wins.
+                            if (!ids.ContainsKey(telbebexID)) ids.Add(telbebexID, cloudCartID);
+                        }
+                        else
+                        {
+                            string[] pathGroupList = cLGood.GoodGroupPath.Split(new char[] { '/' });
+                            string[] groupsArr = cLGood.Catalog3.Split(new char[] { '|' });
+                            // Empty levels and "-" become a single space, which is used as the blank
+                            // category value.
+                            for (int i = 0; i < groupsArr.Length; i++) if (string.IsNullOrEmpty(groupsArr[i]) || groupsArr[i].Equals("-")) groupsArr[i] = " ";
+                            // One to three levels fill Catalog1 to Catalog3 in order; more than three
+                            // leaves all of them blank.
+                            switch (groupsArr.Length)
+                            {
+                                case 1:
+                                    cLGood.Catalog1 = groupsArr[0];
+                                    cLGood.Catalog2 = " ";
+                                    cLGood.Catalog3 = " ";
+                                    break;
+                                case 2:
+                                    cLGood.Catalog1 = groupsArr[0];
+                                    cLGood.Catalog2 = groupsArr[1];
+                                    cLGood.Catalog3 = " ";
+                                    break;
+                                case 3:
+                                    cLGood.Catalog1 = groupsArr[0];
+                                    cLGood.Catalog2 = groupsArr[1];
+                                    cLGood.Catalog3 = groupsArr[2];
+                                    break;
+                                default:
+                                    cLGood.Catalog1 = " ";
+                                    cLGood.Catalog2 = " ";
+                                    cLGood.Catalog3 = " ";
+                                    break;
+                            }
+
+                            // Descriptions of 255 characters or more are cut to 250. Example: 300
+                            // characters become 250, while 254 stay unchanged.
+                            if (!(cLGood.Description.Length < 255)) cLGood.Description = cLGood.Description.Substring(0, 250);
+                            TGood tgood = new TGood()
+                            {
+                                Name = cLGood.Name,
+                                DisplayName = cLGood.Name,
+                                Code = cLGood.Code,
+                                Description = cLGood.Description,
+                                BarCode1 = cLGood.BarCode1,
+                                BarCode2 = cLGood.BarCode2,
+                                Catalog1 = cLGood.Catalog1,
+                                Catalog2 = cLGood.Catalog2,
+                                Catalog3 = cLGood.Catalog3,
+                                PriceOut2 = cLGood.PriceOut2,
+                                Qtty = double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture),
+                                NominalQtty = cLGood.NormalQtty,
+                                GroupID = _databaseRepository.GetGoodGroupID(ref dtGoodsGroups, pathGroupList, 3, null),
+                                IsVeryUsed = true,
+                                VATGroupID = 1
+                            };
+                            // The new ID is read back after Add, which is why the delivery and the ID
+                            // pair use the current Good.
+                            GlobalData.WHPro.goods.Good = this.ValidateStringFields<TGood>(tgood);
+                            GlobalData.WHPro.goods.Add();
+                            if (importParameters.ImportQuantities && double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture) > 0)
+                            {
+                                // The delivery must come after Add because ExecuteDeliveryOfGood books
+                                // against the current good's ID.
+                                ExecuteDeliveryOfGood(double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture), importParameters.ObjectName);
+                            }
+
+                            telbebexID = GlobalData.WHPro.goods.Good.ID;
+                            cloudCartID = Convert.ToInt32(cLGood.CloudCartID);
+                            if (!ids.ContainsKey(telbebexID)) ids.Add(telbebexID, cloudCartID);
+                            count++;
+
+                            System.Windows.Forms.Application.DoEvents();
+                        }
                     }
-                    else
+                    catch (Exception ex)
                     {
-                        string[] pathGroupList = cLGood.GoodGroupPath.Split(new char[] { '/' });
-                        string[] groupsArr = cLGood.Catalog3.Split(new char[] { '|' });
-                        // Empty levels and "-" become a single space, which is used as the blank
-                        // category value.
-                        for (int i = 0; i < groupsArr.Length; i++) if (string.IsNullOrEmpty(groupsArr[i]) || groupsArr[i].Equals("-")) groupsArr[i] = " ";
-                        // One to three levels fill Catalog1 to Catalog3 in order; more than three
-                        // leaves all of them blank.
-                        switch (groupsArr.Length)
-                        {
-                            case 1:
-                                cLGood.Catalog1 = groupsArr[0];
-                                cLGood.Catalog2 = " ";
-                                cLGood.Catalog3 = " ";
-                                break;
-                            case 2:
-                                cLGood.Catalog1 = groupsArr[0];
-                                cLGood.Catalog2 = groupsArr[1];
-                                cLGood.Catalog3 = " ";
-                                break;
-                            case 3:
-                                cLGood.Catalog1 = groupsArr[0];
-                                cLGood.Catalog2 = groupsArr[1];
-                                cLGood.Catalog3 = groupsArr[2];
-                                break;
-                            default:
-                                cLGood.Catalog1 = " ";
-                                cLGood.Catalog2 = " ";
-                                cLGood.Catalog3 = " ";
-                                break;
-                        }
-
-                        // Descriptions of 255 characters or more are cut to 250. Example: 300
-                        // characters become 250, while 254 stay unchanged.
-                        if (!(cLGood.Description.Length < 255)) cLGood.Description = cLGood.Description.Substring(0, 250);
-                        TGood tgood = new TGood()
-                        {
-                            Name = cLGood.Name,
-                            DisplayName = cLGood.Name,
-                            Code = cLGood.Code,
-                            Description = cLGood.Description,
-                            BarCode1 = cLGood.BarCode1,
-                            BarCode2 = cLGood.BarCode2,
-                            Catalog1 = cLGood.Catalog1,
-                            Catalog2 = cLGood.Catalog2,
-                            Catalog3 = cLGood.Catalog3,
-                            PriceOut2 = cLGood.PriceOut2,
-                            Qtty = double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture),
-                            NominalQtty = cLGood.NormalQtty,
-                            GroupID = _databaseRepository.GetGoodGroupID(ref dtGoodsGroups, pathGroupList, 3, null),
-                            IsVeryUsed = true,
-                            VATGroupID = 1
-                        };
-                        // The new ID is read back after Add, which is why the delivery and the ID
-                        // pair use the current Good.
-                        GlobalData.WHPro.goods.Good = this.ValidateStringFields<TGood>(tgood);
-                        GlobalData.WHPro.goods.Add();
-                        if (importParameters.ImportQuantities && double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture) > 0)
-                        {
-                            // The delivery must come after Add because ExecuteDeliveryOfGood books
-                            // against the current good's ID.
-                            ExecuteDeliveryOfGood(double.Parse(cLGood.Qtty, System.Globalization.CultureInfo.InvariantCulture), importParameters.ObjectName);
-                        }
-
-                        telbebexID = GlobalData.WHPro.goods.Good.ID;
-                        cloudCartID = Convert.ToInt32(cLGood.CloudCartID);
-                        if (!ids.ContainsKey(telbebexID)) ids.Add(telbebexID, cloudCartID);
-                        count++;
-
-                        System.Windows.Forms.Application.DoEvents();
+                        _serverLogManager.WriteMessageWithColor(MessageType.Error, ex.ToString());
                     }
                 }
 
