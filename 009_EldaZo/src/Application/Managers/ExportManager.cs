@@ -121,7 +121,7 @@ namespace EldaZo.Application.Managers
                 {
                     // The return value is ignored. If the text cannot be parsed, dtLastDate keeps
                     // its default value and StartDate becomes the day after it.
-                    DateTime.TryParseExact(sLastDate, "yyyy-MM-dd", null, DateTimeStyles.AssumeUniversal, out DateTime dtLastDate);
+                    DateTime.TryParseExact(sLastDate, "yyyy-MM-dd", CultureInfo.InvariantCulture, DateTimeStyles.None, out DateTime dtLastDate);
 
                     _deviceServer.StartDate = dtLastDate.AddDays(1.0).Date;
                 }
