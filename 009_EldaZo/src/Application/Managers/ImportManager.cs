@@ -121,7 +121,7 @@ namespace EldaZo.Application.Managers
 
             if (GlobalData.WHPro.users.User.ID == 0)
             {
-                GlobalData.WHPro.objects.Find(_userId);
+                GlobalData.WHPro.users.Find(_userId);
             }
 
             CultureInfo culture = SetUICulture("bg-BG");
@@ -482,10 +482,13 @@ namespace EldaZo.Application.Managers
             var maxInvoiceNumber = GlobalData.WHPro.dbApp.ExecuteScalar(
                 "SELECT TOP 1 CASE IsNumeric(InvoiceNumber) WHEN 1 THEN CAST(InvoiceNumber AS float) ELSE 0 END FROM documents " +
                 " WHERE OperType IN (1, 1001, 2001, 3001, 42, 1042, 2042, 3042)  AND DocumentType = 0 ORDER BY 1 DESC");
-            // The stored value is the current maximum and is used unchanged; if it comes back as a
-            // float text such as "123.0", TryParse fails and the number becomes 0.
+            // The new number is one more than the stored maximum; if it comes back as a
+            // float text such as "123.0", TryParse fails and the number becomes 1.
             if (maxInvoiceNumber != null)
+            {
                 long.TryParse(maxInvoiceNumber.ToString(), out invoiceNumberMR);
+                invoiceNumberMR++;
+            }
             else
                 invoiceNumberMR = 1;
 
@@ -590,9 +593,9 @@ namespace EldaZo.Application.Managers
                 {
                     foreach (var barcodetype in barcodetypes)
                     {
-                        // The LIKE clause also matches barcode fields that contain the EAN as part
-                        // of a longer list, such as the comma-joined BarCode3.
-                        var getExistingBarcode = $"{barcodetype} = '{item.CodeValue.Trim()}' OR {barcodetype} LIKE '%{item.CodeValue.Trim()}%'";
+                        // The LIKE clauses also match barcode fields that contain the EAN as one
+                        // entry of a longer list, such as the comma-joined BarCode3.
+                        var getExistingBarcode = $"{barcodetype} = '{item.CodeValue.Trim()}' OR {barcodetype} LIKE '{item.CodeValue.Trim()},%' OR {barcodetype} LIKE '%,{item.CodeValue.Trim()}' OR {barcodetype} LIKE '%,{item.CodeValue.Trim()},%'";
                         res = GlobalData.WHPro.goods.NomenclatureDataSet.Tables[0].Select(getExistingBarcode);
                         if (res.Length > 0 && GlobalData.WHPro.goods.Find((int)res[0]["ID"]) == Telbebex.Nomenclatures.INomenclature.SearchResultsType.rtFind)
                         {
@@ -640,7 +643,7 @@ namespace EldaZo.Application.Managers
                     if (!string.IsNullOrEmpty(otherCodes[i].CodeValue))
                     {
                         if (String.IsNullOrEmpty(changedGood.BarCode2) && otherCodes[i].CodeType == "EAN" && !changedGood.BarCode1.Contains(otherCodes[i].CodeValue)) changedGood.BarCode2 = otherCodes[i].CodeValue;
-                        else if (otherCodes[i].CodeType == "EAN" && !changedGood.BarCode1.Contains(otherCodes[i].CodeValue) && !changedGood.BarCode2.Contains(otherCodes[i].CodeValue) && !changedGood.BarCode3.Contains(otherCodes[i].CodeValue) && string.Join(",", new string[2] { changedGood.BarCode3, otherCodes[i].CodeValue }).Length < 255)
+                        else if (otherCodes[i].CodeType == "EAN" && !changedGood.BarCode1.Contains(otherCodes[i].CodeValue) && !changedGood.BarCode2.Contains(otherCodes[i].CodeValue) && !(changedGood.BarCode3 ?? "").Contains(otherCodes[i].CodeValue) && string.Join(",", new string[2] { changedGood.BarCode3, otherCodes[i].CodeValue }).Length < 255)
                             changedGood.BarCode3 = string.Join(",", new string[2] { changedGood.BarCode3, otherCodes[i].CodeValue }).Trim(',');
                     }
                 }
