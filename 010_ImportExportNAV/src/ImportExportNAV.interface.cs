@@ -66,9 +66,10 @@ namespace ImportExportNAV
 
         private void SendDataToERP()
         {
-            // The stock cache is dropped on every send so that quantities are re-read. The ratio
-            // cache (dsRatio) is kept for the life of the instance.
+            // The stock and ratio caches are dropped on every send so that quantities and ratios
+            // are re-read.
             dsStock = null;
+            dsRatio = null;
             filesList = new List<string>();
             // The INI files are read first so that DistributorNo and the FTP settings are current
             // before any file is written.
@@ -226,7 +227,7 @@ namespace ImportExportNAV
             string distributorNo = this.DistributorNo();
 
             // Line numbers restart at 1 whenever the document number changes. This relies on rows
-            // of one document being adjacent in the date-ordered result.
+            // of one document being adjacent in the result, ordered by date and then document.
             int lineNo = 0;
             String prevDocument = "0";
 
@@ -262,6 +263,8 @@ namespace ImportExportNAV
                 unixTimeToDT = Convert.ToDateTime(ucCountDT).ToString("yyyy-MM-dd HH:mm:ss");
             }
 
+            String newMarkDT = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss");
+
             DataSet ds;
             // Automatic mode is incremental by UserRealTime. Manual mode exports the fixed
             // StartDate..EndDate range and never moves the mark.
@@ -272,7 +275,7 @@ namespace ImportExportNAV
                               "TotalRows, c." + GoodsIDField + " AS ArticleCode, a.Qtty AS Quantity, " +
                               "a.Note AS OrderNumber, (a.PriceOut*a.Qtty) AS Amount, c.Ratio, a.goodid FROM operations a, " +
                               "partners b, goods c WHERE a.OperType IN (" + oplist + ") " +
-                              "AND a.PartnerID = b.ID AND a.GoodID = c.ID AND c.GroupID IN (" + goodGroupsList + ") and a.[UserRealTime] > '" + unixTimeToDT + "' AND a.ObjectID IN (SELECT Id FROM Objects WHERE GroupID IN (0" + ObjectsGroupsIDList + "0))  ORDER BY a.Date Asc");
+                              "AND a.PartnerID = b.ID AND a.GoodID = c.ID AND c.GroupID IN (" + goodGroupsList + ") and a.[UserRealTime] > '" + unixTimeToDT + "' AND a.[UserRealTime] <= '" + newMarkDT + "' AND a.ObjectID IN (SELECT Id FROM Objects WHERE GroupID IN (0" + ObjectsGroupsIDList + "0))  ORDER BY a.Date Asc, a.Acct Asc, a.ID Asc");
             }
             else
             {
@@ -284,7 +287,7 @@ namespace ImportExportNAV
                               "a.Note AS OrderNumber, (a.PriceOut*a.Qtty) AS Amount, c.Ratio, a.goodid FROM operations a, " +
                               "partners b, goods c WHERE a.OperType IN (" + oplist + ") " +
                               "AND a.PartnerID = b.ID AND a.GoodID = c.ID AND c.GroupID IN (" + goodGroupsList + ") and a.Date BETWEEN '" + StartDate.ToString("yyyy-MM-dd") +
-                              "' AND '" + EndDate.ToString("yyyy-MM-dd") + "' AND a.ObjectID IN (SELECT Id FROM Objects WHERE GroupID IN (0" + ObjectsGroupsIDList + "0))  ORDER BY a.Date Asc");
+                              "' AND '" + EndDate.ToString("yyyy-MM-dd") + "' AND a.ObjectID IN (SELECT Id FROM Objects WHERE GroupID IN (0" + ObjectsGroupsIDList + "0))  ORDER BY a.Date Asc, a.Acct Asc, a.ID Asc");
             }
 
             // When there are no new sales, the method returns before the mark update at the end,
@@ -348,9 +351,9 @@ namespace ImportExportNAV
 
             this.WriteListObject(sales);
 
-            // The mark advances to now only after the file is written. Operations recorded between
-            // the query and this line are skipped on the next run.
-            unixTimeFromDT = DateTime.Now.ToString("yyyy-MM-dd HH:mm:ss");
+            // The mark advances only after the file is written, to the time taken before the
+            // query, so later operations are picked up on the next run.
+            unixTimeFromDT = newMarkDT;
             if (BoolOption1)
             {
                 GlobalData.WHPro.dbApp.ExecuteNonQuery("UPDATE Configuration SET [Value] = '" + unixTimeFromDT + "' WHERE [Key] = 'UCNAV'");
