@@ -119,9 +119,9 @@ namespace InvoiceKazakhstan.Converters
                             {
                                 result = res.ToString().Trim();
                                 // The original text is cached, not the trimmed form. If the code
-                                // is already cached under another name, Add throws, and the catch
-                                // below turns that into an empty result and a log line.
-                                SessionDataManagerFacade.measureCodes.Add(result, value.ToString());
+                                // is already cached under another name, that name is kept.
+                                if (!SessionDataManagerFacade.measureCodes.ContainsKey(result))
+                                    SessionDataManagerFacade.measureCodes.Add(result, value.ToString());
                             }
                             else
                             {
