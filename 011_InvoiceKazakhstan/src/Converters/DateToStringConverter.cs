@@ -19,7 +19,7 @@ namespace InvoiceKazakhstan.Converters
 
 		public object ConvertBack(object dateString, Type targetType, object parameter, System.Globalization.CultureInfo culture)
 		{
-			return !string.IsNullOrEmpty(dateString.ToString()) ? (DateTime)ParseDate(dateString.ToString()) : new DateTime();
+			return !string.IsNullOrEmpty(dateString.ToString()) ? (ParseDate(dateString.ToString()) ?? System.Windows.DependencyProperty.UnsetValue) : new DateTime();
 		}
 
 		/// <summary>
