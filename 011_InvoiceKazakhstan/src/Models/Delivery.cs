@@ -1,4 +1,5 @@
 using System;
+using System.Globalization;
 
 namespace InvoiceKazakhstan.Models
 {
@@ -188,14 +189,14 @@ namespace InvoiceKazakhstan.Models
             set { Status = value; OnPropertyChanged("status"); }
         }
         /// <summary>
-        /// The getter returns day.month.year text, so any time of day is not shown. DateTime.Parse
-        /// in the setter follows the current culture. It throws on null or on text it cannot read,
-        /// and then nothing is raised.
+        /// The getter returns day.month.year text, so any time of day is not shown. The setter reads
+        /// day.month.year text first and otherwise falls back to DateTime.Parse in the current culture.
+        /// It throws on null or on text it cannot read, and then nothing is raised.
         /// </summary>
         public string lastUpdateDate
         {
-            get { return LastUpdateDate.ToString("dd.MM.yyyy"); }
-            set { LastUpdateDate = DateTime.Parse(value); OnPropertyChanged("lastUpdateDate"); }
+            get { return LastUpdateDate.ToString("dd.MM.yyyy", CultureInfo.InvariantCulture); }
+            set { DateTime parsed; LastUpdateDate = DateTime.TryParseExact(value, "dd.MM.yyyy", CultureInfo.InvariantCulture, DateTimeStyles.None, out parsed) ? parsed : DateTime.Parse(value); OnPropertyChanged("lastUpdateDate"); }
         }
         public long invoiceId
         {
@@ -330,7 +331,7 @@ namespace InvoiceKazakhstan.Models
             Invoice = _invoice;
             
             direction = InvoiceService.InvoiceDirection.INBOUND;
-            lastUpdateDate = DateTime.Now.ToString("dd.MM.yyyy");
+            lastUpdateDate = DateTime.Now.ToString("dd.MM.yyyy", CultureInfo.InvariantCulture);
         }
         public event System.ComponentModel.PropertyChangedEventHandler MyPropertyChanged;
         
