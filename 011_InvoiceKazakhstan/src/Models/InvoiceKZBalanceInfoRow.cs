@@ -147,7 +147,7 @@ namespace InvoiceKazakhstan.Models
             var _ds = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select TOP(1) * From InvoiceKZBalanceInfo Order by BalanceID desc");
             if (_ds.Tables.Count > 0 && _ds.Tables[0].Rows.Count > 0)
             {
-                id = (_ds.Tables[0].Rows[0].Field<long>("BalanceID"));
+                id = (_ds.Tables[0].Rows[0].Field<int>("BalanceID"));
             }
             return id;
         }
