@@ -141,8 +141,8 @@ namespace InvoiceKazakhstan.Models
         /// </summary>
         public static InvoiceKZBalanceUpdatesRow GetLastUpdateRow(String direction)
         {
-            var _ds = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select TOP(1) * From InvoiceKZBalanceUpdates Where UpdateDate = " +
-                "(Select Max(UpdateDate) From InvoiceKZBalanceUpdates Where Direction = ? and Tin = ? ) Order by BalanceId desc", direction, Facades.SessionDataManagerFacade.getSessionTin());
+            var _ds = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select TOP(1) * From InvoiceKZBalanceUpdates Where Direction = ? and Tin = ? and UpdateDate = " +
+                "(Select Max(UpdateDate) From InvoiceKZBalanceUpdates Where Direction = ? and Tin = ? ) Order by BalanceId desc", direction, Facades.SessionDataManagerFacade.getSessionTin(), direction, Facades.SessionDataManagerFacade.getSessionTin());
 
             if (_ds.Tables.Count > 0 && _ds.Tables[0].Rows.Count > 0)
             {
