@@ -196,12 +196,12 @@ namespace InvoiceKazakhstan.Models
         }
 
         /// <summary>
-        /// The values fill the ? placeholders in array order, here lang first and then id. The
+        /// lang names the selected column, and id fills the ? placeholder. The
         /// scalar result must be non-null, because ToString is called on it directly.
         /// </summary>
         public void LoadOperTypeName(int id, string lang = "RU")
         {
-            OperTypeName = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteScalar("Direct Select ? From OperationType Where ID = ?", new object[] { lang, id }).ToString().Trim();
+            OperTypeName = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteScalar("Direct Select " + lang + " From OperationType Where ID = ?", new object[] { id }).ToString().Trim();
         }
         public void LoadPaymentTypeName(int id)
         {
@@ -219,7 +219,7 @@ namespace InvoiceKazakhstan.Models
         }
         public void LoadUserRow(int userId)
         {
-            UserRow = new UserRow(TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select * From Partners Where ID = ?", new object[] { userId }).Tables[0].Rows[0]);
+            UserRow = new UserRow(TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteDataset("Direct Select * From Users Where ID = ?", new object[] { userId }).Tables[0].Rows[0]);
         }
         public void LoadObjectRow(int objectId)
         {
