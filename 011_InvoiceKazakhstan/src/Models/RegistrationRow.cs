@@ -366,7 +366,7 @@ namespace InvoiceKazakhstan.Models
             set
             {
                 note1 = value;
-                OnPropertyChanged("Note");
+                OnPropertyChanged("Note1");
             }
         }
 
