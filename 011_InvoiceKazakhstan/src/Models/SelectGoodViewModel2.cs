@@ -101,6 +101,7 @@ namespace InvoiceKazakhstan.Models
             goods = new List<GoodRow>();
             viewedGoods = new ObservableCollection<GoodRow>();
             filtredGoods = new List<GoodRow>();
+            ChangedItems = new List<GoodRow>();
 
             DataTable goodGroupsDataTable = GlobalData.WHPro.dbApp.ExecuteDataset(
                 "Direct SELECT * From GoodsGroups"
@@ -497,8 +498,11 @@ namespace InvoiceKazakhstan.Models
                                   // the pages once.
                                   List<GoodRow> gl = new List<GoodRow>();
 
-                                  GetInnerGoods(SelectedGroup, ref gl);
-                                  Goods = gl;
+                                  if (SelectedGroup != null)
+                                  {
+                                      GetInnerGoods(SelectedGroup, ref gl);
+                                      Goods = gl;
+                                  }
                               }));
 
                               // Reset after Invoke returns, so new commands are accepted only once
