@@ -220,7 +220,7 @@ namespace InvoiceKazakhstan.Models
             set
             {
                 userGroup = value;
-                OnPropertyChanged("userGroup");
+                OnPropertyChanged("UserGroup");
             }
         }
 
