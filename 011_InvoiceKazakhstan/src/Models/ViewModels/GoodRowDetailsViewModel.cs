@@ -480,8 +480,8 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
         /// <summary>
         /// Replaces the stored set rather than comparing it. Every row of the good is removed, then
-        /// each row in the list is inserted under its own GoodId. Any exception is swallowed, so a
-        /// failure part-way leaves only the rows inserted so far.
+        /// each row in the list is inserted under its own GoodId. Any exception is logged and shown,
+        /// and a failure part-way leaves only the rows inserted so far.
         /// </summary>
         private void UpdateDeclarationInfo(ObservableCollection<DeclrationInfo> declarationInfos)
         {
@@ -493,9 +493,10 @@ namespace InvoiceKazakhstan.Models.ViewModels
                     Models.WhProDB.InvoiceKZ.InvoiceKZDeclarationInfoRow.InsertDeclrationInfoList(info.GoodId, info.DeclarationNumberForSnt, info.ProductNumberInDeclaration, info.Qtty);
                 }
             }
-            catch (Exception)
+            catch (Exception ex)
             {
-
+                Facades.SessionDataManagerFacade.WriteLog("Save DeclarationInfo exception\n" + ex.Message);
+                Facades.SessionDataManagerFacade.ShowMessage(ex.Message);
             }
         }
 
@@ -718,9 +719,10 @@ namespace InvoiceKazakhstan.Models.ViewModels
                   {
                       // Rebuilds the list from the product's own rows and drops all pending
                       // deletes and inserts.
-                      Profiles = GetProfiles(SelectedProduct);
                       DeleteProfiles.Clear();
                       NewProfiles.Clear();
+                      Profiles = GetProfiles(SelectedProduct);
+                      SelectedProfile = Profiles[0];
                   }));
             }
         }
@@ -782,7 +784,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                           }
                           IsChanged = true;
                       }
-                  }));
+                  }, (obj) => SelectedProfile != null));
             }
         }
         #endregion
