@@ -662,11 +662,17 @@ namespace InvoiceKazakhstan.Models.ViewModels
                               IsLoading = true;
                               LoadMsg = "Формирование исправленной СНТ..";
                               SessionDataManagerFacade.setSelectedMySntInfo(SelectedSnt);
-                              // A fixed SNT needs only the warehouse products and the partner. The
-                              // return below also loads the special product sets.
+                              // A fixed SNT loads all product sets and the partner, as the return
+                              // below does.
                               if (!SelectedSnt.IsDetalized)
                               {
                                   SessionDataManagerFacade.FillWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillAlcoholWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillOilWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillBiofuelWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillTobaccoWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillOtherProductWithDigitalMarkWhProductSet(SelectedSnt);
+                                  SessionDataManagerFacade.FillExportControWhProductSet(SelectedSnt);
                                   SessionDataManagerFacade.FillPartner(SelectedSnt);
                                   SelectedSnt.IsDetalized = true;
                               }
