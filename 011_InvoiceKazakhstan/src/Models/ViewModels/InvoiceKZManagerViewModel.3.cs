@@ -134,7 +134,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                               if (rx.IsMatch(SelectedInvoice.Invoice.num))
                               {
                                   bool isFirstZerro = true;
-                                  for (int i = 6; i < 17; i++)
+                                  for (int i = 6; i < 16; i++)
                                   {
                                       // remove first zerro
                                       if (SelectedInvoice.Invoice.num[i] != '0' || !isFirstZerro)
