@@ -573,7 +573,11 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                  return;
 
 
-                             }, token);
+                             }, token).ContinueWith(t =>
+                             {
+                                 Logger.RegisterMessage(SessionDataManagerFacade.server, t.Exception.ToString());
+                                 IsLoading = false; // скрыть LoadingBox
+                             }, TaskContinuationOptions.OnlyOnFaulted);
                         }
 
 
