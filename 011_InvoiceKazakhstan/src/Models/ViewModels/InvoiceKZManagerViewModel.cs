@@ -280,6 +280,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         catch (Exception ex)
                         {
                             SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                            going = false;
                         }
                     }
                     else
@@ -332,6 +333,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         catch (Exception ex)
                         {
                             SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                            going = false;
                         }
                     }
                     else
@@ -410,6 +412,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         catch (Exception ex)
                         {
                             SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                            going = false;
                         }
                     }
                     else
@@ -456,6 +459,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         catch (Exception ex)
                         {
                             SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                            going = false;
                         }
                     }
                     else
@@ -530,6 +534,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                         catch (Exception ex)
                         {
                             SessionDataManagerFacade.WriteLog(ex.Message + "\n" + ex.StackTrace);
+                            going = false;
                         }
                     }
                     else
