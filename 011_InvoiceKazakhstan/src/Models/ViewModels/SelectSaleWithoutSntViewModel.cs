@@ -140,9 +140,9 @@ namespace InvoiceKazakhstan.Models.ViewModels
             foreach (var c in Deliveries)
             {
                 // Both bounds are inclusive. DateTime.Parse uses the current culture and throws on
-                // a turnoverDate it cannot read. A date with no time parses to midnight, so on
-                // dateFrom's own day it passes only when dateFrom is also midnight.
-                if (DateTime.Compare(DateTime.Parse(c.turnoverDate), criteria.dateFrom)>=0 && DateTime.Compare(DateTime.Parse(c.turnoverDate), criteria.dateTo)<=0)
+                // a turnoverDate it cannot read. A date with no time parses to midnight, so the
+                // start bound is taken from the start of dateFrom's day.
+                if (DateTime.Compare(DateTime.Parse(c.turnoverDate), criteria.dateFrom.Date)>=0 && DateTime.Compare(DateTime.Parse(c.turnoverDate), criteria.dateTo)<=0)
                 {
                     addFiltredSntInfo(c);
                 }
