@@ -44,6 +44,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
             SelectedProduct = new WhProduct();
             IsNotEditable = !SessionDataManagerFacade.getSelectedMySntInfo().IsNewSnt;
             TempProduct = SelectedProduct.Clone();
+            TempProduct.PropertyChanged += SelectedProduct_PropertyChanged;
         }
 
         public bool IsNotEditable
