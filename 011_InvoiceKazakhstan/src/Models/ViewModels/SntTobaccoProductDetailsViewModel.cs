@@ -65,11 +65,12 @@ namespace InvoiceKazakhstan.Models.ViewModels
             // documents.
             this.IsNotEditable  = !SessionDataManagerFacade.getSelectedMySntInfo().IsNewSnt;
             this.TempProduct = this.SelectedProduct.Clone();
+            TempProduct.PropertyChanged += SelectedProduct_PropertyChanged;
         }
 
          /// <summary>
-         /// Only this constructor subscribes to TempProduct's changes, so the amounts are
-         /// recalculated only here.
+         /// Both constructors subscribe to TempProduct's changes, so the amounts are
+         /// recalculated while the line is edited.
          /// </summary>
          public SntTobaccoProductDetailsViewModel(WhProduct sntProduct, Boolean isEditable)
         {
