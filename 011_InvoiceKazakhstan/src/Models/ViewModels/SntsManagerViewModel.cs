@@ -147,19 +147,24 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                     // The culture applies only to the thread that sets it, so each
                                     // worker task sets its own before it parses dates or numbers.
                                     System.Threading.Thread.CurrentThread.CurrentCulture = SessionDataManagerFacade.SetUICulture("bg-BG");
-
-                                    SntQueryUpdatesResponse response = new SntQueryUpdatesResponse();
-                                    // Only a true result fills the lists. On false they stay empty
-                                    // and loading is cleared.
-                                    Boolean result = SntWebServiceOperationFacade.queryUpdate(out response, this.criteria);
-                                    if (result)
+                                    try
                                     {
-                                        this.GetSntByCriteria(response);
-                                        // The filter is run once the whole response has been added
-                                        // to sourceSntList, so that nothing is missed.
-                                        this.RefilterSnt();
+                                        SntQueryUpdatesResponse response = new SntQueryUpdatesResponse();
+                                        // Only a true result fills the lists. On false they stay empty
+                                        // and loading is cleared.
+                                        Boolean result = SntWebServiceOperationFacade.queryUpdate(out response, this.criteria);
+                                        if (result)
+                                        {
+                                            this.GetSntByCriteria(response);
+                                            // The filter is run once the whole response has been added
+                                            // to sourceSntList, so that nothing is missed.
+                                            this.RefilterSnt();
+                                        }
                                     }
-                                    this.IsLoading = false;
+                                    finally
+                                    {
+                                        this.IsLoading = false;
+                                    }
                                 }, token);
                             }
                         }
@@ -397,6 +402,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                             // Marks the document as new, so the double-click path does not try to
                             // fill it from stored data.
                             tempMySntInfo.IsNewSnt = true;
+                            SessionDataManagerFacade.setSelectedMySntInfo(tempMySntInfo);
 
                             cancelTokenSource = new CancellationTokenSource();
                             token = cancelTokenSource.Token;
@@ -440,127 +446,133 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                 Task t = Task.Factory.StartNew(() =>
                                 {
                                     System.Threading.Thread.CurrentThread.CurrentCulture = SessionDataManagerFacade.SetUICulture("bg-BG");
-
-                                    // Partners, goods and objects are refreshed first, on the
-                                    // worker thread, before the selected document's Object and
-                                    // Partner are copied.
-                                    SessionDataManagerFacade.RefreshPartners();
-                                    SessionDataManagerFacade.RefreshGoods();
-                                    SessionDataManagerFacade.RefreshObjects();
-
-                                    MyInvoiceInfo info = new MyInvoiceInfo();
-                                    info.direction = InvoiceDirection.OUTBOUND;
-                                    info.turnoverNum = selectedSnt.Snt.number;
-                                    info.myObject = selectedSnt.Object;
-                                    info.myPartner = selectedSnt.Partner;
-
-                                    InvoiceV2 invoice = new InvoiceV2();
-                                    invoice.date = DateTime.Now.ToString("dd.MM.yyyy");
-                                    invoice.invoiceType = ENUMs.InvoiceType.ORDINARY_INVOICE;
-                                    invoice.num = selectedSnt.Snt.number;
-                                    invoice.turnoverDate = selectedSnt.Snt.date;
-                                    ConsigneeV2 consignee = new ConsigneeV2();
-                                    consignee.countryCode = selectedSnt.Snt.consignee.countryCode;
-                                    consignee.name = selectedSnt.Snt.consignee.name;
-                                    consignee.tin = selectedSnt.Snt.consignee.tin;
-                                    invoice.consignee = consignee;
-                                    Consignor consignor = new Consignor();
-                                    consignor.name = selectedSnt.Snt.consignor.name;
-                                    consignor.tin = selectedSnt.Snt.consignor.tin;
-                                    invoice.consignor = consignor;
-                                    // The new InvoiceV2 must already hold a first customer and a
-                                    // first seller, because they are set by index and not added.
-                                    invoice.customers[0].address = selectedSnt.Snt.customer.actualAddress;
-                                    invoice.customers[0].countryCode = selectedSnt.Snt.customer.countryCode;
-                                    invoice.customers[0].name = selectedSnt.Snt.customer.name;
-                                    invoice.customers[0].tin = selectedSnt.Snt.customer.tin;
-                                    invoice.deliveryDocDate = selectedSnt.Snt.date;
-                                    // The delivery document reference uses the registration number
-                                    // given by the service, not the document number used for num.
-                                    invoice.deliveryDocNum = selectedSnt.registrationNumber;
-
-                                    DeliveryTermV2 deliveryTerm = new DeliveryTermV2();
-                                    deliveryTerm.hasContract = selectedSnt.Snt.contract.isContract;
-                                    deliveryTerm.contractNum = selectedSnt.Snt.contract.number;
-                                    deliveryTerm.contractDate = selectedSnt.Snt.contract.date;
-                                    deliveryTerm.deliveryConditionCode = selectedSnt.Snt.contract.deliveryCondition;
-                                    deliveryTerm.term = selectedSnt.Snt.contract.termOfContractPayment;
-                                    invoice.deliveryTerm = deliveryTerm;
-
-                                    ProductSetV2 productSet = new ProductSetV2();
-                                    productSet.currencyCode = selectedSnt.Snt.currencyCode;
-                                    productSet.currencyRate = (Single?)selectedSnt.Snt.currencyRate;
-                                    productSet.products = new ObservableCollection<ProductV2>();
-
-                                    invoice.productSet = productSet;
-
-                                    foreach (var p in selectedSnt.Snt.productSet.products)
+                                    try
                                     {
-                                        ProductV2 temp = new ProductV2();
-                                        temp.catalogTruId = p.productId;
-                                        temp.description = p.productName;
-                                        // Values are narrowed to Single for the invoice model, so
-                                        // they keep about seven significant digits.
-                                        temp.exciseAmount = (Single)p.exciseAmount;
-                                        temp.exciseRate = (Single)p.exciseRate;
-                                        temp.ndsAmount = (Single)p.ndsAmount;
-                                        temp.ndsRate = (Single)p.ndsRate;
-                                        temp.priceWithTax = (Single)p.priceWithTax;
-                                        temp.priceWithoutTax = (Single)p.priceWithoutTax;
-                                        // The turnover is the tax-inclusive price less VAT. For
-                                        // example, 112.00 with 12.00 VAT gives 100.00.
-                                        temp.turnoverSize = temp.priceWithTax - temp.ndsAmount;
-                                        // Written as "position/count". For example, the third of
-                                        // ten lines becomes "3/10".
-                                        temp.productNumberInSnt = (p.productNumber + "/" + selectedSnt.Snt.productSet.products.Count);
-                                        temp.quantity = p.quantity.ToString();
-                                        temp.truOriginCode = p.truOriginCode;
-                                        temp.unitCode = p.tnvedCode;
-                                        temp.unitNomenclature = p.measureUnitCode;
-                                        temp.unitPrice = (Single)p.price;
+                                        // Partners, goods and objects are refreshed first, on the
+                                        // worker thread, before the selected document's Object and
+                                        // Partner are copied.
+                                        SessionDataManagerFacade.RefreshPartners();
+                                        SessionDataManagerFacade.RefreshGoods();
+                                        SessionDataManagerFacade.RefreshObjects();
 
-                                        productSet.products.Add(temp);
-                                    }
+                                        MyInvoiceInfo info = new MyInvoiceInfo();
+                                        info.direction = InvoiceDirection.OUTBOUND;
+                                        info.turnoverNum = selectedSnt.Snt.number;
+                                        info.myObject = selectedSnt.Object;
+                                        info.myPartner = selectedSnt.Partner;
 
-                                    // The totals are summed after every line has been added. An
-                                    // empty product set gives zero totals.
-                                    productSet.totalPriceWithoutTax = productSet.products.Sum(p => p.priceWithoutTax);
-                                    productSet.totalExciseAmount = productSet.products.Sum(p => p.exciseAmount);
-                                    productSet.totalTurnoverSize = productSet.products.Sum(p => p.turnoverSize);
-                                    productSet.totalNdsAmount = productSet.products.Sum(p => p.ndsAmount);
-                                    productSet.totalPriceWithTax = productSet.products.Sum(p => p.priceWithTax);
+                                        InvoiceV2 invoice = new InvoiceV2();
+                                        invoice.date = DateTime.Now.ToString("dd.MM.yyyy");
+                                        invoice.invoiceType = ENUMs.InvoiceType.ORDINARY_INVOICE;
+                                        invoice.num = selectedSnt.Snt.number;
+                                        invoice.turnoverDate = selectedSnt.Snt.date;
+                                        ConsigneeV2 consignee = new ConsigneeV2();
+                                        consignee.countryCode = selectedSnt.Snt.consignee.countryCode;
+                                        consignee.name = selectedSnt.Snt.consignee.name;
+                                        consignee.tin = selectedSnt.Snt.consignee.tin;
+                                        invoice.consignee = consignee;
+                                        Consignor consignor = new Consignor();
+                                        consignor.name = selectedSnt.Snt.consignor.name;
+                                        consignor.tin = selectedSnt.Snt.consignor.tin;
+                                        invoice.consignor = consignor;
+                                        // The new InvoiceV2 must already hold a first customer and a
+                                        // first seller, because they are set by index and not added.
+                                        invoice.customers[0].address = selectedSnt.Snt.customer.actualAddress;
+                                        invoice.customers[0].countryCode = selectedSnt.Snt.customer.countryCode;
+                                        invoice.customers[0].name = selectedSnt.Snt.customer.name;
+                                        invoice.customers[0].tin = selectedSnt.Snt.customer.tin;
+                                        invoice.deliveryDocDate = selectedSnt.Snt.date;
+                                        // The delivery document reference uses the registration number
+                                        // given by the service, not the document number used for num.
+                                        invoice.deliveryDocNum = selectedSnt.registrationNumber;
 
-                                    SellerV2 seller = new SellerV2();
-                                    invoice.sellers[0].address = selectedSnt.Snt.seller.actualAddress;
-                                    invoice.sellers[0].name = selectedSnt.Snt.seller.name;
-                                    invoice.sellers[0].tin = selectedSnt.Snt.seller.tin;
+                                        DeliveryTermV2 deliveryTerm = new DeliveryTermV2();
+                                        deliveryTerm.hasContract = selectedSnt.Snt.contract.isContract;
+                                        deliveryTerm.contractNum = selectedSnt.Snt.contract.number;
+                                        deliveryTerm.contractDate = selectedSnt.Snt.contract.date;
+                                        deliveryTerm.deliveryConditionCode = selectedSnt.Snt.contract.deliveryCondition;
+                                        deliveryTerm.term = selectedSnt.Snt.contract.termOfContractPayment;
+                                        invoice.deliveryTerm = deliveryTerm;
 
-                                    info.invoice = invoice;
-                                    info.customer = invoice.customers[0].name;
-                                    info.seller = invoice.sellers[0].name;
-                                    info.invoiceStatus = InvoiceStatus.DRAFT;
+                                        ProductSetV2 productSet = new ProductSetV2();
+                                        productSet.currencyCode = selectedSnt.Snt.currencyCode;
+                                        productSet.currencyRate = (Single?)selectedSnt.Snt.currencyRate;
+                                        productSet.products = new ObservableCollection<ProductV2>();
 
-                                    // The invoice window opens on the same date range as this one,
-                                    // always for outbound invoices.
-                                    InvoiceKazakhstan.InvoiceService.Criteria invoiceCriteria = new InvoiceKazakhstan.InvoiceService.Criteria();
-                                    invoiceCriteria.dateFrom = this.criteria.dateFrom;
-                                    invoiceCriteria.dateTo = this.criteria.dateTo;
-                                    invoiceCriteria.direction = InvoiceDirection.OUTBOUND;
+                                        invoice.productSet = productSet;
 
-                                    // The invoice window is modal and opens on the UI thread. The
-                                    // lock stays held until it closes, and the worker waits in
-                                    // Invoke the whole time.
-                                    dispatcher.Invoke(() =>
+                                        foreach (var p in selectedSnt.Snt.productSet.products)
                                         {
-                                            lock (locker)
-                                            {
-                                                MainWindow mainWindow = new MainWindow(info, invoiceCriteria);
-                                                mainWindow.Loaded += SessionDataManagerFacade.OnWindowLoaded;
-                                                mainWindow.ShowDialog();
-                                                this.IsLoading = false;
-                                            }
+                                            ProductV2 temp = new ProductV2();
+                                            temp.catalogTruId = p.productId;
+                                            temp.description = p.productName;
+                                            // Values are narrowed to Single for the invoice model, so
+                                            // they keep about seven significant digits.
+                                            temp.exciseAmount = (Single)p.exciseAmount;
+                                            temp.exciseRate = (Single)p.exciseRate;
+                                            temp.ndsAmount = (Single)p.ndsAmount;
+                                            temp.ndsRate = (Single)p.ndsRate;
+                                            temp.priceWithTax = (Single)p.priceWithTax;
+                                            temp.priceWithoutTax = (Single)p.priceWithoutTax;
+                                            // The turnover is the tax-inclusive price less VAT. For
+                                            // example, 112.00 with 12.00 VAT gives 100.00.
+                                            temp.turnoverSize = temp.priceWithTax - temp.ndsAmount;
+                                            // Written as "position/count". For example, the third of
+                                            // ten lines becomes "3/10".
+                                            temp.productNumberInSnt = (p.productNumber + "/" + selectedSnt.Snt.productSet.products.Count);
+                                            temp.quantity = p.quantity.ToString();
+                                            temp.truOriginCode = p.truOriginCode;
+                                            temp.unitCode = p.tnvedCode;
+                                            temp.unitNomenclature = p.measureUnitCode;
+                                            temp.unitPrice = (Single)p.price;
+
+                                            productSet.products.Add(temp);
                                         }
-                                    );
+
+                                        // The totals are summed after every line has been added. An
+                                        // empty product set gives zero totals.
+                                        productSet.totalPriceWithoutTax = productSet.products.Sum(p => p.priceWithoutTax);
+                                        productSet.totalExciseAmount = productSet.products.Sum(p => p.exciseAmount);
+                                        productSet.totalTurnoverSize = productSet.products.Sum(p => p.turnoverSize);
+                                        productSet.totalNdsAmount = productSet.products.Sum(p => p.ndsAmount);
+                                        productSet.totalPriceWithTax = productSet.products.Sum(p => p.priceWithTax);
+
+                                        SellerV2 seller = new SellerV2();
+                                        invoice.sellers[0].address = selectedSnt.Snt.seller.actualAddress;
+                                        invoice.sellers[0].name = selectedSnt.Snt.seller.name;
+                                        invoice.sellers[0].tin = selectedSnt.Snt.seller.tin;
+
+                                        info.invoice = invoice;
+                                        info.customer = invoice.customers[0].name;
+                                        info.seller = invoice.sellers[0].name;
+                                        info.invoiceStatus = InvoiceStatus.DRAFT;
+
+                                        // The invoice window opens on the same date range as this one,
+                                        // always for outbound invoices.
+                                        InvoiceKazakhstan.InvoiceService.Criteria invoiceCriteria = new InvoiceKazakhstan.InvoiceService.Criteria();
+                                        invoiceCriteria.dateFrom = this.criteria.dateFrom;
+                                        invoiceCriteria.dateTo = this.criteria.dateTo;
+                                        invoiceCriteria.direction = InvoiceDirection.OUTBOUND;
+
+                                        // The invoice window is modal and opens on the UI thread. The
+                                        // lock stays held until it closes, and the worker waits in
+                                        // Invoke the whole time.
+                                        dispatcher.Invoke(() =>
+                                            {
+                                                lock (locker)
+                                                {
+                                                    MainWindow mainWindow = new MainWindow(info, invoiceCriteria);
+                                                    mainWindow.Loaded += SessionDataManagerFacade.OnWindowLoaded;
+                                                    mainWindow.ShowDialog();
+                                                    this.IsLoading = false;
+                                                }
+                                            }
+                                        );
+                                    }
+                                    finally
+                                    {
+                                        this.IsLoading = false;
+                                    }
                                 }, token);
                             }
                         }
