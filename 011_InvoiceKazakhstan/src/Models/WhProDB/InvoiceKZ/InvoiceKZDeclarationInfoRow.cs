@@ -172,6 +172,7 @@ namespace InvoiceKazakhstan.Models.WhProDB.InvoiceKZ
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
@@ -187,6 +188,7 @@ namespace InvoiceKazakhstan.Models.WhProDB.InvoiceKZ
             }
             catch (Exception)
             {
+                throw;
             }
         }
 
