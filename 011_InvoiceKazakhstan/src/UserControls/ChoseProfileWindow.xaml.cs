@@ -31,10 +31,10 @@ namespace InvoiceKazakhstan.UserControls
             SessionServiceOperationsFacade.CloseSession();
 
             SessionDataManagerFacade.setUserTin(tin);
-            SessionServiceOperationsFacade.StartSession();
+            var started = SessionServiceOperationsFacade.StartSession();
 
-            // Setting DialogResult also closes the window and returns true from ShowDialog.
-            this.DialogResult = true;
+            // Setting DialogResult also closes the window and returns from ShowDialog whether the session started.
+            this.DialogResult = started;
         }
     }
 }
