@@ -269,6 +269,12 @@ namespace OpenCartDataExchange
                                 #endregion
                             }
 
+                            foreach (DataRow gr in GlobalData.ExecuteDataset("SELECT ID AS product_id FROM Goods WHERE Goods.GroupID IN " + GroupFilter + usability).Tables[0].Rows)
+                            {
+                                if (!ignoreProductID.Contains(Convert.ToInt32(gr[0])))
+                                    OCQuery(String.Format("UPDATE " + StringOption0 + "product SET quantity = 0 WHERE product_id={0}", gr[0].ToString()));
+                            }
+
                             for (int iov = 0; iov < catalog.product_option_values.Count; iov++)
                             {
                                 #region ++
@@ -390,7 +396,7 @@ namespace OpenCartDataExchange
                                 ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Ready;
                                 if (dtPOV == null) dtPOV = new DataTable();
                             }
-                            catch (Exception e) { Logger.RegisterMessage(this, e.Message); }
+                            catch (Exception e) { Logger.RegisterMessage(this, e.Message); ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Ready; if (dtPOV == null) dtPOV = new DataTable(); }
 
                             for (int iov = 0; iov < catalog.options.Count; iov++)
                             {
@@ -644,7 +650,7 @@ namespace OpenCartDataExchange
                                 ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Ready;
                                 if (dtProduct_Option_Value == null) { dtProduct_Option_Value = new DataTable(); }
                             }
-                            catch (Exception e) { Logger.RegisterMessage(this, e.Message); }
+                            catch (Exception e) { Logger.RegisterMessage(this, e.Message); ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Ready; if (dtProduct_Option_Value == null) { dtProduct_Option_Value = new DataTable(); } }
 
                             for (int iov = 0; iov < catalog.options.Count; iov++)
                             {

@@ -384,6 +384,14 @@ namespace OpenCartDataExchange
                             }
                         }
 
+                        // Zeroes the product quantities of the group filter, except ignored
+                        // products, so the additive product update below starts from 0.
+                        foreach (DataRow dataRow in GlobalData.ExecuteDataset("SELECT ID AS product_id FROM Goods WHERE Goods.GroupID IN " + GroupFilter + usability, new object[0]).Tables[0].Rows)
+                        {
+                            if (!ignoreProductID.Contains(Convert.ToInt32(dataRow[0])))
+                                OCQuery(String.Format("UPDATE " + base.StringOption0 + "product SET quantity = 0 WHERE product_id={0}", dataRow[0].ToString()));
+                        }
+
                         for (Int32 i = 0; i < catalog.product_option_values.Count; i++)
                         {
                             Application.DoEvents();
@@ -411,9 +419,8 @@ namespace OpenCartDataExchange
                                 OCQuery(String.Format("INSERT INTO " + base.StringOption0 + "product_option_value(product_option_value_id,product_option_id,product_id,quantity,subtract,price,price_prefix) VALUES({0},                {1},            {2},           {5},    {6},    {7},    '{8}')", product_option_value.product_option_value_id, product_option_value.product_option_id, product_option_value.product_id, product_option_value.option_id, product_option_value.option_value_id, product_option_value.quantity, product_option_value.subtract, product_option_value.price, OCEscape(product_option_value.price_prefix), product_option_value.points, product_option_value.points_prefix, product_option_value.weight, product_option_value.weight_prefix));
                             }
 
-                            // Adds to the product quantity, not replacing it. In this branch no
-                            // reset comes before it, so the total depends on the value already in
-                            // the shop.
+                            // Adds to the product quantity, not replacing it. The reset above has
+                            // set it to 0, so the product ends with the sum of its option values.
                             OCQuery(String.Format("UPDATE " + base.StringOption0 + "product SET quantity = quantity + {0} WHERE product_id = {1}", product_option_value.quantity, product_option_value.product_id));
 
                             Option_Value_Description option_value_description = catalog.option_value_descriptions.Find(item => item.option_value_id == product_option_value.option_value_id);
