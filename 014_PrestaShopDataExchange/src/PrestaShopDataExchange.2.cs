@@ -246,7 +246,7 @@ namespace PrestaShopDataExchange
                     ordersCount = 0;
                     foreach (order order in orders)
                     {
-                        if (order != null)
+                        if (order != null && customerIDs.Contains(Convert.ToInt32(order.id_customer)) && addressIDs.Contains(Convert.ToInt32(order.id_address_delivery)))
                         {
                             // When no product could be loaded, no order is saved and no shop order
                             // is marked confirmed; they stay in the pending state for the next
@@ -268,6 +268,8 @@ namespace PrestaShopDataExchange
                                 catch(Exception ex)
                                 {
                                     Logger.RegisterMessage(this, "Order\r\n" + JsonConvert.SerializeObject(order) + "\r\n" + ex.Message);
+                                    if (ServerActiveState == ServerActiveState.assSWFMError)
+                                        break;
                                 }
                             }
                         }
