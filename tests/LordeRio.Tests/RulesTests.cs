@@ -4,9 +4,12 @@ using LordeRio.Infrastructure.Models.Data;
 using LordeRio.Infrastructure.Models.ValueObjects;
 using LordeRio.Models;
 using LordeRio.Models.Dto;
+using LordeRio.Models.Dto.SaveSale;
 using LordeRio.Models.Dto.SaveStockItems;
 using LordeRio.Models.WrapModel.NewPurchase;
+using LordeRio.Models.WrapModel.NewSale;
 using LordeRio.Models.WrapModel.SaveStockItems;
+using LordeRio.Models.Wrapper.NewSale;
 using LordeRio.Models.Wrapper.SaveStockItems;
 using LordeRio.ViewModels.Wrapper.NewPurchase;
 using Xunit;
@@ -35,6 +38,16 @@ namespace LordeRio.Tests {
 				 purchase.TotalTaxableAmount.Value, purchase.TotalTaxAmount.Value, purchase.TotalAmount.Value));
 			// A tax type built apart is the same tax type.
 			Assert.True(TaxTypeRWValueObject.Create(Infrastructure.Models.Enums.TaxTypeRW.B) == TaxTypeRWValueObject.B);
+		}
+
+		[Fact]
+		public void ADiscountComesOffTheTaxableAmountAndTheTotalOfAPurchaseOrSaleLine() {
+			NewPurchaseItemInfoRWWrapper purchase = Purchase((TaxTypeRWValueObject.B, 2, 50)).ItemList[0];
+			var sale = new NewSaleItemInfoRWWrapper(new NewSaleItemInfoRW(new SaveSaleItemInfoDto()));
+			(sale.Quantity, sale.UnitPrice, sale.TaxationType) = (2, 50, TaxTypeRWValueObject.B);
+			purchase.DiscountRate = sale.DiscountRate = 10;
+			Assert.Equal((90m, 16.2m, 90m), (purchase.TaxableAmount.Value, purchase.TaxAmount.Value, purchase.TotalAmount.Value));
+			Assert.Equal((90m, 16.2m, 90m), (sale.TaxableAmount.Value, sale.TaxAmount.Value, sale.TotalAmount.Value));
 		}
 
 		[Fact]

@@ -236,12 +236,12 @@ namespace LordeRio.Models.Wrapper.NewSale
         {
             OnPropertyChanged(nameof(SupplyAmount));
             OnPropertyChanged(nameof(DiscountAmount));
-            TaxableAmount = SupplyAmount;
+            TaxableAmount = SupplyAmount - (DiscountAmount ?? 0);
             // With no tax type, the result is null, the default for decimal?. Rate is used as a
             // direct multiplier, not divided by 100 the way DiscountRate is; for example, with a
             // Rate of 0.18, 4500 gives 810.
             TaxAmount = TaxationType == null ? default : TaxableAmount * TaxationType.Rate;
-            TotalAmount = SupplyAmount;
+            TotalAmount = TaxableAmount;
         }
 
 
