@@ -200,10 +200,12 @@ namespace LordeRio.ViewModels
                 return;
             }
 
+            SendNewBranchInsuranceStatus = LoadDataStatus.Loading;
+
             await Task.Run(async () =>
             {
-                // Loading is set from the background task, so a quick second click can get past
-                // the guard above before this runs.
+                // Loading is already set on the UI thread above, so a quick second click stops
+                // at the guard; this also shows the panel and message.
                 dispatcher.Invoke(() =>
                 {
                     DetailsPanelVisibility = Visibility.Visible;
