@@ -196,11 +196,12 @@ namespace LordeRio.ViewModels
             {
                 return;
             }
+            SendNewBranchUserStatus = LoadDataStatus.Loading;
 
             await Task.Run(async () =>
             {
-                // Loading is set from the background task, so a quick second click can get past
-                // the guard above before this runs.
+                // Loading is already set on the UI thread before the task starts, so a quick
+                // second click is stopped by the guard above.
                 dispatcher.Invoke(() =>
                 {
                     DetailsPanelVisibility = Visibility.Visible;
