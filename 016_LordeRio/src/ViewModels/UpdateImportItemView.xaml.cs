@@ -68,6 +68,7 @@ namespace LordeRio.ViewModels
                 {
                     _updateImportItem.PropertyChanged += UpdateImportItem_PropertyChanged;
                 }
+                InvalidateComands();
             }
         }
         /// <summary>
