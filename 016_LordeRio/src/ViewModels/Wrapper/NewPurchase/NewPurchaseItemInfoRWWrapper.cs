@@ -188,7 +188,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
 
         /// <summary>
         /// DiscountRate is a percentage, for example 4500 × 10 / 100 = 450. The result is null if
-        /// the supply amount or the rate is null. Recalc does not read this value.
+        /// the supply amount or the rate is null.
         /// </summary>
         public decimal? DiscountAmount
         {
@@ -266,7 +266,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
             // Written through the setters, so any value typed into TaxableAmount, TaxAmount or
             // TotalAmount is overwritten whenever one of the four inputs changes. TaxableAmount
             // must be set before TaxAmount, which reads it.
-            TaxableAmount = SupplyAmount;
+            TaxableAmount = SupplyAmount - (DiscountAmount ?? 0);
 
             // No taxation type means no tax amount. Otherwise the amount is TaxableAmount ×
             // TaxationType.Rate, which is null when TaxableAmount is null.
@@ -275,7 +275,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
             else
                 TaxAmount = TaxableAmount * TaxationType.Rate;
 
-            TotalAmount = SupplyAmount;
+            TotalAmount = TaxableAmount;
         }
 
         /// <summary>
