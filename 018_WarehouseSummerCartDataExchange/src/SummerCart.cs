@@ -405,6 +405,8 @@ namespace Warehouse.SummerCartDataExchange {
                         if (DateTime.Now.ToString("dd/MM/yyyy HH:mm") == TimeToSendData.ToString("dd/MM/yyyy HH:mm")) {
                             SendDataToERP();
                             SendDataTimer.Tag = true;
+                        } else {
+                            SendDataTimer.Start();
                         }
                         break;
                 }
@@ -446,6 +448,8 @@ namespace Warehouse.SummerCartDataExchange {
                         if (DateTime.Now.ToString("dd/MM/yyyy HH:mm") == TimeToGetData.ToString("dd/MM/yyyy HH:mm")) {
                             GetDataFromERP();
                             GetDataTimer.Tag = true;
+                        } else {
+                            GetDataTimer.Start();
                         }
                         break;
                 }
@@ -711,8 +715,8 @@ namespace Warehouse.SummerCartDataExchange {
         }
 
         private static string Escape(string text) {
-            // Single quotes become \'.
-            return text.Replace("'", "\\'").Replace('"', '"');
+            // Ampersands and angle brackets become XML entities, and single quotes become \'.
+            return text.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("'", "\\'").Replace('"', '"');
         }
 
         #region Products
@@ -733,7 +737,7 @@ namespace Warehouse.SummerCartDataExchange {
                         "Code AS ProductCode, " +
                         "Name AS name, " +
                         "GroupID AS CategoryId, " +
-                        "Catalog1 AS BrandID, " +
+                        goodsIDField.ToString() + " AS BrandID, " +
                         "'yes' AS ProductIsActive, " +
                         syncPriceOutField + " AS ProductPrice, " +
                         "Ratio AS ProductWeight, " +
@@ -774,7 +778,7 @@ namespace Warehouse.SummerCartDataExchange {
                             "Code AS ProductCode, " +
                             "Name AS name, " +
                             "GroupID AS CategoryId, " +
-                            "Catalog1 AS BrandID, " +
+                            goodsIDField.ToString() + " AS BrandID, " +
                             "'yes' AS ProductIsActive, " +
                             syncPriceOutField + " AS ProductPrice, " +
                             "Ratio AS ProductWeight, " +
@@ -924,7 +928,7 @@ namespace Warehouse.SummerCartDataExchange {
                                 DataRow[] rs = dataSet.Tables[0].Select("ProductID = " + goodID.ToString());
                                 if (rs.Length > 0) {
                                     foreach (DataRow it in rs) {
-                                        storeQty += Convert.ToInt32(it["ProductQuantity"]);
+                                        storeQty += it["ProductQuantity"] is DBNull ? 0 : Convert.ToInt32(it["ProductQuantity"]);
                                     }
                                 }
                                 if (qty != 0) {
@@ -1620,7 +1624,7 @@ namespace Warehouse.SummerCartDataExchange {
                 BrandName = new DString();
                 BrandDescription = new DString();
                 if (row.Table.Columns.Contains("name")) {
-                    BrandID = row["name"].ToString();
+                    BrandID = Escape(row["name"].ToString());
                     BrandName.Add(cultureName, row["name"].ToString());
                 }
             }
@@ -1762,6 +1766,7 @@ namespace Warehouse.SummerCartDataExchange {
             }
 
             public new void Add(string key, string value) {
+                value = System.Security.SecurityElement.Escape(value);
                 if (this.ContainsKey(key)) {
                     this.Remove(key);
                 }

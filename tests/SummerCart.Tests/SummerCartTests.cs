@@ -25,7 +25,7 @@ namespace SummerCart.Tests {
 			using (var db = Warehouse.Open()) {
 				db.ExecuteNonQuery("INSERT INTO goodsgroups (Code, Name) VALUES ('SCA', 'Food'), ('SCAAAB', 'Sweets'), ('SCAAABAAC', 'Bars')");
 				groups = db.ExecuteDataset("SELECT ID FROM goodsgroups WHERE Code LIKE 'SCA%' ORDER BY Code").Tables[0].Rows.Cast<DataRow>().Select(r => Convert.ToInt32(r[0])).ToArray();
-				db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2, Measure1, BarCode1, Catalog1, PriceOut1, Ratio, TaxGroup, GroupID) VALUES (?, 'Nut bar', 'Nut bar', 'pcs', '3801', 'Milka', 12.5, 0.1, 1, ?)", code, groups[2]);
+				db.ExecuteNonQuery("INSERT INTO goods (Code, Name, Name2, Measure1, BarCode1, Catalog1, PriceOut1, Ratio, TaxGroup, GroupID) VALUES (?, 'Nut bar', 'Nut bar', 'pcs', '3801', 'Milka', 12.5, 0.1, 1, ?), (?, 'Nuts & seeds', 'Nuts & seeds', 'pcs', '3802', 'Milka', 3, 0.1, 1, ?)", code, groups[2], code + "N", groups[2]);
 				db.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) SELECT 1, ID, 1, 4 FROM goods WHERE Code = ?", code);
 				variant = 1000000 + Convert.ToInt32(db.ExecuteScalar("SELECT s.ID FROM store s JOIN goods g ON g.ID = s.GoodID WHERE g.Code = ?", code));
 			}
@@ -45,6 +45,8 @@ namespace SummerCart.Tests {
 				(string)category.Element(ns + "CategoryParentID"), (string)category.Element(ns + "CategoryBranch").Element(ns + "EN")));
 			// Its stock is its one variant, coded as the good and the variant.
 			Assert.Equal(code + "-" + variant, (string)product.Descendants(ns + "ProductVariantCode").Single());
+			// A name holding an ampersand stays well-formed text of the feed.
+			Assert.Equal("Nuts & seeds", (string)XDocument.Load(feed).Descendants(ns + "Product").Single(p => (string)p.Element(ns + "ProductCode") == code + "N").Element(ns + "ProductName").Element(ns + "EN"));
 		}
 
 		[Fact]
