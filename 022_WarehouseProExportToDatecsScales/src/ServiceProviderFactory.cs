@@ -9,15 +9,22 @@ namespace WarehouseProExportToDatecsScales
     internal static class ServiceProviderFactory
     {
         public static IServiceCollection ServiceCollection { get; set; }
+        private static IServiceProvider _serviceProvider;
+        private static IServiceCollection _builtFrom;
         /// <summary>
-        /// Each read builds a new provider from ServiceCollection. CreateServiceProvider must run
+        /// The provider is built once from ServiceCollection and reused until ServiceCollection changes. CreateServiceProvider must run
         /// before the first GetService call, or ServiceCollection is still null.
         /// </summary>
         private static IServiceProvider ServiceProvider
         {
             get
             {
-                return ServiceCollection.BuildServiceProvider();
+                if (_serviceProvider == null || !ReferenceEquals(_builtFrom, ServiceCollection))
+                {
+                    _serviceProvider = ServiceCollection.BuildServiceProvider();
+                    _builtFrom = ServiceCollection;
+                }
+                return _serviceProvider;
             }
         }
         public static void CreateServiceProvider(IServiceCollection serviceCollection)
