@@ -414,6 +414,17 @@ namespace WarehouseProExportToDatecsScales
                 // The exception is logged and then rethrown to the caller.
                 throw ex;
             }
+            finally
+            {
+                try
+                {
+                    File.Delete(tFilePath);
+                    File.Delete(tFileDescPath);
+                }
+                catch
+                {
+                }
+            }
         }
         private bool PreCheck()
         {
