@@ -115,19 +115,19 @@ namespace WarehouseProEDIConnector.Client
                         }
                     }
                 }
-                // DNS and TLS failures give no server response, so the status is set to BadRequest
-                // to keep callers on their error path. The description ends up empty because the
-                // second assignment overwrites the first.
-                if (webException.Status == WebExceptionStatus.NameResolutionFailure || webException.Status == WebExceptionStatus.TrustFailure)
+                // DNS, TLS, timeout and connection failures give no server response, so the status
+                // is set to BadRequest to keep callers on their error path. The description ends up
+                // empty because the second assignment overwrites the first.
+                if (webException.Status != WebExceptionStatus.ProtocolError)
                 {
                     this.Response.StatusCode = HttpStatusCode.BadRequest;
+                    this.Response.Content = string.Empty;
                     this.Response.StatusDescription = "Status Description = " + webException.ToString() + "\n\r";
                     this.Response.StatusDescription = string.Empty;
 
                 }
             }
-            // On a WebException of any other status, Response keeps whatever values it held before
-            // this call.
+            // Every WebException status is handled by one of the branches above.
             return Response;
         }
 
@@ -167,7 +167,10 @@ namespace WarehouseProEDIConnector.Client
                 }
                 
                 Response = RequestAuth(Convert.ToBase64String(Signature), _signInAuth.UUID);
-                LogRes(Response);
+                if (Response.StatusCode == HttpStatusCode.OK)
+                    LogRes("Response:" + Response.StatusCode.ToString());
+                else
+                    LogRes(Response);
                 if (Response.StatusCode == HttpStatusCode.OK)
                 {
                     // The token is kept on the client, and SendRequest then adds it as a Bearer
