@@ -57,9 +57,9 @@ namespace WarehouseProEDIConnector.Client
         public abstract void GetListAllEmployee();
 
         /// <summary>
-        /// Default page is 0, while IEDIClient declares 1. Callers using the class type get page 0.
+        /// Default page is 1, matching IEDIClient.
         /// </summary>
-        public abstract MethodResult GetAllDocumentsByEventsList(Models.Data.General.EDocumentStatus status, bool onlyFormalized, DateTime dateFrom, DateTime dateTo, bool onlyLabeled = false, int CurrentPage = 0, int PageSize = 20);
+        public abstract MethodResult GetAllDocumentsByEventsList(Models.Data.General.EDocumentStatus status, bool onlyFormalized, DateTime dateFrom, DateTime dateTo, bool onlyLabeled = false, int CurrentPage = 1, int PageSize = 20);
 
         public abstract bool GetAllDocumentsByDirectionList();
 
