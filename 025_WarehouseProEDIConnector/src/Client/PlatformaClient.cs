@@ -906,12 +906,19 @@ namespace WarehouseProEDIConnector.Client
 				if (MethodResult.DocumentID != "-1")
 				{
 					//Чтение, подписание титула
-					ReadDocument(MethodResult.DocumentID);
+					bool TitleSigned = ReadDocument(MethodResult.DocumentID).Success;
 					LogRes("Чтение титула " + MethodResult.DocumentID);
-					// Results of reading and signing are not checked; a failed signature does not
-					// stop the notification step.
-					AttachSignature(MethodResult.DocumentID);
+					// A failed read or signature of the title stops acceptance before the
+					// notification step.
+					TitleSigned = TitleSigned && AttachSignature(MethodResult.DocumentID).Success;
 					LogRes("Подписание титула " + MethodResult.DocumentID);
+					if (!TitleSigned)
+						return new MethodResult()
+						{
+							Success = false,
+							Error = "Ошибка подписания Титула Покупателя",
+							DocumentID = UUID
+						};
 				}
 				else
 					LogRes("Титул подписан, пропускаем");
@@ -937,9 +944,16 @@ namespace WarehouseProEDIConnector.Client
 					if (long.TryParse(Num, out check))
 					{
 						LogRes("Чтение квитанции:" + Num);
-						ReadDocument(Num);
+						bool NotificationSigned = ReadDocument(Num).Success;
 						LogRes("Подписание квитанции:" + Num);
-						AttachSignature(Num);
+						NotificationSigned = NotificationSigned && AttachSignature(Num).Success;
+						if (!NotificationSigned)
+							return new MethodResult()
+							{
+								Success = false,
+								Error = "Ошибка подписания Квитанции к УПД",
+								DocumentID = UUID
+							};
 						Logger.RegisterMessage(this, "Successful signature: " + UUID);
 					}
 					else return new MethodResult()
@@ -1012,6 +1026,7 @@ namespace WarehouseProEDIConnector.Client
 				MethodResult = GetNotificationID(item.ToString());
 				Num = MethodResult.DocumentID.ToString();
 				LogRes("Получение номера квитанции:" + Num);
+				if (MethodResult.Success && Num == "-1") continue;
 				long check;
 				bool NumLongSuccess = long.TryParse(Num, out check);
 				if (MethodResult.Success && NumLongSuccess)
@@ -1069,7 +1084,8 @@ namespace WarehouseProEDIConnector.Client
 			}
 			Num = MethodResult.DocumentID.ToString();
 			long check;
-			if (long.TryParse(Num, out check))
+			if (Num == "-1") LogRes("Квитанция подписана, пропускаем");
+			else if (long.TryParse(Num, out check))
 			{
 				ReadDocument(Num);
 				AttachSignature(Num);
@@ -1393,7 +1409,7 @@ namespace WarehouseProEDIConnector.Client
 			if (UserID == "-1")
 			{
 				MethodResult res = JoinUser(CompanyGID, "me");
-				if (res.Success)
+				if (res.Success && res.Result != null)
 				{
 					Common.CurrentUser.EDIID = Int64.Parse(res.Result.ToString());
 					TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteScalar("UPDATE Configuration SET [value] = '" + Common.CurrentUser.EDIID.ToString()
@@ -1620,11 +1636,12 @@ namespace WarehouseProEDIConnector.Client
 						}
 					}
 				}
-				// DNS and TLS failures are mapped to 400 so callers take the default error branch;
-				// other network errors leave Response unchanged from the previous call.
-				if (WebErr.Status == WebExceptionStatus.NameResolutionFailure || WebErr.Status == WebExceptionStatus.TrustFailure)
+				// DNS, TLS and other network failures are mapped to 400 so callers take the
+				// default error branch.
+				if (WebErr.Status != WebExceptionStatus.ProtocolError)
 				{
 					Response.StatusCode = HttpStatusCode.BadRequest;
+					Response.Content = String.Empty;
 					Response.StatusDescription = "Status Description = " + WebErr.ToString() + "\n\r";
 					Response.StatusDescription = String.Empty;
 				}
