@@ -14,10 +14,10 @@ namespace WarehouseProEDIConnector.Helpers
         /// <returns>Validation result.</returns>
         public static bool IsValidMail(string mail)
         {
-            // The pattern is not anchored and is case-sensitive, so it matches any text that
-            // contains an address-like part, and upper-case letters do not match. A null mail
-            // throws.
-            return Regex.IsMatch(mail, @"[.\-_a-z0-9]+@([a-z0-9][\-a-z0-9]+\.)+[a-z]{2,6}");
+            // The pattern is anchored and case-insensitive, so the whole text must be an
+            // address, in upper or lower case, with a top-level domain of two letters or more.
+            // A null mail throws.
+            return Regex.IsMatch(mail, @"^[.\-_a-z0-9]+@([a-z0-9][\-a-z0-9]+\.)+[a-z]{2,}\z", RegexOptions.IgnoreCase);
         }
 
         /// <summary>
