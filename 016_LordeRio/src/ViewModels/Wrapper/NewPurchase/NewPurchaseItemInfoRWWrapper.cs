@@ -190,16 +190,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
         /// DiscountRate is a percentage, for example 4500 × 10 / 100 = 450. The result is null if
         /// the supply amount or the rate is null.
         /// </summary>
-        public decimal? DiscountAmount
-        {
-            get
-            {
-                var ammount = SupplyAmount * DiscountRate;
-                var d = (decimal)100;
-                return ammount / d;
-            }
-
-        }
+        public decimal? DiscountAmount => SupplyAmount * DiscountRate / 100;
 
 
         public decimal? TaxableAmount
