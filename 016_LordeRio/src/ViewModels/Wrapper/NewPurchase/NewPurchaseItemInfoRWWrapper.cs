@@ -188,18 +188,9 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
 
         /// <summary>
         /// DiscountRate is a percentage, for example 4500 × 10 / 100 = 450. The result is null if
-        /// the supply amount or the rate is null. Recalc does not read this value.
+        /// the supply amount or the rate is null.
         /// </summary>
-        public decimal? DiscountAmount
-        {
-            get
-            {
-                var ammount = SupplyAmount * DiscountRate;
-                var d = (decimal)100;
-                return ammount / d;
-            }
-
-        }
+        public decimal? DiscountAmount => SupplyAmount * DiscountRate / 100;
 
 
         public decimal? TaxableAmount
@@ -266,7 +257,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
             // Written through the setters, so any value typed into TaxableAmount, TaxAmount or
             // TotalAmount is overwritten whenever one of the four inputs changes. TaxableAmount
             // must be set before TaxAmount, which reads it.
-            TaxableAmount = SupplyAmount;
+            TaxableAmount = SupplyAmount - (DiscountAmount ?? 0);
 
             // No taxation type means no tax amount. Otherwise the amount is TaxableAmount ×
             // TaxationType.Rate, which is null when TaxableAmount is null.
@@ -275,7 +266,7 @@ namespace LordeRio.ViewModels.Wrapper.NewPurchase
             else
                 TaxAmount = TaxableAmount * TaxationType.Rate;
 
-            TotalAmount = SupplyAmount;
+            TotalAmount = TaxableAmount;
         }
 
         /// <summary>
