@@ -269,11 +269,7 @@ namespace OpenCartDataExchange
                                 #endregion
                             }
 
-                            foreach (DataRow gr in GlobalData.ExecuteDataset("SELECT ID AS product_id FROM Goods WHERE Goods.GroupID IN " + GroupFilter + usability).Tables[0].Rows)
-                            {
-                                if (!ignoreProductID.Contains(Convert.ToInt32(gr[0])))
-                                    OCQuery(String.Format("UPDATE " + StringOption0 + "product SET quantity = 0 WHERE product_id={0}", gr[0].ToString()));
-                            }
+                            ResetProductQuantities();
 
                             for (int iov = 0; iov < catalog.product_option_values.Count; iov++)
                             {

@@ -36,6 +36,18 @@ namespace OpenCartDataExchange
         }
 
         /// <summary>
+        /// Zeroes the shop quantity of every product in the group filter, except ignored ones.
+        /// </summary>
+        private void ResetProductQuantities()
+        {
+            foreach (DataRow dataRow in GlobalData.ExecuteDataset("SELECT ID AS product_id FROM Goods WHERE Goods.GroupID IN " + GroupFilter + usability, new object[0]).Tables[0].Rows)
+            {
+                if (!ignoreProductID.Contains(Convert.ToInt32(dataRow[0])))
+                    OCQuery(String.Format("UPDATE " + base.StringOption0 + "product SET quantity = 0 WHERE product_id={0}", dataRow[0].ToString()));
+            }
+        }
+
+        /// <summary>
         /// Fills the catalog with the option, its values and the per-product stock, then writes
         /// them to the shop in the layout of OCVersion. It does nothing unless the Options document
         /// type is selected.
@@ -384,13 +396,8 @@ namespace OpenCartDataExchange
                             }
                         }
 
-                        // Zeroes the product quantities of the group filter, except ignored
-                        // products, so the additive product update below starts from 0.
-                        foreach (DataRow dataRow in GlobalData.ExecuteDataset("SELECT ID AS product_id FROM Goods WHERE Goods.GroupID IN " + GroupFilter + usability, new object[0]).Tables[0].Rows)
-                        {
-                            if (!ignoreProductID.Contains(Convert.ToInt32(dataRow[0])))
-                                OCQuery(String.Format("UPDATE " + base.StringOption0 + "product SET quantity = 0 WHERE product_id={0}", dataRow[0].ToString()));
-                        }
+                        // The additive product update below starts from 0.
+                        ResetProductQuantities();
 
                         for (Int32 i = 0; i < catalog.product_option_values.Count; i++)
                         {
