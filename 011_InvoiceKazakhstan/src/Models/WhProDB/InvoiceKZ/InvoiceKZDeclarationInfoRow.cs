@@ -163,33 +163,19 @@ namespace InvoiceKazakhstan.Models.WhProDB.InvoiceKZ
 
         internal static void InsertDeclrationInfoList(int goodID, string decl, string number, double qtty)
         {
-            try
-            {
-                // Placeholders are positional: the array below must list GoodID, declaration,
-                // position and quantity in this order.
-                string query = "DIRECT INSERT INTO InvoiceKZDeclarationsInfo(GoodID, DeclarationNumberForSnt, ProductNumberInDeclaration, Qtty) Values( ?, ?, ?, ?)";
-                TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteNonQuery(query, new object[] { goodID, decl, number, qtty});
-            }
-            catch (Exception)
-            {
-                throw;
-            }
+            // Placeholders are positional: the array below must list GoodID, declaration,
+            // position and quantity in this order.
+            string query = "DIRECT INSERT INTO InvoiceKZDeclarationsInfo(GoodID, DeclarationNumberForSnt, ProductNumberInDeclaration, Qtty) Values( ?, ?, ?, ?)";
+            TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteNonQuery(query, new object[] { goodID, decl, number, qtty});
         }
 
         internal static void UpdateDeclarationInfoQtty(int goodID, string decl, string number, double qtty)
         {
-            try
-            {
-                // Quantity comes first in the parameter array because its placeholder comes before
-                // the three key placeholders. Reordering one without the other binds values to the
-                // wrong columns.
-                string query = "DIRECT UPDATE InvoiceKZDeclarationsInfo Set Qtty = ? Where GoodID = ? AND DeclarationNumberForSnt = ? AND ProductNumberInDeclaration = ?";
-                TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteNonQuery(query, new object[] {qtty,  goodID, decl, number });
-            }
-            catch (Exception)
-            {
-                throw;
-            }
+            // Quantity comes first in the parameter array because its placeholder comes before
+            // the three key placeholders. Reordering one without the other binds values to the
+            // wrong columns.
+            string query = "DIRECT UPDATE InvoiceKZDeclarationsInfo Set Qtty = ? Where GoodID = ? AND DeclarationNumberForSnt = ? AND ProductNumberInDeclaration = ?";
+            TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteNonQuery(query, new object[] {qtty,  goodID, decl, number });
         }
 
         /// <summary>
