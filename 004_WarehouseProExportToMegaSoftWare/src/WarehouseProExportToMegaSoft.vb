@@ -446,9 +446,11 @@ Public Class WarehouseProExportToMegaSoft
                         Exit For
                     End If
                     ' This summary lists all four files written by the first method.
-                    MsgBox(
-                        "Успешен експорт.Генерирани файлове:" & vbNewLine & mFile & vbNewLine & mFile1 & vbNewLine & mFile3 &
-                        vbNewLine & mFile4, vbOKOnly + vbInformation, "Информация")
+                    If table(i).ToString() = "Доставки, продажби и разплащания" Then
+                        MsgBox(
+                            "Успешен експорт.Генерирани файлове:" & vbNewLine & mFile & vbNewLine & mFile1 & vbNewLine & mFile3 &
+                            vbNewLine & mFile4, vbOKOnly + vbInformation, "Информация")
+                    End If
                     Exit For
                 Next i
 
