@@ -240,7 +240,9 @@ Public Class RTDServer
     End Function
 
     Public Sub DisconnectData(ByVal TopicID As Integer) Implements Microsoft.Office.Interop.Excel.IRtdServer.DisconnectData
-        Me.m_colCell.Remove(TopicID.ToString)
+        If Me.m_colCell.Contains(TopicID.ToString) Then
+            Me.m_colCell.Remove(TopicID.ToString)
+        End If
     End Sub
 
     ''' <summary>
@@ -271,10 +273,10 @@ Public Class RTDServer
     End Function
 
     Public Sub ServerTerminate() Implements Microsoft.Office.Interop.Excel.IRtdServer.ServerTerminate
-        Me.m_xlRTDUpdate = Nothing
         If Me.m_tmrTimer.Enabled Then
             Me.m_tmrTimer.Stop()
         End If
+        Me.m_xlRTDUpdate = Nothing
         Me.m_tmrTimer = Nothing
     End Sub
 #End Region

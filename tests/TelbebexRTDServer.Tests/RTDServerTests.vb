@@ -128,6 +128,8 @@ Public Class RTDServerTests
         excel.Notified.Reset()
         Assert.False(excel.Notified.WaitOne(1500))
         server.DisconnectData(1)
+        ' Topic 2 was answered by an internal command and never stored.
+        server.DisconnectData(2)
         Assert.Equal(0, server.RefreshData(count).Length)
         server.ServerTerminate()
     End Sub
