@@ -360,7 +360,7 @@ Namespace Setup
                 End Try
             End Get
             Set(ByVal value As Integer)
-                SaveIntoDataset(cfgItem.MaxBackupCount, (value + 10).ToString())
+                SaveIntoDataset(cfgItem.MaxBackupCount, value.ToString())
             End Set
         End Property
 

@@ -38,7 +38,7 @@ Namespace Setup
                         ' so that combo is disabled.
                         cbMaxBackupCount.Enabled = (cbAutoBackup.SelectedIndex <> 0)
                     Case cbMaxBackupCount.Name
-                        config.MaxBackupCount = cbMaxBackupCount.SelectedIndex
+                        config.MaxBackupCount = cbMaxBackupCount.SelectedIndex + 10
                     Case tbUserDiscountPercent.Name
                         ' An empty box is refilled with the stored value, so the CDbl calls below
                         ' have text to convert.
