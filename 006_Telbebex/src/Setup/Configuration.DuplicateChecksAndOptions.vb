@@ -269,7 +269,7 @@ Partial Public Class Configuration
                 ' negates it.
                 Return Not CBool(GetFromDataset(cfgItem.IsNotAssistantForm))
             Catch ex As Exception
-                Return cfgItem.IsNotAssistantForm.Default
+                Return Not CBool(cfgItem.IsNotAssistantForm.Default)
             End Try
         End Get
         Set(ByVal Value As Boolean)
@@ -531,6 +531,7 @@ Partial Public Class Configuration
                                 ElseIf Result = Telbebex.Controls.MIMessageBox.DialogResult.No Then
                                     StandartPrint = TStandartPrint.Never
                                 End If
+                                Me.SaveChanges(dbApp)
                             End If
                         Else
                             Result = Telbebex.Controls.MIMessageBox.Show(
