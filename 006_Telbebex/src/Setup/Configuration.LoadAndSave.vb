@@ -483,7 +483,7 @@ Partial Public Class Configuration
     End Function
 
     Public Function LogoFieldSize(ByVal Left As Integer, ByVal Top As Integer, ByVal Width As Integer, ByVal Height As Integer) As System.Drawing.Rectangle
-        Dim picLogo As Drawing.Bitmap
+        Dim picLogo As Drawing.Bitmap = Nothing
 
         Dim pW As Integer, pH As Integer
         Dim lName As String
@@ -505,10 +505,11 @@ Partial Public Class Configuration
             ImageSize.Height = pH
             ImageSize.X = CInt(Left + (Width - pW) / 2)
             ImageSize.Y = CInt(Top + (Height - pH) / 2)
-            picLogo.Dispose()
             Return ImageSize
         Catch
             Return New Drawing.Rectangle(Left, Top, Width, Height)
+        Finally
+            If picLogo IsNot Nothing Then picLogo.Dispose()
         End Try
     End Function
 
