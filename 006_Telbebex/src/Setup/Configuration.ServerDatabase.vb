@@ -147,8 +147,9 @@ Partial Public Class Configuration
         strQueries = String.Format(RM.GetString("strNewMSSQLDatabase", Globalization.CultureInfo.InvariantCulture),
                                    objQueries)
       ' Returns before any statement runs and before progress is set. The Dictionary.Culture
-      ' chosen above is not restored on this path, because the restore is at the end.
+      ' chosen above is restored on this path before returning.
       Case Else
+        Dictionary.Culture = savedLanguage
         Exit Sub
     End Select
     ' Each ';' ends a statement. A statement that needs a semicolon inside it, such as a routine
@@ -446,7 +447,7 @@ Partial Public Class Configuration
         newconnection.ExecuteNonQuerySpecial(
           "INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", objQueries)
 
-        objQueries = New Object() {"2", "C", 0}
+        objQueries = New Object() {"3", "C", 0}
         newconnection.ExecuteNonQuerySpecial(
           "INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", objQueries)
 
@@ -461,7 +462,7 @@ Partial Public Class Configuration
         objQueries = New Object() {"2", "B", 8}
         newconnection.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", objQueries)
 
-        objQueries = New Object() {"2", "C", 4}
+        objQueries = New Object() {"3", "C", 4}
         newconnection.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", objQueries)
 
       Case TCountry.Ukraine
