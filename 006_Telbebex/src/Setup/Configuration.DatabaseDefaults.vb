@@ -63,14 +63,14 @@ Partial Public Class Configuration
                 dbApplication.ExecuteNonQuerySpecial("UPDATE currencies SET [Currency] = ?, [Description] = ? WHERE ID = 1", "MXN", "Peso")
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 16)
                 dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "B", 11)
-                ' Both added rows get code "2"; only the name and rate tell them apart.
-                dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "C", 0)
+                ' The added rows get codes "2" and "3".
+                dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "3", "C", 0)
             Case TCountry.Portugal
                 dbApplication.ExecuteNonQuerySpecial("UPDATE currencies SET [Currency] = ?, [Description] = ? WHERE ID = 1", "EUR", "Euro")
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 18)
                 dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "B", 8)
-                ' As for Mexico, the second and third groups share code "2".
-                dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "C", 4)
+                ' As for Mexico, the second and third groups get codes "2" and "3".
+                dbApplication.ExecuteNonQuerySpecial("INSERT INTO vatgroups (Code, Name, VATValue) VALUES (?, ?, ?)", "3", "C", 4)
             Case TCountry.Germany
                 dbApplication.ExecuteNonQuerySpecial("UPDATE currencies SET [Currency] = ?, [Description] = ? WHERE ID = 1", "EUR", "Euro")
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 21)
