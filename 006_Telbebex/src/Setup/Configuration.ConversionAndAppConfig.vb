@@ -79,9 +79,9 @@ Namespace Setup
                     End If
 
                     ' Key 23 is reused here. Before this step it held the complex-warehouse flag,
-                    ' and afterwards it holds the work method. ToString on the enum stores the
-                    ' member name, while the file copy above was saved as a number.
-                    If SaveKey(db, -1, "configkey23", TMethod.ToString()) < 1 Then Return Not ConversionSuccessful
+                    ' and afterwards it holds the work method. It is stored as a number, like
+                    ' the file copy above.
+                    If SaveKey(db, -1, "configkey23", CInt(TMethod).ToString()) < 1 Then Return Not ConversionSuccessful
 
                     ' cfgRETAILRestrictedAreaFrequentlyUsed
                     value = -1
@@ -118,7 +118,7 @@ Namespace Setup
                         Else
                             value = TPrintReceiptSource.None
                         End If
-                        If SaveKey(db, CInt(row("UserID")), "configkey7", value.ToString()) < 1 Then Return Not ConversionSuccessful
+                        If SaveKey(db, CInt(row("UserID")), "configkey7", CInt(value).ToString()) < 1 Then Return Not ConversionSuccessful
                     Next
 
                     Return ConversionSuccessful
@@ -526,7 +526,7 @@ Namespace Setup
                                     If dict(sKey).Level = TConfigurationLevel.Program Then
                                         sValueNew = DecryptText(sValue)
                                         If sValueNew = "Bad Data" Then
-                                            sValueNew = EncryptText(dict(sKey).Default)
+                                            sValueNew = dict(sKey).Default
                                         End If
                                     End If
 
