@@ -335,10 +335,10 @@ Partial Public Class Configuration
             .UserDiscount.Default = "100"
             .UserDiscount.Level = TConfigurationLevel.User
             AddRow(.UserDiscount)
-            .LastSynchronizedItemnID.Index = "37"
-            .LastSynchronizedItemnID.Default = "0"
-            .LastSynchronizedItemnID.Level = TConfigurationLevel.Database
-            ' Comes right after LastSynchronizedItemnID's fields are assigned, before DocStyle.
+            .LastSynchronizedEmailID.Index = "37"
+            .LastSynchronizedEmailID.Default = "0"
+            .LastSynchronizedEmailID.Level = TConfigurationLevel.Database
+            ' Comes right after LastSynchronizedEmailID's fields are assigned, before DocStyle.
             AddRow(.LastSynchronizedEmailID)
             .DocStyle.Index = "38"
             .DocStyle.Default = "0"
