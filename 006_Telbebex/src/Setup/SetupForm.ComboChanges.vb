@@ -40,9 +40,9 @@ Namespace Setup
                     Case cbMaxBackupCount.Name
                         config.MaxBackupCount = cbMaxBackupCount.SelectedIndex + 10
                     Case tbUserDiscountPercent.Name
-                        ' An empty box is refilled with the stored value, so the CDbl calls below
-                        ' have text to convert.
-                        If tbUserDiscountPercent.Text.Trim = String.Empty Then
+                        ' An empty or non-numeric box is refilled with the stored value, so the CDbl
+                        ' calls below have text to convert.
+                        If tbUserDiscountPercent.Text.Trim = String.Empty OrElse Not IsNumeric(tbUserDiscountPercent.Text) Then
                             tbUserDiscountPercent.Text = config.UserDiscount
                         End If
                         ' Values outside 0..100 are replaced by the stored value instead of being
@@ -52,7 +52,7 @@ Namespace Setup
                         ' becomes 12 and 13.5 becomes 14. The commission below keeps its decimals.
                         config.UserDiscount = CInt(CDbl(tbUserDiscountPercent.Text))
                     Case tbUserComissionPercent.Name
-                        If tbUserComissionPercent.Text.Trim = String.Empty Then
+                        If tbUserComissionPercent.Text.Trim = String.Empty OrElse Not IsNumeric(tbUserComissionPercent.Text) Then
                             tbUserComissionPercent.Text = config.ComissionPercent
                         End If
                         If CDbl(tbUserComissionPercent.Text) < 0 Or CDbl(tbUserComissionPercent.Text) > 100 Then tbUserComissionPercent.Text = config.ComissionPercent
