@@ -6,7 +6,7 @@ Imports Telbebex.WarehousePro
 ''' <summary>
 ''' The device layer over the DeviceManager stand-in: devices set up in the Device Test Tool's
 ''' settings, receipts, the print server, displays and the scale, on a warehouse database with a
-''' sale of two goods in two VAT groups.
+''' sale of two goods in two VAT groups and one of three goods in three groups.
 ''' </summary>
 Public Class HardwareWrapperTests
 
@@ -28,6 +28,10 @@ Public Class HardwareWrapperTests
             ' A sale of 60.00 in the first group and 40.00 in the second, VAT included.
             db.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, Qtty, PriceOut, VatOut) SELECT 2, 7, ID, 1, " &
                                "CASE Name WHEN 'Bread' THEN 50 ELSE 36.7 END, CASE Name WHEN 'Bread' THEN 10 ELSE 3.3 END FROM goods WHERE Name IN ('Bread', 'Room')")
+            ' Document 8 sells 10.00 in each of three groups.
+            db.ExecuteNonQuery("INSERT INTO vatgroups (Code, Name, VATValue) VALUES ('А', 'VAT 0', 0)")
+            db.ExecuteNonQuery("INSERT INTO goods (Name, TaxGroup) VALUES ('Water', (SELECT MAX(ID) FROM vatgroups))")
+            db.ExecuteNonQuery("INSERT INTO operations (OperType, Acct, GoodID, Qtty, PriceOut, VatOut) SELECT 2, 8, ID, 1, 10, 0 FROM goods WHERE Name IN ('Bread', 'Room', 'Water')")
         End Using
     End Sub
 
@@ -89,11 +93,20 @@ Public Class HardwareWrapperTests
         Dim folder As String = SetUpDevices(("Fiscal_Printer_00", "FPStandIn"))
         Dim sale = NewSale(50)
         sale.Receipt.Total = 50
+        sale.Receipt.ReceiptLines.Add(New ReceiptLine With {.Name = "Thank you", .IsText = True})
         Assert.Equal(PrintResult.OK, New HardwareWrapper(OpenDatabase(), Config).PrintPartialReceipt(sale.Receipt, sale.Data, False))
         Dim lines As String() = Record(folder, "Fiscal_Printer_00")
-        Assert.Equal({"ReceiptAddItem||ЧАСТИЧНО ПЛАЩАНЕ|30|1|Б|0.2||-1|1|4", "ReceiptAddItem||ЧАСТИЧНО ПЛАЩАНЕ|20|1|Г|0.09||-1|1|4"},
+        Assert.Equal({"ReceiptAddItem||ЧАСТИЧНО ПЛАЩАНЕ|30|1|Б|20||-1|1|4", "ReceiptAddItem||ЧАСТИЧНО ПЛАЩАНЕ|20|1|Г|9||-1|1|4"},
                      lines.Where(Function(l) l.StartsWith("ReceiptAddItem")))
         Assert.Contains("ReceiptAddText|1.000 x 60.00", lines)
+        Assert.Contains("ReceiptAddText|Thank you", lines)
+
+        ' 20.00 over three equal groups: the rounded parts still add up to the amount paid.
+        folder = SetUpDevices(("Fiscal_Printer_00", "FPStandIn"))
+        Dim split As New ECRReceipt
+        split.SourceDocs.Add(New ReceiptSource With {.OperType = TOperType.Sale, .Acct = 8})
+        Assert.Equal(PrintResult.OK, New HardwareWrapper(OpenDatabase(), Config).PrintPartialReceipt(New CashReceipt With {.Total = 20, .PaidCash = 20}, split, False))
+        Assert.Equal(20, Record(folder, "Fiscal_Printer_00").Where(Function(l) l.StartsWith("ReceiptAddItem")).Sum(Function(l) Double.Parse(l.Split("|"c)(3), Globalization.CultureInfo.InvariantCulture)), 2)
     End Sub
 
     <Fact>

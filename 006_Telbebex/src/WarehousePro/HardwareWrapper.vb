@@ -154,10 +154,10 @@ Partial Public Class HardwareWrapper
                     Dim tbVATGroups As DataTable
                     tbVATGroups = GetReceiptByVATGroups(receipt.Total, acct, oper)
                     For Each row As DataRow In tbVATGroups.Rows
-                        ' VATValue here is the fraction from GetOperationGroupedByVAT, not
+                        ' VATValue here is the fraction from GetOperationGroupedByVAT, so it is
                         ' multiplied by 100 as on the item lines. The two trailing arguments are
                         ' the same as for the cash-receipt addition.
-                        .ReceiptAddItem("", "ЧАСТИЧНО ПЛАЩАНЕ", CDbl(row("SaleSum")), 1, CStr(row("VATCode")), CDbl(row("VATValue")), "", 0, 0, 0, " ", -1, "", "", "", "", 1, 4)
+                        .ReceiptAddItem("", "ЧАСТИЧНО ПЛАЩАНЕ", CDbl(row("SaleSum")), 1, CStr(row("VATCode")), CDbl(row("VATValue")) * 100, "", 0, 0, 0, " ", -1, "", "", "", "", 1, 4)
                     Next
                     totalSum = 0
                     'Fiscal part
@@ -166,15 +166,19 @@ Partial Public Class HardwareWrapper
                         If (itemName Is Nothing) Or (itemName = String.Empty) Then
                             itemName = row.Name
                         End If
-                        row.Price = MIRound(Math.Abs(CDbl(row.Price)), 2)
-                        row.Quantity = MIRound(CDbl(row.Quantity), 3)
-                        .ReceiptAddText(Format(CDbl(row.Quantity), "0.000") & " x " & Format(CDbl(row.Price), "0.00"))
-                        ' The name is cut so that name, one separator and the amount fit in
-                        ' NonFiscalSymbols. For example, a width of 32 and "12.50" leave 26
-                        ' characters. If the amount is longer than NonFiscalSymbols - 1, Left
-                        ' throws and the Catch returns Failed.
-                        .ReceiptAddText(.DoScripting(Left(itemName, .NonFiscalSymbols - 1 - Len(Format(CDbl(row.Quantity * row.Price), "0.00"))) & "<STRETCH>" & Format(CDbl(row.Quantity * row.Price), "0.00"), .NonFiscalSymbols))
-                        totalSum += MIRound(CDec(CDbl(row.Price) * CDbl(row.Quantity)), 2)
+                        If Not row.IsText Then
+                            row.Price = MIRound(Math.Abs(CDbl(row.Price)), 2)
+                            row.Quantity = MIRound(CDbl(row.Quantity), 3)
+                            .ReceiptAddText(Format(CDbl(row.Quantity), "0.000") & " x " & Format(CDbl(row.Price), "0.00"))
+                            ' The name is cut so that name, one separator and the amount fit in
+                            ' NonFiscalSymbols. For example, a width of 32 and "12.50" leave 26
+                            ' characters. If the amount is longer than NonFiscalSymbols - 1, Left
+                            ' throws and the Catch returns Failed.
+                            .ReceiptAddText(.DoScripting(Left(itemName, .NonFiscalSymbols - 1 - Len(Format(CDbl(row.Quantity * row.Price), "0.00"))) & "<STRETCH>" & Format(CDbl(row.Quantity * row.Price), "0.00"), .NonFiscalSymbols))
+                            totalSum += MIRound(CDec(CDbl(row.Price) * CDbl(row.Quantity)), 2)
+                        Else
+                            .ReceiptAddText(itemName)
+                        End If
                         LineNumber = LineNumber + 1
                     Next
                 End If
@@ -426,24 +430,19 @@ Partial Public Class HardwareWrapper
     End Function
 
     Private Sub InsertIntoInternalLog(message As String)
-        ' FP_Driver.IP is read outside the Try. Insert errors are swallowed, so the print-server
-        ' path still returns OK.
+        ' Insert errors are passed on, so the print-server path returns Failed.
         Dim strPrinterIP As String = FP_Driver.IP
 
-        Try
-            message = "FR" & message
-            message = m_dbApp.ParseInputParameter(message, False)
-            If String.IsNullOrEmpty(strPrinterIP) Then strPrinterIP = "Server01"
-            ' The stored text has the form "PrintServer-<ip>:FR<fields>", with Server01 when no IP
-            ' is set.
-            message = "PrintServer-" & strPrinterIP & ":" + message
-            Dim query As String =
-                "INSERT INTO InternalLog (Message) VALUES ('" & message & "')"
+        message = "FR" & message
+        message = m_dbApp.ParseInputParameter(message, False)
+        If String.IsNullOrEmpty(strPrinterIP) Then strPrinterIP = "Server01"
+        ' The stored text has the form "PrintServer-<ip>:FR<fields>", with Server01 when no IP
+        ' is set.
+        message = "PrintServer-" & strPrinterIP & ":" + message
+        Dim query As String =
+            "INSERT INTO InternalLog (Message) VALUES ('" & message & "')"
 
-            m_dbApp.ExecuteNonQuery(query)
-        Catch ex As Exception
-
-        End Try
+        m_dbApp.ExecuteNonQuery(query)
     End Sub
 
     ''' <summary>
@@ -475,10 +474,10 @@ Partial Public Class HardwareWrapper
         For Each elementOfList As KeyValuePair(Of String, Double) In listOfSaleSum
             partSum = MIRound((elementOfList.Value * percentFromTotalAmount) / 100, 2)
             totalDistributedSum += partSum
-            ' Rounding leftovers go to the last group in sorted key order, and only when the
-            ' rounded parts fall short of amount. For example, three groups of 10.00 each with an
+            ' Rounding leftovers go to the last group in sorted key order, when the rounded parts
+            ' differ from amount. For example, three groups of 10.00 each with an
             ' amount of 10.00 give 3.33 + 3.33 + 3.33 = 9.99, so the last part becomes 3.34.
-            If (counter = listOfSaleSum.Count - 1) AndAlso (MIRound(totalDistributedSum, 2) < MIRound(amount, 2)) Then
+            If (counter = listOfSaleSum.Count - 1) AndAlso (MIRound(totalDistributedSum, 2) <> MIRound(amount, 2)) Then
                 partSum += MIRound(amount - totalDistributedSum, 2)
             End If
             Dim newRow As DataRow = tbReceiptByVAT.NewRow()
@@ -519,6 +518,7 @@ Partial Public Class HardwareWrapper
     Public Sub ClearDisplays()
         On Error Resume Next
         For Each deviceID As Integer In AvailableDisplays
+            AntiFlicker(deviceID) = Nothing
             Display_Drivers(deviceID).DisplayClearText()
         Next
         On Error GoTo 0
