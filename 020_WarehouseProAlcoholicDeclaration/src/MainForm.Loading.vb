@@ -498,7 +498,7 @@ Partial Public Class MainForm
             ' be made in both. It also goes through String.Format, with {0} in the product-code
             ' list filled the same way. The BankVATCode cleanup above runs only for SQL Server, so
             ' here the card lookups search BankVATCode as stored. The BankVATCode lookup is built
-            ' with Instr instead of SUBSTRING and CHARINDEX.
+            ' with Instr instead of CHARINDEX.
             Dim data As DataSet = GlobalData.WHPro.dbApp.ExecuteDataset(String.Format("SELECT Code, 'Расфасовка.Не число' AS Error FROM Goods WHERE" & _
                                                                        " ISNUMERIC(LTRIM(RTRIM(SUBSTRING(Catalog3,151,15))))=0 AND" & _
                                                                        " (ID>1 AND LTRIM(RTRIM(SUBSTRING(Catalog3,136,15))) like '1')" & vbCrLf & _
@@ -684,7 +684,7 @@ Partial Public Class MainForm
                                                                        " (RTRIM(LTRIM(SUBSTRING(G.Catalog3,106,15))) NOT IN" & _
                                                                        " (SELECT CardNumber FROM Partners WHERE ID>1 AND CardNumber<>''))" & _
                                                                        " AND (LTRIM(RTRIM(SUBSTRING(G.Catalog3, 106, 15))) NOT IN" & _
-                                                                       " (Select Instr(1, P.BankVatCode, Instr(1, LTRIM(RTRIM(SUBSTRING(G.Catalog3, 106, 15))), P.BankVATCode),12) from partners P where " & _
+                                                                       " (Select SUBSTRING(P.BankVatCode, Instr(1, P.BankVATCode, LTRIM(RTRIM(SUBSTRING(G.Catalog3, 106, 15)))),12) from partners P where " & _
                                                                        " P.BankVatCode <> '' AND LTRIM(RTRIM(SUBSTRING(G.Catalog3, 106, 15)))  <> ''))" & _
                                                                        " UNION ALL" & _
                                                                        " SELECT G.Code, 'Нет карточки производителя' FROM Goods G WHERE RTRIM(LTRIM(SUBSTRING(G.Catalog3,121,15)))<>'' AND (SELECT [Value] FROM Configuration WHERE [Key]='configkey23' AND UserId=-1)<2 AND " & _
@@ -692,7 +692,7 @@ Partial Public Class MainForm
                                                                        " (RTRIM(LTRIM(SUBSTRING(G.Catalog3,121,15))) NOT IN" & _
                                                                        " (SELECT CardNumber FROM Partners WHERE ID>1 AND CardNumber<>''))" & _
                                                                        " AND (LTRIM(RTRIM(SUBSTRING(G.Catalog3, 121, 15))) NOT IN" & _
-                                                                       " (Select Instr(1, P.BankVatCode, Instr(1, LTRIM(RTRIM(SUBSTRING(G.Catalog3, 121, 15))), P.BankVATCode),12) from partners P where " & _
+                                                                       " (Select SUBSTRING(P.BankVatCode, Instr(1, P.BankVATCode, LTRIM(RTRIM(SUBSTRING(G.Catalog3, 121, 15)))),12) from partners P where " & _
                                                                        " P.BankVatCode <> '' AND LTRIM(RTRIM(SUBSTRING(G.Catalog3, 121, 15)))  <> ''))" & _
                                                                        " UNION ALL" & _
                                                                        " SELECT G.Code, 'Производитель. Не указан' FROM Goods G WHERE RTRIM(LTRIM(SUBSTRING(G.Catalog3,121,15)))='' AND (SELECT [Value] FROM Configuration WHERE [Key]='configkey23' AND UserId=-1)<2 AND " & _
@@ -793,8 +793,10 @@ Partial Public Class MainForm
             ' index 1, and October to December index 2.
             If (Format(DateAndTime.Now, "MM-dd") >= "01-01") And (Format(DateAndTime.Now, "MM-dd") <= "03-31") Then
                 ' The index is picked from the current date only, for a setting that is missing or
-                ' empty. udYear is still set to the current year in every quarter.
+                ' empty. In the first quarter udYear is set to the previous year, to match the
+                ' fourth quarter selected here.
                 Me.cmbPeriod.SelectedIndex = 3
+                Me.udYear.Value = DateAndTime.Now.Year - 1
             ElseIf Format(DateAndTime.Now, "MM-dd") >= "04-01" And Format(DateAndTime.Now, "MM-dd") <= "06-30" Then
                 Me.cmbPeriod.SelectedIndex = 0
             ElseIf Format(DateAndTime.Now, "MM-dd") >= "07-01" And Format(DateAndTime.Now, "MM-dd") <= "09-30" Then
