@@ -199,8 +199,8 @@ Namespace WarehouseProAlcoholicDeclarations
                 End If
             Catch ex As Exception
                 Logger.RegisterMessage(Me, ex)
-                Started = False
                 StopWorking()
+                Started = False
             End Try
             GC.Collect()
         End Sub
