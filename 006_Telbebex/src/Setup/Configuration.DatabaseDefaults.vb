@@ -123,7 +123,12 @@ Partial Public Class Configuration
                 dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "B", 14.0)
                 dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "3", "C", 10.0)
             Case TCountry.Belarus
-                ' The currency written for this case is KGS, whatever the case label says.
+                dbApplication.ExecuteNonQuery("UPDATE currencies SET [Currency] = ?, [Description] = ? WHERE ID = 1", "BYN", "Белору́сский рубль")
+                dbApplication.ExecuteNonQuery("UPDATE `vatgroups` SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 20.0)
+                dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "B", 10.0)
+                dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "3", "C", 9.09)
+                dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "4", "D", 0.0)
+            Case TCountry.Kyrgyzstan
                 dbApplication.ExecuteNonQuery("UPDATE `vatgroups` SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "Основная группа НДС", 12.0)
                 dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "2", "НСП налог с продаж", 1.0)
                 dbApplication.ExecuteNonQuery("INSERT INTO `vatgroups` (Code, Name, VATValue) VALUES (?, ?, ?)", "3", "НСП налог с услуга", 2.0)
