@@ -17,13 +17,13 @@ namespace InvoiceKazakhstan.Converters
         {
             List<string> result = new List<string>();
             // The blank entry is position 0, so each later position n holds the label for
-            // codes[n].
+            // codes[n - 1].
             result.Add("");
             // Only null is checked; the contents of value are never read.
             if (value != null)
             {
                 long[] codes = new long[] { 10, 20, 30, 31, 32, 40, 50, 71, 72, 80, 90, 99 };
-                for (long i = 1; i < codes.Length; i++)
+                for (long i = 0; i < codes.Length; i++)
                 {
                     result.Add(new InvoiceTransportTypeConverter().Convert(codes[i], typeof(string), null, null).ToString());
                 }
