@@ -23,6 +23,10 @@ namespace InvoiceKazakhstan.Tests {
 			WhProduct line = new InvoiceProductDetailsViewModel(new WhProduct(), true).TempProduct;
 			line.ndsRate = 12; line.exciseRate = 10; line.priceOut = 100; line.quantity = 2;
 			Assert.Equal((200.0, 21.43, 16.23, 162.34), Amounts(line));
+			ProductV2 esfLine = new InvoiceProductV2DetailsViewModel(new ProductV2(), true).TempProduct;
+			esfLine.ndsRate = 12; esfLine.unitPrice = 50; esfLine.quantity = "3";
+			esfLine.quantity = "3x";
+			Assert.Equal((150.0, 16.07, 133.93), (esfLine.priceWithTax, esfLine.ndsAmount, Math.Round(esfLine.turnoverSize, 2)));
 
 			var set = new ProductSetV2();
 			general.IsContained = line.IsContained = tobacco.IsContained = true;

@@ -53,12 +53,13 @@ namespace InvoiceKazakhstan.Models.ViewModels
             // derived amounts keep their previous values.
             if (!string.IsNullOrEmpty(TempProduct.quantity))
             {
-                if (TempProduct.unitPrice.HasValue)
+                // The quantity is read in the current culture; text that is not a number, such as
+                // "abc", also keeps the previous values.
+                if (TempProduct.unitPrice.HasValue && double.TryParse(TempProduct.quantity, out double quantity))
                 {
-                    // double.Parse uses the current culture and throws FormatException on
-                    // non-numeric text such as "abc". Unit price 50, quantity "3", VAT 12, excise
-                    // 0: gross 150, VAT 150*12/112 = 16.07, turnover 133.93, excise 0, net 133.93.
-                    TempProduct.priceWithTax = (double)TempProduct.unitPrice.Value * double.Parse(TempProduct.quantity);
+                    // Unit price 50, quantity "3", VAT 12, excise 0: gross 150, VAT 150*12/112 =
+                    // 16.07, turnover 133.93, excise 0, net 133.93.
+                    TempProduct.priceWithTax = (double)TempProduct.unitPrice.Value * quantity;
                     TempProduct.ndsAmount = Math.Round(TempProduct.priceWithTax * TempProduct.ndsRate / (100.0 + TempProduct.ndsRate), 2);
                     // Uses the rounded VAT from the line above, so the two lines must stay in this
                     // order.
