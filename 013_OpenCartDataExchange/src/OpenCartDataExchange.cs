@@ -760,7 +760,7 @@ namespace OpenCartDataExchange
                             Product_Option_Value product_option_value = catalog.product_option_values[i];
 
                             // Without IsOnlyUpdate there is no lookup, so every value is deleted
-                            // by id and inserted again.
+                            // and inserted again.
                             if (!IsOnlyUpdate)
                                 dt = (new DataTable());
                             else
@@ -794,9 +794,9 @@ namespace OpenCartDataExchange
                             }
                             else
                             {
-                                // Deletes by id before inserting, so a leftover row with the same
-                                // id does not stay next to the new one.
-                                OCQuery(String.Format("DELETE FROM " + base.StringOption0 + "product_option_value WHERE product_option_value_id = {0}", product_option_value.product_option_value_id));
+                                // Deletes the row of this product, option and value before
+                                // inserting, so a leftover row does not stay next to the new one.
+                                OCQuery(String.Format("DELETE FROM " + base.StringOption0 + "product_option_value WHERE product_option_id = {0} AND product_id = {1} AND option_id = {2} AND option_value_id = {3}", product_option_value.product_option_id, product_option_value.product_id, product_option_value.option_id, product_option_value.option_value_id));
                                 OCQuery(String.Format("INSERT INTO " + base.StringOption0 + "product_option_value(product_option_value_id,product_option_id,product_id,option_id,option_value_id,quantity,subtract,price,price_prefix,points,points_prefix,weight,weight_prefix) VALUES({0},{1},{2},{3},{4},{5},{6},{7},'{8}',{9},'{10}',{11},'{12}')", product_option_value.product_option_value_id, product_option_value.product_option_id, product_option_value.product_id, product_option_value.option_id, product_option_value.option_value_id, product_option_value.quantity, product_option_value.subtract, product_option_value.price, OCEscape(product_option_value.price_prefix), product_option_value.points, OCEscape(product_option_value.points_prefix), product_option_value.weight, OCEscape(product_option_value.weight_prefix)));
                             }
 
@@ -1101,7 +1101,7 @@ namespace OpenCartDataExchange
                             Product_Option_Value product_option_value = catalog.product_option_values[i];
 
                             // Without IsOnlyUpdate there is no lookup, so every value is deleted
-                            // by id and inserted again.
+                            // and inserted again.
                             if (!IsOnlyUpdate)
                                 dt = (new DataTable());
                             else
@@ -1134,9 +1134,9 @@ namespace OpenCartDataExchange
                             }
                             else
                             {
-                                // Deletes by id before inserting, so a leftover row with the same
-                                // id does not stay next to the new one.
-                                OCQuery(String.Format("DELETE FROM " + base.StringOption0 + "product_option_value WHERE product_option_value_id = {0}", product_option_value.product_option_value_id));
+                                // Deletes the row of this product, option and value before
+                                // inserting, so a leftover row does not stay next to the new one.
+                                OCQuery(String.Format("DELETE FROM " + base.StringOption0 + "product_option_value WHERE product_option_id = {0} AND product_id = {1} AND option_id = {2} AND option_value_id = {3}", product_option_value.product_option_id, product_option_value.product_id, product_option_value.option_id, product_option_value.option_value_id));
                                 OCQuery(String.Format("INSERT INTO " + base.StringOption0 + "product_option_value(product_option_value_id,product_option_id,product_id,option_id,option_value_id,quantity,subtract,price,price_prefix,points,points_prefix,weight,weight_prefix) VALUES({0},{1},{2},{3},{4},{5},{6},{7},'{8}',{9},'{10}',{11},'{12}')", product_option_value.product_option_value_id, product_option_value.product_option_id, product_option_value.product_id, product_option_value.option_id, product_option_value.option_value_id, product_option_value.quantity, product_option_value.subtract, product_option_value.price, OCEscape(product_option_value.price_prefix), product_option_value.points, OCEscape(product_option_value.points_prefix), product_option_value.weight, OCEscape(product_option_value.weight_prefix)));
                             }
                             // Adds this value's quantity to the product total. Once the reset

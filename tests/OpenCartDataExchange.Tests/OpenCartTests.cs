@@ -47,7 +47,7 @@ namespace OpenCartDataExchange.Tests {
 		}
 
 		[Fact]
-		public void AnUpdateOnlyRunKeepsTheShopsRowsAndSetsTheirStock() {
+		public void AnUpdateOnlyOrNewProductsRunKeepsTheShopsRowsAndSetsTheirStock() {
 			(string, string)[] settings = { ("GoodsGroupsIDList", $",{group},"), ("Option1", "Lot") };
 			Warehouse.Run(settings);
 			string[] before = Warehouse.ShopRows($"SELECT product_option_value_id, option_value FROM oc_product_option_value v JOIN oc_product_option o ON o.product_option_id = v.product_option_id WHERE v.product_id = {apple} ORDER BY 1");
@@ -57,6 +57,8 @@ namespace OpenCartDataExchange.Tests {
 			Assert.Equal(before, Warehouse.ShopRows($"SELECT product_option_value_id, option_value FROM oc_product_option_value v JOIN oc_product_option o ON o.product_option_id = v.product_option_id WHERE v.product_id = {apple} ORDER BY 1"));
 			Assert.Equal(new[] { "L1 5", "L2 7" }, Warehouse.ShopRows($"SELECT d.name, v.quantity FROM oc_product_option_value v JOIN oc_option_value_description d ON d.option_value_id = v.option_value_id AND d.language_id = 1 WHERE v.product_id = {apple} ORDER BY d.name"));
 			Assert.Equal(new[] { $"{apple} 12", $"{pear} 1" }, Warehouse.ShopRows("SELECT product_id, quantity FROM oc_product ORDER BY product_id"));
+			Warehouse.Run(settings.Concat(new[] { ("BoolOption2", "True") }).ToArray());
+			Assert.Equal(new[] { "L1 5", "L2 7" }, Warehouse.ShopRows($"SELECT d.name, v.quantity FROM oc_product_option_value v JOIN oc_option_value_description d ON d.option_value_id = v.option_value_id AND d.language_id = 1 WHERE v.product_id = {apple} ORDER BY d.name"));
 		}
 
 		private int Good(Database db, string name) {
