@@ -430,9 +430,8 @@ namespace LordeRio.ViewModels
 
         private async void Save(object commandParameter)
         {
-            // A save already in progress is ignored; the status is set to Loading only inside the
-            // dispatcher call below, so two quick clicks before that call runs can both get past
-            // this check.
+            // A save already in progress is ignored; the status is set to Loading on the UI thread
+            // just before the upload task starts.
             if (this.UpdateImportItemStatus == LoadDataStatus.Loading) return;
             long? acct = null;
             try
@@ -454,6 +453,7 @@ namespace LordeRio.ViewModels
             catch (Exception ex)
             {
             }
+            this.UpdateImportItemStatus = LoadDataStatus.Loading;
             await Task.Run(async () =>
             {
                 dispatcher.Invoke(() =>

@@ -134,13 +134,13 @@ namespace LordeRio.ViewModels
 
         private async void OnSendExecute(object obj)
         {
-            // A second click while a send is in flight is ignored. The status is only set to
-            // Loading inside the dispatched block, so a click that lands before that block runs
-            // can still start a second send.
+            // A second click while a send is in flight is ignored. Loading is set here, on the UI
+            // thread, before the send starts.
             if (SendNewPurchaseStatus == LoadDataStatus.Loading)
             {
                 return;
             }
+            SendNewPurchaseStatus = LoadDataStatus.Loading;
 
             // The whole send runs on a pool thread, so every touch of bound properties goes
             // through the captured UI dispatcher; the dispatcher field is taken when the view

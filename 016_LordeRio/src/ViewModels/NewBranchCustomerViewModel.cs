@@ -204,11 +204,12 @@ namespace LordeRio.ViewModels
             {
                 return;
             }
+            SendNewBranchCustomerStatus = LoadDataStatus.Loading;
 
             await Task.Run(async () =>
             {
-                // The status changes to Loading inside the background task, so a second click
-                // before this Invoke runs can still start another send.
+                // Loading is already set on the UI thread before the task starts, so a quick
+                // second click is stopped by the guard above.
                 dispatcher.Invoke(() =>
                 {
                     DetailsPanelVisibility = Visibility.Visible;

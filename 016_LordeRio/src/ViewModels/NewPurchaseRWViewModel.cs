@@ -83,6 +83,7 @@ namespace LordeRio.ViewModels
         {
             if (this.SendNewPurchaseStatus == LoadDataStatus.Loading)
                 return;
+            this.SendNewPurchaseStatus = LoadDataStatus.Loading;
 
             await Task.Run(async () =>
             {

@@ -186,6 +186,7 @@ namespace LordeRio.ViewModels
 			// Guards against a second send while one is in flight. The command stays enabled
 			// during sending, so a repeated click reaches this check.
 			if (SendStatus == LoadDataStatus.Loading) return;
+			SendStatus = LoadDataStatus.Loading;
 
 			// The request is built and sent on a pool thread. Properties read from SaveStockItems
 			// there are read off the UI thread, so the record should not be edited while

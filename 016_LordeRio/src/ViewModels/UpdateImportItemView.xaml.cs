@@ -259,6 +259,7 @@ namespace LordeRio.ViewModels
             {
                 return;
             }
+            UpdateImportItemStatus = LoadDataStatus.Loading;
             await Task.Run(async () =>
             {
                 // Invoke blocks this worker until the bound properties are updated on the UI
