@@ -39,6 +39,8 @@ namespace WarehouseProCRPTConnector
         public override void Initialize()
         {
             base.Initialize();
+            _isCompany = OptionList1?.TrimEnd(';') == "Юрлицо";
+            _isSole = OptionList1?.TrimEnd(';')  == "Индивидуальный предприниматель";
             SetPropertiesPositions();
             GlobalData.ListViewOption1 = new ListView
             {
@@ -50,8 +52,6 @@ namespace WarehouseProCRPTConnector
                 View = View.List
             };
 
-            _isCompany = OptionList1?.TrimEnd(';') == "Юрлицо";
-            _isSole = OptionList1?.TrimEnd(';')  == "Индивидуальный предприниматель";
             _isReadOnly = BoolOption1;
         }
 

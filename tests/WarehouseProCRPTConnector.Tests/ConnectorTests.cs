@@ -96,9 +96,10 @@ namespace TelbebexUtilityCenter.Tests {
 		}
 
 		[Fact]
-		public void OnlyTheServerWithItsINNStarts() {
+		public void OnlyTheServerWithItsINNStartsAndACompanyIsAskedForItsKPP() {
 			Assert.Equal(new[] { true, false }, ServerHost.Servers.Select(s => s.Started));
 			Assert.Equal("Error: ИНН не заполнен", ServerHost.Servers[1].ServerMessage);
+			Assert.Equal(new[] { true, false }, new[] { "StringOption3", "StringOption4" }.Select(n => ServerHost.Servers[0].AttributesList.Single(a => a.PropertyName == n).IsBrowsable));
 		}
 
 		[Fact]
