@@ -1,15 +1,18 @@
 using System;
 using System.Collections.Generic;
 using System.Data;
+using System.Globalization;
 using System.IO;
 using System.Linq;
 using System.Text;
+using System.Threading;
 using System.Windows.Forms;
 using Newtonsoft.Json.Linq;
 using Telbebex.Data;
 using TelbebexUtilityCenter;
 using TelbebexUtilityCenter.Managers;
 using WarehouseProEDIConnector.Forms;
+using WarehouseProEDIConnector.Helpers;
 using WarehouseProEDIConnector.Models.Data;
 using WarehouseProEDIConnector.Models.Data.General;
 using WarehouseProRussianEDIConnector.Client;
@@ -60,6 +63,26 @@ namespace WarehouseProEDIConnector.Tests {
 			Assert.Equal("Директор", (string)user["user"]["position"]);
 			using (Database db = Open())
 				Assert.Equal((string)company["gid"], db.ExecuteScalar("SELECT [Value] FROM Configuration WHERE [Key] = 'PlatformaCompanyGID' AND UserID = 2").ToString());
+		}
+
+		[Fact]
+		public void ASoleTradersFullNameIsSplitIntoLastFirstAndMiddleName() {
+			SCompany company = Common.MyCompany;
+			try {
+				Common.MyCompany = new SCompany();
+				var form = new CompanyRegistrationForm();
+				form.Show();
+				Find<ComboBox>(form, "cbRegistrationType").SelectedIndex = 1;
+				foreach (var field in new Dictionary<string, string> { { "tbFullNameIndividual", "Петров Пётр Петрович" }, { "tbINNIndividual", "770123456789" },
+					{ "tbTaxBranchIndividual", "7701" }, { "tbOGRNIndividual", "304770000123456" }, { "tbEmailIndividual", "petrov@example.com" } })
+					Find<TextBox>(form, field.Key).Text = field.Value;
+				Find<MaskedTextBox>(form, "tbPhoneIndividual").Text = "9161234567";
+				Find<ComboBox>(form, "cbState").SelectedIndex = 0;
+				Click(form, "btnSave");
+				Assert.Equal((DialogResult.OK, "Петров", "Пётр", "Петрович"), (form.DialogResult, Common.MyCompany.FullName.Last, Common.MyCompany.FullName.First, Common.MyCompany.FullName.Middle));
+			} finally {
+				Common.MyCompany = company;
+			}
 		}
 
 		/// <summary>Seeds a document of the stand-in addressed to the company; gives its ID.</summary>
@@ -184,6 +207,19 @@ namespace WarehouseProEDIConnector.Tests {
 			var docs = (List<DocumentModel>)new XMLClient().GetAllDocumentsByEventsList(EDocumentStatus.All, false, DateTime.Today, DateTime.Today).Result;
 			Assert.Equal("DP_TOVTORGPR 77 2026-02-01 ООО Опт 5001000002 120 20", string.Join(" ", docs.Select(d => $"{d.Type} {d.Acct} {d.Created:yyyy-MM-dd} {d.Invoice.Seller.Name} {d.Invoice.Seller.Inn} {d.Invoice.Sum} {d.Invoice.Vat}")));
 			Assert.Equal(new[] { "CorruptedBUYER_1.xml", "Corruptedc.xml", "TORG_1.xml" }, Directory.GetFiles(Common.ExchangeFolderIN).Select(Path.GetFileName).OrderBy(f => f, StringComparer.Ordinal));
+		}
+
+		[Fact]
+		public void AmountsAreReadWithEitherSeparatorAndTheThreadKeepsItsCulture() {
+			CultureInfo culture = Thread.CurrentThread.CurrentCulture, uiCulture = Thread.CurrentThread.CurrentUICulture;
+			try {
+				Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = new CultureInfo("bg-BG");
+				Assert.Equal((1.5m, 2.25m), (DigitalConverter.ToDecimal("1.5", "0.00"), DigitalConverter.ToDecimal("2,25", "0.00")));
+				Assert.Equal(",", Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator);
+			} finally {
+				Thread.CurrentThread.CurrentCulture = culture;
+				Thread.CurrentThread.CurrentUICulture = uiCulture;
+			}
 		}
 	}
 }

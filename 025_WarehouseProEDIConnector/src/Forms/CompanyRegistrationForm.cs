@@ -215,7 +215,7 @@ namespace WarehouseProEDIConnector.Forms
                     Common.MyCompany.FullName.Last = tbFullNameIndividual.Text.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)[0];
                     Common.MyCompany.FullName.First = tbFullNameIndividual.Text.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries)[1];
                     Common.MyCompany.FullName.Middle = string.Empty;
-                    int f = 1;
+                    int f = 0;
                     foreach (string keyword in tbFullNameIndividual.Text.Split(new char[] { ' ' }, StringSplitOptions.RemoveEmptyEntries))
                     {
                         f++;

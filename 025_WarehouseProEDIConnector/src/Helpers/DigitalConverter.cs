@@ -50,11 +50,10 @@ namespace WarehouseProEDIConnector.Helpers
         private static double ConvertToDouble(string input)
         {
             input = input.Trim();
-            // This replaces the calling thread's culture with a copy that uses "." as the decimal
-            // separator, and the change stays in effect after the method returns.
+            // The number is read with a copy of the calling thread's culture that uses "." as the
+            // decimal separator; the thread's own culture is left as it is.
             var format = new CultureInfo(Thread.CurrentThread.CurrentCulture.ToString());
             format.NumberFormat.NumberDecimalSeparator = ".";
-            Thread.CurrentThread.CurrentCulture = format;
             if (input.Length == 0)
             {
                 input = "0";
@@ -66,9 +65,9 @@ namespace WarehouseProEDIConnector.Helpers
             }
 
             // Commas become dots so "1,5" and "1.5" both parse as 1.5 under the dot-separator
-            // culture set above.
+            // culture above.
             input = input.Replace(",", ".");
-            return Convert.ToDouble(input);
+            return Convert.ToDouble(input, format);
         }
 
         /// <summary>
