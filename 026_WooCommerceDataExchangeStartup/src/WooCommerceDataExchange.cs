@@ -579,8 +579,8 @@ namespace WooCommerceDataExchange.Startup
                                     {
                                         Application.DoEvents();
                                         orders.AddRange(tmpOrders);
-                                        startPage++;
                                     }
+                                    startPage++;
                                 }
                             }
                             _serverLogManager.WriteMessageWithColor(TelbebexUtilityCenter.Managers.MessageType.LogEntry, $"Total orders: {orders.Count}");
@@ -841,8 +841,8 @@ namespace WooCommerceDataExchange.Startup
                     {
                         Application.DoEvents();
                         tmpList.AddRange(flatList);
-                        startPage++;
                     }
+                    startPage++;
                 }
             }
             var tree = new Dictionary<int, object>();
@@ -1662,8 +1662,8 @@ namespace WooCommerceDataExchange.Startup
                         {
                             Application.DoEvents();
                             tmpList.AddRange(flatList);
-                            startPage++;
                         }
+                        startPage++;
                     }
                 }
                 flatList = new List<ProductModel>();
