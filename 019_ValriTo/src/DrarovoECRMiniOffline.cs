@@ -424,7 +424,6 @@ namespace ValriTo
                 _ecr.CloseSes_(login, password);
                 return;
             }
-            // GetOperations walks this same goods table without loading it again.
             TelbebexUtilityCenter.GlobalData.WHPro.goods.Load(TelbebexUtilityCenter.GlobalData.WHPro.objects.Object.ID, 0);
             _object= TelbebexUtilityCenter.GlobalData.WHPro.objects.Object;
             TelbebexUtilityCenter.GlobalData.WHPro.SetDisplayPriceOut(ref _object);
@@ -520,6 +519,9 @@ namespace ValriTo
             {
                 return;
             }
+            // The goods of the server's object are loaded here too, so a read sees the current goods
+            // even when no load ran before it or goods were added since.
+            TelbebexUtilityCenter.GlobalData.WHPro.goods.Load(TelbebexUtilityCenter.GlobalData.WHPro.objects.Object.ID, 0);
             TelbebexUtilityCenter.Operations.SaleOperation sale = new TelbebexUtilityCenter.Operations.SaleOperation(TelbebexUtilityCenter.GlobalData.WHPro);
             sale.Init(TelbebexUtilityCenter.GlobalData.WHPro.partners.Partner, TelbebexUtilityCenter.GlobalData.WHPro.objects.Object);
             TelbebexUtilityCenter.Operations.RefundOperation refund = new TelbebexUtilityCenter.Operations.RefundOperation(TelbebexUtilityCenter.GlobalData.WHPro);

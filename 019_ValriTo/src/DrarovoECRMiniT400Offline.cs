@@ -493,8 +493,7 @@ namespace ValriTo
             }
 
             // Goods are loaded for the server's object, and the price-out display is set from that
-            // object. GetOperations depends on this table already being loaded, because it does
-            // not load it again.
+            // object.
             GlobalData.WHPro.goods.Load((long)GlobalData.WHPro.objects.Object.ID);
             Telbebex.Common.CommonModule.TObject _object = GlobalData.WHPro.objects.Object;
             GlobalData.WHPro.SetDisplayPriceOut(ref _object);
@@ -548,7 +547,7 @@ namespace ValriTo
                             item.barcode = GlobalData.WHPro.goods.Good.BarCode1.ToUpper().Replace(".", "").Replace("WWWWWC", "");
                             item.name = name;
                             // This start count is the baseline that GetOperations subtracts from.
-                            // Changing it here without changing both uses there turns every later
+                            // Changing it here without changing every use there turns every later
                             // read into a false sale.
                             item.qtty = 1000000 ;
                             if (!_ecr.add_plu(item))
@@ -587,6 +586,10 @@ namespace ValriTo
             // The partner and object found here are the current records used by both operations.
             var parner = GlobalData.WHPro.partners.Partner;
 
+            // The goods of the server's object are loaded here too, so a read sees the current goods
+            // even when no load ran before it or goods were added since.
+            GlobalData.WHPro.goods.Load((long)GlobalData.WHPro.objects.Object.ID);
+
             var SaleOperation = new SaleOperation(GlobalData.WHPro);
             SaleOperation.Init(GlobalData.WHPro.partners.Partner, GlobalData.WHPro.objects.Object);
 
@@ -594,6 +597,7 @@ namespace ValriTo
             RefundOperation.Init(GlobalData.WHPro.partners.Partner, GlobalData.WHPro.objects.Object);
 
             int n = 0;
+            var soldItems = new List<ecrProcessing.item>();
 
             try
             {
@@ -629,7 +633,10 @@ namespace ValriTo
                             // example, a remaining qtty of 999988 records a sale of 12 at the
                             // register's price. An unchanged count adds no row.
                             if (item.qtty != 1000000)
+                            {
                                 SaleOperation.AddByID(Convert.ToInt32(row["ID"]), (double)(1000000 - item.qtty), (double)item.price);
+                                soldItems.Add(item);
+                            }
                         }
                     }
                 }
@@ -645,6 +652,14 @@ namespace ValriTo
 
                     if (!SaleOperation.Save())
                         Logger.RegisterMessage(this, "Ошибка сохранения продажи! ", true);
+                    else
+                        // Once the sale is saved, each PLU it booked is set back to the start
+                        // count, so the next read books only what is sold after this one.
+                        foreach (var sold in soldItems)
+                        {
+                            sold.qtty = 1000000;
+                            _ecr.add_plu(sold);
+                        }
                 }
             }
             catch (Exception ex)

@@ -75,6 +75,23 @@ namespace ValriTo.Tests {
 			File.WriteAllText(Register(T400, shop.objectID), "7;1;0;0;0;0;1;2.5;;Apples;999988");
 			Run(T400, shop, false);
 			Assert.Equal(new[] { "2 12 2.5" }, Operations(shop.objectID));
+			// The count is set back, so a second read before the next load books nothing again.
+			Assert.Equal(new[] { "7;1;0;0;0;0;1;2.5;;Apples;1000000" }, File.ReadAllLines(Register(T400, shop.objectID)));
+			Run(T400, shop, false);
+			Assert.Equal(new[] { "2 12 2.5" }, Operations(shop.objectID));
+
+			// Read every 0.2 s with loading off: a good added after the first reads is read too, once.
+			var other = Warehouse.NewShop(1);
+			File.WriteAllText(Register(T400, other.objectID), "7;1;0;0;0;0;1;2.5;;Apples;999995");
+			DeviceServer server = Warehouse.Start(Server(T400, other, "Manually", "IntervalInMinutes", ("GetDataInterval", "1"))).Single();
+			((System.Windows.Forms.Timer)server.GetType().GetField("GetDataTimer", BindingFlags.NonPublic | BindingFlags.Instance).GetValue(server)).Interval = 200;
+			for (int i = 0; i < 10; i++) {
+				System.Windows.Forms.Application.DoEvents();
+				System.Threading.Thread.Sleep(100);
+			}
+			Warehouse.AddGood("7", "Apples", 9, 2.5, "", other.group);
+			Assert.True(Warehouse.Await(() => Operations(other.objectID).Length > 0));
+			Assert.Equal(new[] { "2 5 2.5" }, Operations(other.objectID));
 		}
 
 		[Fact]
