@@ -131,8 +131,9 @@ Public Class DocumentsSource
         Dim functionOperatorID As Integer? = Nothing
 
         ' Received invoice numbers are matched only together with the given partner, so the same
-        ' number from another partner is not picked up.
-        sqlCmd = "SELECT o.Acct FROM " & _
+        ' number from another partner is not picked up. Each document counts once, however many
+        ' operation lines it has.
+        sqlCmd = "SELECT DISTINCT o.Acct FROM " & _
             "(SELECT OperType, Acct, InvoiceNumber FROM documents WHERE OperType = " & CInt(operType) & _
             " AND InvoiceNumber = ?) d, " & _
             "operations o WHERE d.OperType = " & CInt(operType) & _

@@ -48,6 +48,10 @@ Public Class DocumentsSourceTests
         Assert.Equal(10.0, CDbl(data.Tables("OperationDetails").Rows.Cast(Of DataRow).Single()("Qtty")))
         ' The same number from another partner is not its invoice.
         Assert.Equal(0, wh.Source().GetReceivedInvoiceData(TOperType.otDelivery, "R-100", 3, False).Tables("OperationHeader").Rows.Count)
+        ' A received invoice of two lines is one document.
+        data = wh.Source().GetReceivedInvoiceData(TOperType.otDelivery, "R-200", 2, False)
+        Assert.Equal("2 / 01.12.2026", Header(data)("ReceiptsInfo"))
+        Assert.Equal(2, data.Tables("OperationDetails").Rows.Count)
     End Sub
 
     <Fact>

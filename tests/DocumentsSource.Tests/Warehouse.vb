@@ -5,8 +5,9 @@ Imports Telbebex.Setup
 ''' <summary>
 ''' A new MS SQL warehouse database (the stand-in on the test MariaDB) made by the product's own
 ''' new-database code, with a few operations and documents: an invoiced sale of two goods to
-''' Client Ltd (invoice 0000000001, two documents), a delivery from it (received invoice R-100), an
-''' OSS partner's OSS and plain sales under one invoice number, an advance payment and stock.
+''' Client Ltd (invoice 0000000001, two documents), deliveries from it (received invoices R-100 and
+''' R-200, the latter of two lines), an OSS partner's OSS and plain sales under one invoice number,
+''' an advance payment and stock.
 ''' </summary>
 Public Class Warehouse
     Implements IDisposable
@@ -34,19 +35,22 @@ Public Class Warehouse
                            "('G2', 'Tea', 'Tea', 'pcs', 6, 12, 10, 1, 1), ('G3', 'Book', 'Book', 'pcs', 20, 30, 25, 2, 1)")
         Db.ExecuteNonQuery("INSERT INTO store (ObjectID, GoodID, LotID, Qtty) VALUES (1, 2, 1, 5), (1, 3, 1, 4)")
         ' Sale 1 (two lines) and sale 4 are one invoice; sale 2 is the OSS partner's OSS sale, sale 3
-        ' its plain sale under the same invoice number; delivery 1 from Client Ltd.
+        ' its plain sale under the same invoice number; deliveries 1 and 2 from Client Ltd.
         AddOperation(2, 1, 2, 2, 3, -1, 6, 10, 2)
         AddOperation(2, 1, 3, 2, 1, -1, 20, 25, 2.25)
         AddOperation(2, 4, 2, 2, 1, -1, 6, 10, 2)
         AddOperation(2, 2, 2, 3, 2, -1, 6, 10, 2)
         AddOperation(2, 3, 3, 3, 1, -1, 20, 25, 2.25)
         AddOperation(1, 1, 2, 2, 10, 1, 6, 6, 1.2, vatIn:=1.2)
+        AddOperation(1, 2, 2, 2, 1, 1, 6, 6, 1.2, vatIn:=1.2)
+        AddOperation(1, 2, 3, 2, 1, 1, 20, 20, 4, vatIn:=4)
         AddOperation(25, 1, 0, 2, 0, 1, 0, 0, 0)
         AddDocument(2, 1, "0000000001", TOperStatus.osSaved, 1)
         AddDocument(2, 4, "0000000001", TOperStatus.osGroupPart, 1)
         AddDocument(2, 2, "0000000002", TDocumentType.dtOSS, 3)
         AddDocument(2, 3, "0000000002", TOperStatus.osSaved, 1)
         AddDocument(1, 1, "R-100", TOperStatus.osSaved, 2)
+        AddDocument(1, 2, "R-200", TOperStatus.osSaved, 2)
         Db.ExecuteNonQuery("INSERT INTO payments (OperType, Acct, PartnerID, ObjectID, UserID, Qtty, Mode, Sign, Type, Date, EndDate) VALUES " &
                            "(2, 1, 2, 1, 1, 58.5, -1, -1, 1, ?, ?), (2, 1, 2, 1, 1, 40, 1, 1, 1, ?, ?), (25, 1, 2, 1, 1, 100, 1, 1, 1, ?, ?)",
                            Day, Day, Day, Day, Day, Day)
