@@ -57,15 +57,27 @@ namespace EldaZo.Tests {
 			sale.Init(wh.partners.Partner, wh.objects.Object);
 			sale.AddByID(wh.goods.Good.ID, 2, 5.5);
 			Assert.True(sale.Save());
+			// A sale of the day before, of another good of the group, in a period of both days.
+			wh.goods.Good = new TGood { Code = name + "b", Name = name + "b", Measure1 = "pcs", VATGroupID = 1, GroupID = 1 };
+			Assert.True(wh.goods.Add(false));
+			var earlier = new SaleOperation(wh);
+			earlier.Init(wh.partners.Partner, wh.objects.Object);
+			earlier.AddByID(wh.goods.Good.ID, 1, 4);
+			Assert.True(earlier.Save());
+			using (var db = Warehouse.Open())
+				db.ExecuteNonQuery("UPDATE operations SET UserRealTime = ? WHERE OperType = 2 AND Acct = ?", DateTime.Today.AddHours(-12), earlier.DocNumber);
 
 			string received = Path.Combine(Mars, "received");
 			Warehouse.Start(Type, Account.Concat(new[] { ("StartTypeGetData", "None"), ("StartTypeSendData", "RegularTime"), ("GoodsGroupsIDList", "1"),
-				("StartDate", DateTime.Today.ToString("MM/dd/yyyy")), ("EndDate", DateTime.Today.ToString("MM/dd/yyyy")) }).ToArray());
+				("StartDate", DateTime.Today.AddDays(-1).ToString("MM/dd/yyyy")), ("EndDate", DateTime.Today.ToString("MM/dd/yyyy")) }).ToArray());
 			Assert.True(Warehouse.Await(() => File.Exists(Path.Combine(received, "sales.jsonl")) && File.ReadAllText(Path.Combine(received, "sales.jsonl")).Contains(name)));
 			var payments = JArray.Parse(File.ReadLines(Path.Combine(received, "payments.jsonl")).Last());
 			Assert.Contains(payments, p => (int)p["paymentId"] == sale.DocNumber && (double)p["paymentValueGsp"] == 11);
 			var line = JArray.Parse(File.ReadLines(Path.Combine(received, "sales.jsonl")).Last()).Single(l => (string)l["articleDescription"] == name);
 			Assert.Equal((2.0, DateTime.Today.ToString("dd-MM-yyyy")), ((double)line["quantity"], (string)line["saleDate"]));
+			// The group's sales are sent a row a day.
+			var group = JArray.Parse(File.ReadLines(Path.Combine(received, "categories.jsonl")).Last()).Where(c => (string)c["categoryId"] == "1");
+			Assert.Equal(new[] { DateTime.Today.AddDays(-1), DateTime.Today }.Select(d => d.ToString("dd-MM-yyyy")), group.Select(c => (string)c["saleDate"]));
 		}
 
 		[Fact]

@@ -212,7 +212,7 @@ namespace EldaZo.Application.Managers
 	                    AND o.Opertype IN (2)
 						AND o.UserRealTime >= ?
 						AND o.UserRealTime <= ?
-                    GROUP BY gg.ID, gg.Code, gg.Name
+                    GROUP BY gg.ID, gg.Code, gg.Name, YEAR(o.UserRealTime), MONTH(o.UserRealTime), DAY(o.UserRealTime)
                     ORDER BY LEN(gg.Code) ASC, gg.Code ASC, MAX(o.UserRealTime) ASC";
 
             try
