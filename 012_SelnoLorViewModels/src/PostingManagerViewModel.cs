@@ -408,8 +408,8 @@ namespace SelnoLor.ViewModels
                     FillCollection(PostingViewCollection, list);
                     if (SessionDataManager.IsLotDb)
                     {
-                        // Reloading the lot list after each load drops reservations left by
-                        // earlier stock checks.
+                        // The lot list is read again after each load, so the lots are planned
+                        // from the stock as stored now.
                         SessionDataManager.LotList = StoreRow.LoadLotList();
                     }
                        
@@ -747,7 +747,7 @@ namespace SelnoLor.ViewModels
                 }
 
                 var neededQtty = product.Quantity;
-                foreach (var lot in SessionDataManager.LotList)
+                foreach (var lot in tempLotList)
                 {
                     // Only lots of this exact good in the warehouse object selected in this view
                     // count. Lots in other objects are ignored even when they hold stock.
@@ -758,10 +758,9 @@ namespace SelnoLor.ViewModels
                         {
                             if (actQtty >= neededQtty)
                             {
-                                // Reservations are written into the shared
-                                // SessionDataManager.LotList entries. They stay there until a load
-                                // command replaces that list, so running the check again counts
-                                // stock already reserved by the earlier run.
+                                // Reservations are written into the list this check has just
+                                // read, so a check run again, after a cancelled sale, starts from
+                                // the stock as stored.
                                 lot.ReservedQtty += neededQtty;
                                 neededQtty = 0;
                             }
