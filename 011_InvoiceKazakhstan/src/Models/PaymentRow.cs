@@ -205,7 +205,7 @@ namespace InvoiceKazakhstan.Models
         }
         public void LoadPaymentTypeName(int id)
         {
-            PaymentTypeName = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteScalar("Direct Select ? From PaymentTypes Where ID = ?", new object[] { id }).ToString().Trim();
+            PaymentTypeName = TelbebexUtilityCenter.GlobalData.WHPro.dbApp.ExecuteScalar("Direct Select Name From PaymentTypes Where ID = ?", new object[] { id }).ToString().Trim();
         }
 
         /// <summary>
