@@ -152,6 +152,10 @@ namespace InvoiceKazakhstan.Tests {
 				manager.UnlinkSntFromSaleCommand.Execute(null);
 				Assert.Equal(("", $"2 {acct} 77 {number} 1", ""), (snt.whNumber, Row(), new MyOperationInfo(acct, 2).SntNumber));
 			}
+			// An SNT whose number names no sale links nothing, and the manager is free again.
+			MySntInfo unnamed = manager.SelectedSnt = Warehouse.Snt("KZ-" + acct, SntDirection.OUTBOUND, Warehouse.Tin, "990000000008");
+			Make(manager, manager.LinkSntToSaleCommand, () => !manager.IsLoading);
+			Assert.Equal((null, 0), (unnamed.whNumber, Convert.ToInt32(Warehouse.Rows("SELECT COUNT(*) FROM invoicekzdocumentsinfo WHERE RegistrationNumber = ?", unnamed.registrationNumber))));
 			// An ESF numbered on the portal: its leading digits name the sale.
 			MyInvoiceInfo2 invoice = manager.SelectedInvoice = Invoice(acct + "-K", "", false);
 			invoice.invoiceId = 88;

@@ -66,9 +66,16 @@ namespace InvoiceKazakhstan.Models.ViewModels
                               }
                               else
                               {
-                                  // The result is passed to Int32.Parse below, so it must be
-                                  // non-empty and fit in an int.
                                   parsedSntNumber = new string(SelectedSnt.Snt.number.TakeWhile(char.IsDigit).ToArray());
+                              }
+
+                              // A number whose digits name no sale (none, or more than an int
+                              // holds) links nothing.
+                              if (!Int32.TryParse(parsedSntNumber, out _))
+                              {
+                                  IsLoading = false;
+                                  SessionDataManagerFacade.ShowMessage("Номер СНТ не содержит номера продажи");
+                                  return;
                               }
 
                               // Operation type 2 marks a link to a sale (the delivery commands use
@@ -147,6 +154,13 @@ namespace InvoiceKazakhstan.Models.ViewModels
                               else
                               {
                                   parsedInvoiceNumber = new string(SelectedInvoice.Invoice.num.TakeWhile(char.IsDigit).ToArray());
+                              }
+
+                              if (!Int32.TryParse(parsedInvoiceNumber, out _))
+                              {
+                                  IsLoading = false;
+                                  SessionDataManagerFacade.ShowMessage("Номер ЭСФ не содержит номера продажи");
+                                  return;
                               }
 
                               // Sale links use operation type 2. An existing row for this
