@@ -79,6 +79,9 @@ namespace InvoiceKazakhstan.Models.ViewModels
                 InvoiceKazakhstan.UserControls.SntManagerWindow window = new InvoiceKazakhstan.UserControls.SntManagerWindow(vm);
                 window.Loaded += SessionDataManagerFacade.OnWindowLoaded;
                 window.ShowDialog();
+                // Cleared before the lists are refreshed, so that a sales refresh started below
+                // keeps the flag set until its task ends.
+                IsLoading = false;
                 // DocumentHasBeenSent is read only after ShowDialog returns, which is when the
                 // window has closed. It is reset afterwards so that a later dialog does not
                 // refresh the lists again.
@@ -93,7 +96,6 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
                     SessionDataManagerFacade.DocumentHasBeenSent = false;
                 }
-                IsLoading = false;
 
                 // The handler is detached here, so a view model that raises Notify again does not
                 // open a second dialog.
@@ -108,6 +110,7 @@ namespace InvoiceKazakhstan.Models.ViewModels
                 InvoiceKazakhstan.UserControls.InvoiceManagerWindow window = new InvoiceKazakhstan.UserControls.InvoiceManagerWindow(vm);
                 window.Loaded += SessionDataManagerFacade.OnWindowLoaded;
                 window.ShowDialog();
+                IsLoading = false;
                 if(SessionDataManagerFacade.DocumentHasBeenSent)
                 {
                     sourceInvoiceList = LoadInvoices();
@@ -118,7 +121,6 @@ namespace InvoiceKazakhstan.Models.ViewModels
 
                     SessionDataManagerFacade.DocumentHasBeenSent = false;
                 }
-                IsLoading = false;
 
                 vm.Notify -= CreateInvoiceVievModelComplete_Notify;
             });
