@@ -1510,6 +1510,9 @@ namespace InvoiceKazakhstan.Models.ViewModels
                                 {
                                     Thread.CurrentThread.CurrentCulture = SessionDataManagerFacade.SetUICulture("bg-BG");
                                     long[] selectedIds = { SelectedInvoice.invoiceId };
+                                    // This invoice's id is stored before the data to sign is built
+                                    // from the session.
+                                    SessionDataManagerFacade.setCurrentInvoiceId(SelectedInvoice.invoiceId);
 
                                     var signedInfoInvoice = ParsingManager.GenerateSignedData(SessionDataManagerFacade.getInvoiceIdWithReasonsList_LocalService());
 
