@@ -424,6 +424,12 @@ namespace WarehouseProExportToDatecsScales
                 // StartWorking the outer catch stops the server.
                 throw ex;
             }
+            finally
+            {
+                // The files are sent by now, or the export has failed; each run makes new ones.
+                foreach (string tmpFile in new[] { tmpItemsExport, tmpDescriptionNote1Path, tmpDescriptionNote2Path, tmpDescriptionNote3Path, tmpDescriptionNote4Path })
+                    File.Delete(tmpFile);
+            }
         }
 
         /// <summary>

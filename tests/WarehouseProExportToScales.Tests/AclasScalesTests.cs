@@ -22,6 +22,8 @@ namespace WarehouseProExportToScales.Tests {
 
 			// The scale's PLUs are deleted first, then the PLUs and the four notes are sent.
 			Assert.Equal(new[] { "3 0", "0 0", "0 12", "0 13", "0 14", "0 28" }, File.ReadLines(Path.Combine(scale, "tasks.log")).Select(l => l.Substring(0, l.LastIndexOf(' '))));
+			// The files it sent are not left in the temp folder.
+			Assert.All(File.ReadLines(Path.Combine(scale, "tasks.log")).Skip(1), l => Assert.False(File.Exists(l.Substring(l.LastIndexOf(' ') + 1))));
 			string[] plus = Read(scale, 0);
 			Assert.Equal("ID\tItemCode\tDepartmentID\tGroupID\tName1\tName2\tName3\tPrice\tUnitID\tBarcodeType1\tLabel1ID\tProducedDate\tFreshnessDate\tValidDate\tFlag1\tFlag2\tFlag3\t", plus[0]);
 			Assert.Matches(@"^101\t101\t28\t1\tПилешко филе\tохладено\tBG\t3\.46\t4\t7\t3\t\d{4}/\d\d/\d\d \d\d:\d\d:\d\d\t0\t0\t60\t240\t0\t$", plus[1]);
