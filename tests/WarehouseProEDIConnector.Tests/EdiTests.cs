@@ -66,10 +66,12 @@ namespace WarehouseProEDIConnector.Tests {
 		}
 
 		[Fact]
-		public void ASoleTradersFullNameIsSplitIntoLastFirstAndMiddleName() {
+		public void ASoleTradersFullNameIsSplitIntoLastFirstAndMiddleNameAndTheStoredAddressIsKept() {
 			SCompany company = Common.MyCompany;
 			try {
 				Common.MyCompany = new SCompany();
+				Common.MyCompany.Address.City = "Москва";
+				Common.MyCompany.Address.ZIP = "101000";
 				var form = new CompanyRegistrationForm();
 				form.Show();
 				Find<ComboBox>(form, "cbRegistrationType").SelectedIndex = 1;
@@ -80,6 +82,8 @@ namespace WarehouseProEDIConnector.Tests {
 				Find<ComboBox>(form, "cbState").SelectedIndex = 0;
 				Click(form, "btnSave");
 				Assert.Equal((DialogResult.OK, "Петров", "Пётр", "Петрович"), (form.DialogResult, Common.MyCompany.FullName.Last, Common.MyCompany.FullName.First, Common.MyCompany.FullName.Middle));
+				// The stored address is shown, so saving keeps it.
+				Assert.Equal(("Москва", "101000"), (Common.MyCompany.Address.City, Common.MyCompany.Address.ZIP));
 			} finally {
 				Common.MyCompany = company;
 			}
@@ -216,6 +220,9 @@ namespace WarehouseProEDIConnector.Tests {
 				Thread.CurrentThread.CurrentCulture = Thread.CurrentThread.CurrentUICulture = new CultureInfo("bg-BG");
 				Assert.Equal((1.5m, 2.25m), (DigitalConverter.ToDecimal("1.5", "0.00"), DigitalConverter.ToDecimal("2,25", "0.00")));
 				Assert.Equal(",", Thread.CurrentThread.CurrentCulture.NumberFormat.NumberDecimalSeparator);
+				// Written with the UI culture's comma, read back with it too.
+				Thread.CurrentThread.CurrentCulture = new CultureInfo("en-US");
+				Assert.Equal(1.5m, DigitalConverter.ToDecimal("1.5", "0.00"));
 			} finally {
 				Thread.CurrentThread.CurrentCulture = culture;
 				Thread.CurrentThread.CurrentUICulture = uiCulture;

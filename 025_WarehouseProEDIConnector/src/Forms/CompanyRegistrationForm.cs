@@ -88,6 +88,14 @@ namespace WarehouseProEDIConnector.Forms
             tbTaxBranchIndividual.Text = Common.MyCompany.TaxBranch ?? string.Empty;
 
             cbState.SelectedValue = Common.MyCompany.Address.State ?? 0;
+            tbZIPCode.Text = Common.MyCompany.Address.ZIP ?? string.Empty;
+            tbDistrict.Text = Common.MyCompany.Address.District ?? string.Empty;
+            tbCity.Text = Common.MyCompany.Address.City ?? string.Empty;
+            tbSettlement.Text = Common.MyCompany.Address.Settlement ?? string.Empty;
+            tbStreet.Text = Common.MyCompany.Address.Street ?? string.Empty;
+            tbHouse.Text = Common.MyCompany.Address.House ?? string.Empty;
+            tbBuilding.Text = Common.MyCompany.Address.Building ?? string.Empty;
+            tbApartment.Text = Common.MyCompany.Address.Apartment ?? string.Empty;
 
             linkOffer.LinkClicked += LinkOffer_LinkClicked;
         }

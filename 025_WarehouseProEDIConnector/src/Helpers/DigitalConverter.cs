@@ -81,8 +81,8 @@ namespace WarehouseProEDIConnector.Helpers
             try
             {
                 // Any failure in formatting or parsing, including a null value or format, yields
-                // zero.
-                return decimal.Parse(Format(value, format), NumberStyles.Any);
+                // zero. The text is read with the UI culture that Format wrote it with.
+                return decimal.Parse(Format(value, format), NumberStyles.Any, Thread.CurrentThread.CurrentUICulture);
             }
             catch (Exception)
             {
