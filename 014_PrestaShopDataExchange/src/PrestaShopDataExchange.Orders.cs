@@ -490,10 +490,9 @@ namespace PrestaShopDataExchange
                     {
                         if (item.product_attribute_id != 0)
                         {
-                            // The indexer throws KeyNotFoundException when the combination was not
-                            // recorded during loading; nothing in this branch catches it, so
-                            // SaveOrder fails.
-                            product_option_value product_option_value = product_option_values.FindLast(delegate(product_option_value item0) { return item0.id == attributeDictionary[Convert.ToInt32(item.product_attribute_id)]; });
+                            // A combination that was not recorded during loading finds no option
+                            // value, and the catches below leave the options empty.
+                            product_option_value product_option_value = product_option_values.FindLast(delegate(product_option_value item0) { return attributeDictionary.TryGetValue(Convert.ToInt32(item.product_attribute_id), out int optionValueID) && item0.id == optionValueID; });
 
                             try
                             {
@@ -610,7 +609,7 @@ namespace PrestaShopDataExchange
                     {
                         if (item.product_attribute_id != 0)
                         {
-                            product_option_value product_option_value = product_option_values.FindLast(delegate(product_option_value item0) { return item0.id == attributeDictionary[Convert.ToInt32(item.product_attribute_id)]; });
+                            product_option_value product_option_value = product_option_values.FindLast(delegate(product_option_value item0) { return attributeDictionary.TryGetValue(Convert.ToInt32(item.product_attribute_id), out int optionValueID) && item0.id == optionValueID; });
 
                             try
                             {

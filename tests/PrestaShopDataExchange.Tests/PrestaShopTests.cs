@@ -63,9 +63,16 @@ namespace PrestaShopDataExchange.Tests {
 			int good = Warehouse.NewID(), customer = Warehouse.NewID(), order = Warehouse.NewID();
 			using (Database db = Warehouse.Open())
 				Warehouse.Good(db, good, "O" + good, 5, 10);
-			Order(good, customer, order, $"c{customer}@example.com", "ps_wirepayment");
+			// Another order of the run is of a combination; this one's line names a combination
+			// the shop no longer has, and the sale takes the good itself.
+			int value = Warehouse.NewID(), combination = Warehouse.NewID();
+			Warehouse.Call("POST", "/product_option_values", $"<product_option_value><id>{value}</id><name><language id=\"1\">Red</language></name></product_option_value>");
+			Warehouse.Call("POST", "/combinations", $"<combination><id>{combination}</id><id_product>{good}</id_product><associations><product_option_values>" +
+				$"<product_option_value><id>{value}</id></product_option_value></product_option_values></associations></combination>");
+			Order(good, customer, Warehouse.NewID(), $"c{customer}@example.com", "ps_wirepayment", combination);
+			Order(good, customer, order, $"c{customer}@example.com", "ps_wirepayment", 999999);
 
-			Warehouse.Run(Import.Append(("DocumentType", "mioInvoice")).ToArray());
+			Warehouse.Run(Import.Append(("DocumentType", "mioInvoice")).Append(("Option1", "Lot")).ToArray());
 			using (Database db = Warehouse.Open()) {
 				var partner = db.ExecuteDataset("SELECT ID, Code, Company, MOL, Address, City FROM partners WHERE eMail = ?", $"c{customer}@example.com").Tables[0].Rows.Cast<System.Data.DataRow>().Single();
 				Assert.Equal($"{customer} Ann Lee Ann Lee Main St 1 Sofia", string.Join(" ", partner.ItemArray.Skip(1)));
@@ -112,14 +119,14 @@ namespace PrestaShopDataExchange.Tests {
 			}
 		}
 
-		/// <summary>A shop order of two of the good, in the state "Awaiting bank wire payment" (10), of a customer with an address.</summary>
-		private static void Order(int good, int customer, int order, string email, string module) {
+		/// <summary>A shop order of two of the good (of a combination when one is given), in the state "Awaiting bank wire payment" (10), of a customer with an address.</summary>
+		private static void Order(int good, int customer, int order, string email, string module, int combination = 0) {
 			Warehouse.Call("POST", "/products", $"<product><id>{good}</id><reference>X{good}</reference><price>5</price></product>");
 			Warehouse.Call("POST", "/customers", $"<customer><id>{customer}</id><email>{email}</email><passwd>secret</passwd><company></company><firstname>Ann</firstname><lastname>Lee</lastname></customer>");
 			Warehouse.Call("POST", "/addresses", $"<address><id>{customer}</id><id_customer>{customer}</id_customer><address1>Main St 1</address1><city>Sofia</city>" +
 				$"<company>{(module == "ps_checkpayment" ? "Shop Ltd" : "")}</company><firstname>Ann</firstname><lastname>Lee</lastname></address>");
 			Warehouse.Call("POST", "/orders", $"<order><id>{order}</id><id_customer>{customer}</id_customer><id_address_delivery>{customer}</id_address_delivery><current_state>10</current_state>" +
-				$"<module>{module}</module><reference>R{order}</reference><associations><order_rows><order_row><product_id>{good}</product_id><product_attribute_id>0</product_attribute_id>" +
+				$"<module>{module}</module><reference>R{order}</reference><associations><order_rows><order_row><product_id>{good}</product_id><product_attribute_id>{combination}</product_attribute_id>" +
 				"<product_quantity>2</product_quantity><unit_price_tax_incl>6</unit_price_tax_incl><unit_price_tax_excl>5</unit_price_tax_excl></order_row></order_rows></associations></order>");
 		}
 	}
