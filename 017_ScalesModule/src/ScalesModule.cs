@@ -760,6 +760,16 @@ namespace ScalesModule
                 {
                     fpMain1.IPPort = Convert.ToInt16(this.IPPort);
                 }
+
+                if (!String.IsNullOrEmpty(this.UserLogin))
+                {
+                    fpMain1.Operator = UserLogin;
+                }
+
+                if (!String.IsNullOrEmpty(this.UserPassword))
+                {
+                    fpMain1.Password = UserPassword;
+                }
                 fpMain1.country = 0;
                 
                 fpMain1.PortMonitor = false;
