@@ -74,10 +74,10 @@ Partial Public Class Configuration
             Case TCountry.Germany
                 dbApplication.ExecuteNonQuerySpecial("UPDATE currencies SET [Currency] = ?, [Description] = ? WHERE ID = 1", "EUR", "Euro")
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 21)
-            ' Spain leaves the currency alone and rewrites IDs 1 to 4 rather than inserting. The
+            ' Greece leaves the currency alone and rewrites IDs 1 to 4 rather than inserting. The
             ' template must already hold four VAT groups, or the later updates silently do
             ' nothing.
-            Case TCountry.Spain
+            Case TCountry.Greece
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 1", "1", "A", 24)
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 2", "2", "B", 13)
                 dbApplication.ExecuteNonQuerySpecial("UPDATE vatgroups SET Code = ?, Name = ?, VATValue = ? WHERE ID = 3", "3", "Γ", 6)
