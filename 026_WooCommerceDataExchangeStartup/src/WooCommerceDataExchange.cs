@@ -455,7 +455,15 @@ namespace WooCommerceDataExchange.Startup
             Thread.Sleep(1000);
             ServerActiveState = TelbebexUtilityCenter.ServerActiveState.ActiveImport;
             InitTables();
-            StartTask(Models.ETaskType.Import);
+            // A failed import is logged, and the timer starts again for the next one.
+            try
+            {
+                StartTask(Models.ETaskType.Import);
+            }
+            catch (Exception exception)
+            {
+                _serverLogManager.WriteMessageWithColor(TelbebexUtilityCenter.Managers.MessageType.Error, exception.ToString(), false);
+            }
 
             ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Active;
             GetTimer.Start();
