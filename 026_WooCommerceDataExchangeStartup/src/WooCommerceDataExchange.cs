@@ -421,7 +421,16 @@ namespace WooCommerceDataExchange.Startup
             ServerActiveState = TelbebexUtilityCenter.ServerActiveState.ActiveImport;
             InitTables();
             Prepare();
-            StartTask(Models.ETaskType.Export);
+            // A failed export is logged, and the timer starts again for the next one.
+            try
+            {
+                StartTask(Models.ETaskType.Export);
+            }
+            catch (Exception exception)
+            {
+                _serverLogManager.WriteMessageWithColor(TelbebexUtilityCenter.Managers.MessageType.Error, exception.ToString(), false);
+            }
+
             ServerActiveState = TelbebexUtilityCenter.ServerActiveState.Active;
             SendTimer.Start();
             GC.Collect();
@@ -1499,7 +1508,8 @@ namespace WooCommerceDataExchange.Startup
                                     good["WCGoodID"] = postedProduct.ID;
                                 }
                                 dtGoods.AcceptChanges();
-                                RecordProductID((int)good["GoodID"], (int)good["WCGoodID"]);
+                                if (good["WCGoodID"] != DBNull.Value)
+                                    RecordProductID((int)good["GoodID"], (int)good["WCGoodID"]);
                             }
                         }
                     }
