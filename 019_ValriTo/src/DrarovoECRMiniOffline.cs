@@ -405,14 +405,9 @@ namespace ValriTo
                 Managers.Logger.RegisterMessage(this, _ecr.LastErr.ToString());
                 return;
             }
-            // If clearing the register fails, this is logged and loading still goes on.
-            if (!_ecr.DelAllGds_())
-            {
-                Managers.Logger.RegisterMessage(this, _ecr.LastErr.ToString());
-            }
             string groups = this.GoodsGroupsIDList;
-            // The object and the partner must both be an exact match, or nothing is loaded. The
-            // open session is closed before returning.
+            // The object and the partner must both be an exact match, or nothing is cleared or
+            // loaded. The open session is closed before returning.
             if (TelbebexUtilityCenter.GlobalData.WHPro.objects.Find(this.ServerObject, false) != INomenclature.SearchResultsType.FullMatch)
             {
                 _ecr.CloseSes_(login, password);
@@ -423,6 +418,11 @@ namespace ValriTo
             {
                 _ecr.CloseSes_(login, password);
                 return;
+            }
+            // If clearing the register fails, this is logged and loading still goes on.
+            if (!_ecr.DelAllGds_())
+            {
+                Managers.Logger.RegisterMessage(this, _ecr.LastErr.ToString());
             }
             TelbebexUtilityCenter.GlobalData.WHPro.goods.Load(TelbebexUtilityCenter.GlobalData.WHPro.objects.Object.ID, 0);
             _object= TelbebexUtilityCenter.GlobalData.WHPro.objects.Object;

@@ -467,19 +467,10 @@ namespace ValriTo
                 return;
             }
 
-            // Every PLU on the register is cleared before loading, so goods that left the selected
-            // groups no longer stay on the device. If clearing fails, the method returns without
-            // closing the port it just opened.
-            if (!_ecr.del_plu())
-            {
-                Logger.RegisterMessage(this, "delete plu error!");
-                return;
-            }
-
             string groupList = GoodsGroupsIDList;
 
-            // The configured object and partner must both be found before anything is written.
-            // Otherwise the port is closed and nothing is loaded.
+            // The configured object and partner must both be found before anything is cleared or
+            // written. Otherwise the port is closed and the register keeps its PLUs.
             if (GlobalData.WHPro.objects.Find(ServerObject) != INomenclature.SearchResultsType.OK)
             {
                 _ecr.close_port();
@@ -489,6 +480,15 @@ namespace ValriTo
             if (GlobalData.WHPro.partners.Find(ServerPartner) != INomenclature.SearchResultsType.OK)
             {
                 _ecr.close_port();
+                return;
+            }
+
+            // Every PLU on the register is cleared before loading, so goods that left the selected
+            // groups no longer stay on the device. If clearing fails, the method returns without
+            // closing the port it just opened.
+            if (!_ecr.del_plu())
+            {
+                Logger.RegisterMessage(this, "delete plu error!");
                 return;
             }
 

@@ -48,6 +48,9 @@ namespace ValriTo.Tests {
 			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
 			Run(Mini, shop, true);
 			Assert.Equal(new[] { "7;;2.5;0;1;1;0;0;0;0;0;Apples" }, File.ReadAllLines(Register(Mini, shop.objectID)));
+			// A load for a shop that isn't found leaves the register as it is.
+			Run(Mini, ("No such shop", shop.client, shop.objectID, shop.group), true);
+			Assert.Equal(new[] { "7;;2.5;0;1;1;0;0;0;0;0;Apples" }, File.ReadAllLines(Register(Mini, shop.objectID)));
 
 			// 3 sold for 7.50, 1 refunded for 2.50.
 			File.WriteAllText(Register(Mini, shop.objectID), "7;;2.5;0;1;1;0;3;7.5;1;2.5;Apples");
@@ -69,6 +72,8 @@ namespace ValriTo.Tests {
 			var shop = Warehouse.NewShop(1);
 			Warehouse.AddGood("7", "Apples", 9, 2.5, "", shop.group);
 			Run(T400, shop, true);
+			Assert.Equal(new[] { "7;1;0;0;0;0;1;2.5;;Apples;1000000" }, File.ReadAllLines(Register(T400, shop.objectID)));
+			Run(T400, ("No such shop", shop.client, shop.objectID, shop.group), true);
 			Assert.Equal(new[] { "7;1;0;0;0;0;1;2.5;;Apples;1000000" }, File.ReadAllLines(Register(T400, shop.objectID)));
 
 			// 12 sold: the PLU's count goes down by 12.
