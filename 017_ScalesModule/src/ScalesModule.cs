@@ -542,6 +542,7 @@ namespace ScalesModule
             catch (Exception err)
             {
                 Logger.RegisterMessage(this, err);
+                deviceBusy = false;
                 StopWorking();
             }
         }
@@ -596,6 +597,7 @@ namespace ScalesModule
             catch (Exception err)
             {
                 Logger.RegisterMessage(this, err);
+                deviceBusy = false;
                 StopWorking();
             }
         }
@@ -843,9 +845,9 @@ namespace ScalesModule
                             documentsQuery += " AND (";
                             // Each entry has the form "type-number". For example, "130-2;133-10"
                             // becomes " AND ( goods.id in (... opertype=130 and acct=2) OR
-                            // goods.id in (... opertype=133 and acct=10) )". A parse failure is
-                            // only logged.
-                            string[] docIDs = this.SelectedDocuments.Split(';');
+                            // goods.id in (... opertype=133 and acct=10) )". A closing ';' is
+                            // skipped. A parse failure is logged and drops the documents filter.
+                            string[] docIDs = this.SelectedDocuments.Split(new[] { ';' }, StringSplitOptions.RemoveEmptyEntries);
                             for (int ind = 0; ind < docIDs.Length; ind++)
                             {
                                 //now we have values like 130-2 that must be splitted into 130 and 2 and we have document id and document number
@@ -864,6 +866,7 @@ namespace ScalesModule
                     catch (Exception ex)
                     {
                         Logger.RegisterMessage(this, ex.Message);
+                        documentsQuery = "";
                     }
                 }
                     // Only goods with a non-blank code and a barcode containing 'w' are exported.
@@ -903,7 +906,7 @@ namespace ScalesModule
                                         0,
                                         (int)Math.Round(Convert.ToDouble(row["Price"]) * 100, 0),
                                         barCode1,
-                                        (string)(row["Description"]));
+                                        row["Description"].ToString());
 
                             // The device call receives the price in hundredths, as the CSV does.
                             fpMain1.ScaleItemPrograming((string)(row["Code"]),
@@ -911,7 +914,7 @@ namespace ScalesModule
                                                                 0,
                                                                 (int)Math.Round(Convert.ToDouble(row["Price"]) * 100, 0),
                                                                 barCode1,
-                                                                (string)(row["Description"]));
+                                                                row["Description"].ToString());
                         }
                     }
                     // The sentinel is sent after the last item. The CSV is written only after all
